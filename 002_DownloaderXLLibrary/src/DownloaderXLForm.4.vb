@@ -1,0 +1,625 @@
+Imports System.Windows.Forms
+Imports RefEditControl
+Imports System.Drawing
+Imports office = Microsoft.Office.Core
+Imports Excel = Microsoft.Office.Interop.Excel
+Imports VBIDE = Microsoft.Vbe.Interop
+Imports System.Runtime.InteropServices
+Namespace DownloaderXLLibrary
+Partial Public Class DownloaderXLForm
+    Inherits System.Windows.Forms.Form
+
+    '
+    Private Sub DownloadButtonClick(ByVal sender As Object, ByVal e As System.EventArgs)
+        '
+        Dim str As String = Nothing
+        Dim dlgf As DownloaderForm = Nothing
+        '
+        If Not ValidateRefEditNotEmpty(RangeRefEdit) Then Exit Sub
+        If Not ValidateRangeAddress(RangeRefEdit) Then Exit Sub
+
+        If Not ValidateFieldSelection() Then Exit Sub
+        If Not ValidateSingleTickerSheet() Then Exit Sub
+        If Not ValidateNameCharacters(TickerTextBox.Text) Then Exit Sub
+        ' Only indices 0 to 3 check the date range; the two options types skip it.
+        Select Case SchedulePresetCombo.SelectedIndex
+            Case 0, 1, 2, 3
+                If Not ValidateDateRange() Then Exit Sub
+        End Select
+        
+        If Not ValidateTickerList(QueueGrid) Then Exit Sub
+        If Not ValidateMovingAveragePeriod() Then Exit Sub
+
+        '---------------------------------------
+        ' we take date for Window header
+        str = Nothing
+        '
+        dlgf = New DownloaderForm
+        dlgf.FormLocationValue = New System.Drawing.Point(Me.Location.X, Me.Location.Y + 150)
+        dlgf.TickerArrayList = ReadTickerList(QueueGrid)
+        ' startDate takes the EndDatePicker value and endDate the StartDatePicker value. The title
+        ' line below uses the same order.
+        dlgf.startDate = EndDatePicker.Value
+        dlgf.endDate = StartDatePicker.Value
+
+
+        dlgf.SheetNameRunVBAMacros = Nothing
+
+
+        ' Periodicity is set only for indices 0 and 1; the other types keep the dialog's default.
+        ' The label loses its " : " separator, so a label "Weekly : " gives "Weekly".
+        If ThreadAutoRadio.Checked Then
+            Select Case SchedulePresetCombo.SelectedIndex
+                Case 0
+                    dlgf.periodicity = "d"
+                    str = str + Replace(ThreadAutoRadio.Text.ToString, " : ", String.Empty) + vbLf
+                Case 1
+                    dlgf.periodicity = "b"
+                    str = str + Replace(ThreadAutoRadio.Text.ToString, " : ", String.Empty) + vbLf
+                Case 2
+                    str = str + Replace(ThreadAutoRadio.Text.ToString, " : ", String.Empty) + vbLf
+            End Select
+        End If
+
+        If ThreadMultiRadio.Checked Then
+            Select Case SchedulePresetCombo.SelectedIndex
+                Case 0
+                    dlgf.periodicity = "w"
+                    str = str + Replace(ThreadMultiRadio.Text.ToString, " : ", String.Empty) + vbLf
+                Case 1
+                    dlgf.periodicity = "w"
+                    str = str + Replace(ThreadMultiRadio.Text.ToString, " : ", String.Empty) + vbLf
+                Case 2
+                    str = str + Replace(ThreadAutoRadio.Text.ToString, " : ", String.Empty) + vbLf
+            End Select
+        End If
+
+        If ThreadSingleRadio.Checked Then
+            Select Case SchedulePresetCombo.SelectedIndex
+                Case 0
+                    dlgf.periodicity = "m"
+                    str = str + Replace(ThreadSingleRadio.Text.ToString, " : ", String.Empty) + vbLf
+                Case 1
+                    dlgf.periodicity = "b"
+                    str = str + Replace(ThreadAutoRadio.Text.ToString, " : ", String.Empty) + vbLf
+                Case 2
+                    str = str + Replace(ThreadAutoRadio.Text.ToString, " : ", String.Empty) + vbLf
+            End Select
+        End If
+
+        If SourceRadioTwo.Enabled Then
+            If SourceRadioTwo.Checked = True Then str = str + SourceRadioTwo.Text + vbLf
+        End If
+        If SourceRadioOne.Enabled Then
+            If SourceRadioOne.Checked = True Then str = str + SourceRadioOne.Text + vbLf
+        End If
+        '
+        str = str + Format(EndDatePicker.Value, "MM/dd/yyyy") + " to " + Format(StartDatePicker.Value, "MM/dd/yyyy") + vbLf
+        '
+        Select Case SchedulePresetCombo.SelectedIndex
+            Case 0
+                dlgf.WebRequest = DownloaderXLManager.TypeWebRequest.WebYahooServer
+            Case 1
+                dlgf.WebRequest = DownloaderXLManager.TypeWebRequest.WebGoogleServer
+            Case 2
+                dlgf.WebRequest = DownloaderXLManager.TypeWebRequest.WebPiFinServer
+            Case 3
+                dlgf.WebRequest = DownloaderXLManager.TypeWebRequest.WebYahooServerDividends
+            Case 4
+                dlgf.WebRequest = DownloaderXLManager.TypeWebRequest.WebCboeServerOptions
+            Case 5
+                dlgf.WebRequest = DownloaderXLManager.TypeWebRequest.WebYahooServerOptions
+        End Select
+        '
+        str = str + SchedulePresetCombo.Text + vbLf
+
+        '
+        dlgf.FieldsOutputToSheet = BuildSelectedColumns()
+        '
+        dlgf.addressOutput = RangeRefEdit.RefEditValue
+        '
+        If SelectedRangeRadio.Checked Then
+            dlgf.CreateNewSheet = DownloaderXLManager.CreateSheet.ActiveSheet
+        ElseIf AllSheetsRadio.Checked Then
+            dlgf.CreateNewSheet = DownloaderXLManager.CreateSheet.NewSheet
+        ElseIf ActiveSheetRadio.Checked Then
+            dlgf.CreateNewSheet = DownloaderXLManager.CreateSheet.TickerSheet
+        End If
+        '
+        dlgf.PrefixSheetName = UrlTextBox.Text.ToString
+        '
+        dlgf.DecimalPlaceFormat = Convert.ToInt32(ConnectionLimitBox.Value)
+        '
+        If ProxyHttpRadio.Checked Then dlgf.DirectionOfData = DownloaderXLManager.TypeDirectionOfData.FTB
+        If ProxyNoneRadio.Checked Then dlgf.DirectionOfData = DownloaderXLManager.TypeDirectionOfData.FBT
+        '
+        Select Case TableStyleComboBox.SelectedIndex
+            Case 0
+                dlgf.StyleTableExcel = DownloaderXLManager.IndexTableStil.IndexTableStillBlue
+            Case 1
+                dlgf.StyleTableExcel = DownloaderXLManager.IndexTableStil.IndexTableStillGreen
+            Case 2
+                dlgf.StyleTableExcel = DownloaderXLManager.IndexTableStil.IndexTableStillYellow
+            Case 3
+                dlgf.StyleTableExcel = DownloaderXLManager.IndexTableStil.IndexTableStillNone
+            ' SelectedIndex is -1 when nothing is chosen, which falls here and gives no table
+            ' style.
+            Case Else
+                dlgf.StyleTableExcel = DownloaderXLManager.IndexTableStil.IndexTableStillNone
+        End Select
+
+        ' Chart type is set only for price and dividend downloads; options requests keep the
+        ' default.
+        Select Case dlgf.WebRequest
+            Case DownloaderXLManager.TypeWebRequest.WebYahooServerDividends
+                dlgf.DrawChartType = DownloaderXLManager.TypeChartLine.LineChartOfDividendPrices
+            Case DownloaderXLManager.TypeWebRequest.WebYahooServer, _
+                 DownloaderXLManager.TypeWebRequest.WebGoogleServer, _
+                 DownloaderXLManager.TypeWebRequest.WebPiFinServer
+                Select Case ThemeComboBox.SelectedIndex
+                    Case 0
+                        dlgf.DrawChartType = DownloaderXLManager.TypeChartLine.CandlestickChart
+                    Case 1
+                        dlgf.DrawChartType = DownloaderXLManager.TypeChartLine.BarChart
+                    Case 2
+                        dlgf.DrawChartType = DownloaderXLManager.TypeChartLine.LineChartOfClosePrices
+                    Case Else
+                        dlgf.DrawChartType = DownloaderXLManager.TypeChartLine.CandlestickChart
+                End Select
+        End Select
+        '
+        If ShowChartCheck.Enabled Then
+            dlgf.DrawChart = ShowChartCheck.Checked
+        Else
+            dlgf.DrawChart = False
+        End If
+        '
+        If LanguageComboBox.Visible Then
+            dlgf.typeViewOptions = LanguageComboBox.SelectedIndex
+        End If
+
+        dlgf.DateRange = SourceRadioTwo.Checked
+        '
+        dlgf.RunFormDownloaderXL = True
+        '
+        dlgf.WithChart = DownloaderXLManager.LoadWithChart(HistoryComboBox.SelectedIndex)
+        dlgf.HeightChart = DownloaderXLManager.LoadHeightChart(HistoryComboBox.SelectedIndex)
+        dlgf.TitleChartSize = DownloaderXLManager.LoadTitleChartSize(HistoryComboBox.SelectedIndex)
+        dlgf.LegendChartSize = DownloaderXLManager.LoadLegendChartSize(HistoryComboBox.SelectedIndex)
+        '
+        dlgf.ChartStyle = SheetComboBox.SelectedIndex
+
+        '
+        dlgf.ShowVolume = HistoryCheck.Checked
+
+        '
+        ReadTrendLineOptions(dlgf.typeTrendLyne, dlgf.OrderTrendLine, dlgf.PeriodMovAvg, dlgf.Forward)
+        '
+        dlgf.TitleTicker = str
+        '
+        dlgf.ShowDialog()
+        dlgf = Nothing
+        '
+        Me.Close()
+        '
+    End Sub
+    '
+    Private Sub ReadTrendLineOptions(ByRef typeMovAvg As Integer, ByRef lineOrder As Integer, ByRef PeriodMovAvg As Integer, ByRef Forward As Integer)
+        '
+        lineOrder = -1
+        PeriodMovAvg = -1
+        Forward = -1
+        '
+        If TrendLineCheck.Checked = False Then Exit Sub
+        '
+        If ClosePriceRadio.Checked Then
+            typeMovAvg = Excel.XlTrendlineType.xlExponential
+            Forward = Convert.ToInt32(MaxRowsUpDown.Value)
+        ElseIf LowPriceRadio.Checked Then
+            typeMovAvg = Excel.XlTrendlineType.xlLinear
+            Forward = Convert.ToInt32(MaxRowsUpDown.Value)
+        ElseIf OpenPriceRadio.Checked Then
+            typeMovAvg = Excel.XlTrendlineType.xlLogarithmic
+            Forward = Convert.ToInt32(MaxRowsUpDown.Value)
+        ElseIf AdvancedThreeRadio.Checked Then
+            typeMovAvg = Excel.XlTrendlineType.xlPolynomial
+            lineOrder = Convert.ToInt32(LineOrderUpDown.Value)
+            Forward = Convert.ToInt32(MaxRowsUpDown.Value)
+        ElseIf AdvancedTwoRadio.Checked Then
+            typeMovAvg = Excel.XlTrendlineType.xlPower
+            Forward = Convert.ToInt32(MaxRowsUpDown.Value)
+        ElseIf AdvancedOneRadio.Checked Then
+            typeMovAvg = Excel.XlTrendlineType.xlMovingAvg
+            PeriodMovAvg = Convert.ToInt32(PeriodUpDown.Value)
+        End If
+        '
+    End Sub
+    '
+    Private Function ReadTickerList(ByRef dataGridView As DataGridView) As ArrayList
+        '
+        Dim i As Integer
+        Dim temp As String
+        Dim listTickers As ArrayList
+        '
+        Try
+            listTickers = New ArrayList()
+            With dataGridView
+                ' Only column 0 is read. Null or empty cells, such as the grid's new-row
+                ' placeholder, are skipped.
+                For i = 1 To .Rows.Count
+                    temp = CType(dataGridView(0, i - 1).Value, String)
+                    If Not String.IsNullOrEmpty(temp) Then
+                        listTickers.Add(temp)
+                    End If
+                Next
+            End With
+            Return listTickers
+        Catch ex As Exception
+            Return Nothing
+        End Try
+        '
+    End Function
+
+    ''' <summary>
+    ''' Both grid events only refresh which date controls are enabled.
+    ''' </summary>
+    Private Sub RefreshImportState(ByVal sender As Object, ByVal e As System.EventArgs)
+        '
+        UpdateDateRangeEnabled()
+        '
+    End Sub
+
+    Private Sub RefreshImportStateOnEdit(ByVal sender As Object, ByVal e As System.EventArgs)
+        '
+        UpdateDateRangeEnabled()
+        '
+    End Sub
+
+    Private Function FindWorksheetName(ByRef sheetName As String) As String
+        '
+        Dim xlsheet As Excel.Sheets
+        Dim xlWorkShitActive As String = Nothing
+        Dim xlNamePropertyWorksheet As String
+        '
+        Try
+            '
+            xlsheet = MyExcelProperties.MyExcel.ActiveWorkbook.Worksheets
+            '
+            For i As Integer = 1 To xlsheet.Count
+                '
+                xlNamePropertyWorksheet = xlsheet.Item(i).Name
+                '
+                If StrComp(sheetName, xlNamePropertyWorksheet, CompareMethod.Text) = 0 Then
+                    '---------------------------
+                    xlWorkShitActive = xlsheet.Item(i).ToString
+                    '--------------------------------
+                    If String.IsNullOrEmpty(xlWorkShitActive) Then
+                        ' If the sheet's string form comes back empty, one blank line is inserted
+                        ' at the top of the sheet's VBA code module and then deleted, which leaves
+                        ' the module text as it was, and the value is read again. This needs
+                        ' programmatic access to the workbook's VBA project.
+                        With MyExcelProperties.MyExcel.ActiveWorkbook.VBProject.VBComponents.Item(xlNamePropertyWorksheet).CodeModule()
+                            '
+                            .InsertLines(1, " ")
+                            .DeleteLines(1, 1)
+                            '
+                        End With
+                        '--------------------------------
+                        xlWorkShitActive = xlsheet.Item(i).ToString
+                        '--------------------------
+                    End If
+                    '--------------------
+                    Return xlWorkShitActive
+                    '================================
+                End If
+            Next
+            '
+        Catch ex As Exception
+            ' Errors are only shown to the user. Nothing is returned after an error, and also when
+            ' no sheet name matches; the match ignores case.
+            MsgBox(ex.Message, MsgBoxStyle.SystemModal + MsgBoxStyle.Critical, "Application Error")
+        End Try
+        '
+    End Function
+
+    Private Sub DownloadTypeChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+        '
+        ApplyDownloadTypeLayout()
+        '
+    End Sub
+    '
+    Private Sub ApplyDownloadTypeLayout()
+        '
+        Select Case SchedulePresetCombo.SelectedIndex
+            Case 0
+                '
+                SetInputControlsVisible(True)
+                With PricesCheck
+                    .Text = "Prices"
+                    .Enabled = True
+                End With
+                SetOptionControlsVisible(True)
+                '
+                EnableSslCheck.Enabled = True
+                EnableSslCheck.Text = "daily data"
+                ThreadAutoRadio.Enabled = True
+                ThreadSingleRadio.Enabled = True
+                ThreadMultiRadio.Enabled = True
+
+                SourceRadioTwo.Enabled = True
+                SourceRadioOne.Enabled = True
+                Call DownloaderXLManager.LoadComboBox(ThemeComboBox, DownloaderXLManager.ArrayChartStillEOD, My.Settings.TypeChart)
+                '
+                HistoryCheck.Enabled = True
+
+                '
+            Case 1
+                '
+                SetInputControlsVisible(True)
+                With PricesCheck
+                    .Text = "Prices"
+                    .Enabled = True
+                End With
+                SetOptionControlsVisible(True)
+                '
+                SourceRadioTwo.Enabled = True
+                SourceRadioOne.Enabled = True
+                ThreadAutoRadio.Enabled = True
+                ThreadMultiRadio.Enabled = True
+                ' This comes after SetOptionControlsVisible(True) so the checkbox ends up hidden
+                ' for this source.
+                EnableSslCheck.Visible = False
+                '
+                If ThreadSingleRadio.Checked Then
+                    ThreadSingleRadio.Enabled = False
+                    ThreadAutoRadio.Checked = True
+                Else
+                    ThreadSingleRadio.Enabled = False
+                End If
+                '
+                Call DownloaderXLManager.LoadComboBox(ThemeComboBox, DownloaderXLManager.ArrayChartStillEOD, My.Settings.TypeChart)
+                '
+                HistoryCheck.Enabled = True
+
+                '
+            Case 2
+                '
+                SetInputControlsVisible(True)
+                With PricesCheck
+                    .Text = "Prices"
+                    .Enabled = True
+                End With
+                SetOptionControlsVisible(True)
+                '
+                EnableSslCheck.Enabled = True
+                EnableSslCheck.Text = "daily data"
+                SourceRadioTwo.Enabled = True
+                SourceRadioOne.Enabled = True
+                ThreadAutoRadio.Enabled = True
+                '
+                If ThreadSingleRadio.Checked Or ThreadMultiRadio.Checked Then
+                    ThreadSingleRadio.Enabled = False
+                    ThreadMultiRadio.Enabled = False
+                    ThreadAutoRadio.Checked = True
+                Else
+                    ThreadSingleRadio.Enabled = False
+                    ThreadMultiRadio.Enabled = False
+                End If
+                ''
+                Call DownloaderXLManager.LoadComboBox(ThemeComboBox, DownloaderXLManager.ArrayChartStillEOD, My.Settings.TypeChart)
+                '
+                HistoryCheck.Enabled = True
+
+
+            Case 3
+                '
+                SetInputControlsVisible(True)
+                With PricesCheck
+                    .Text = "Dividend"
+                    .Checked = True
+                    .Enabled = True
+                End With
+                EndDatePicker.Enabled = True
+                StartDatePicker.Enabled = True
+                '
+                SetOptionControlsVisible(False)
+                '
+                SourceRadioTwo.Enabled = False
+                SourceRadioOne.Enabled = False
+                ThreadAutoRadio.Enabled = False
+                ThreadSingleRadio.Enabled = False
+                ThreadMultiRadio.Enabled = False
+                '
+                Call DownloaderXLManager.LoadComboBox(ThemeComboBox, DownloaderXLManager.ArrayChartStillDividend, My.Settings.TypeChart)
+                '
+                HistoryCheck.Enabled = False
+                '
+            Case 4
+                '
+                SetInputControlsVisible(False)
+                '
+                HistoryCheck.Enabled = False
+        
+            Case 5
+                '
+                SetInputControlsVisible(False)
+                '
+                HistoryCheck.Enabled = False
+
+        End Select
+        '
+        VersionLabel.Text = DownloaderXLManager.ArrayCommentForTypeWebRequest(SchedulePresetCombo.SelectedIndex)
+
+    End Sub
+    '
+    Private Sub SetOptionControlsVisible(ByVal valueVisible As Boolean)
+        ' These option checkboxes are hidden together here, so order matters in the layout cases.
+        ' For dividends, calling this after SetInputControlsVisible(True) hides controls that the
+        ' reset there had just made visible.
+        CompressCheck.Visible = valueVisible
+        VerticalDataCheck.Visible = valueVisible
+        PutCheck.Visible = valueVisible
+        CallCheck.Visible = valueVisible
+        '
+        EnableSslCheck.Visible = valueVisible
+    End Sub
+    '
+    Private Sub SetInputControlsVisible(ByVal valueVisible As Boolean)
+        ' Showing the input groups unlocks the option checkboxes, and hiding them locks the
+        ' checkboxes and the chart checkbox. Either way every option is reset to checked, so any
+        ' change of download type discards the user's ticks.
+        DividendGroup.Visible = valueVisible
+        ThreadGroup.Visible = valueVisible
+        ProxyGroup.Visible = valueVisible
+        '
+        SetDownloadOptionsState(Not valueVisible)
+    End Sub
+    '
+
+    ' we establish compulsory conditions for checkBoxDividend.checked = true
+    Private Sub SetDownloadOptionsState(ByRef valueDivided As Boolean)
+
+        If valueDivided Then
+
+            ShowChartCheck.Enabled = False
+            '
+            With LogCheck
+                .Checked = True
+                .Text = "Adjusted close"
+                .Visible = True
+                .Enabled = False
+            End With
+            With PricesCheck
+                .Checked = True
+                .Text = "Prices"
+                .Visible = True
+                .Enabled = False
+            End With
+            With CompressCheck
+                .Checked = True
+                .Text = "Numbering"
+                .Visible = True
+                .Enabled = False
+            End With
+            With VerticalDataCheck
+                .Checked = True
+                .Text = "Show data vertical"
+                .Visible = True
+                .Enabled = False
+            End With
+            With PutCheck
+                .Checked = True
+                .Text = "Put"
+                .Visible = True
+                .Enabled = False
+            End With
+            With CallCheck
+                .Checked = True
+                .Text = "Call"
+                .Visible = True
+                .Enabled = False
+            End With
+            With EnableSslCheck
+                .Checked = True
+                .Text = "daily data"
+                .Visible = True
+                .Enabled = False
+            End With
+
+        Else
+
+            ShowChartCheck.Enabled = True
+            '
+            With LogCheck
+                .Checked = True
+                .Text = "Adjusted close"
+                .Visible = True
+                .Enabled = True
+            End With
+            With PricesCheck
+                .Checked = True
+                .Text = "Prices"
+                .Visible = True
+                .Enabled = True
+            End With
+            With CompressCheck
+                .Checked = True
+                .Text = "Numbering"
+                .Visible = True
+                .Enabled = True
+            End With
+            With VerticalDataCheck
+                .Checked = True
+                .Text = "Show data vertical"
+                .Visible = True
+                .Enabled = True
+            End With
+            With PutCheck
+                .Checked = True
+                .Text = "Put"
+                .Visible = True
+                .Enabled = True
+            End With
+            With CallCheck
+                .Checked = True
+                .Text = "Call"
+                .Visible = True
+                .Enabled = True
+            End With
+            With EnableSslCheck
+                .Checked = True
+                .Text = "daily data"
+                .Visible = True
+                .Enabled = True
+            End With
+
+        End If
+        '
+    End Sub
+    '
+    Private Sub RefreshChartOptions(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        '
+        LoadSettings()
+        '
+    End Sub
+    '
+    Private Sub OnEditingControlShowing(ByVal sender As Object, ByVal e As DataGridViewEditingControlShowingEventArgs)
+        '
+        If TypeOf e.Control Is TextBox Then
+            ' Upper-cases text as it is typed into a cell; values imported from a file don't pass
+            ' through this editor.
+            CType(e.Control, TextBox).CharacterCasing = CharacterCasing.Upper
+        End If
+        '
+    End Sub
+    '
+    Private Sub ImportTickersClick(ByVal sender As Object, ByVal e As System.EventArgs)
+        '
+        Dim result As DialogResult
+        Dim count As Integer
+        '
+        Try
+            ' The free version shows its message and stops before the file dialog opens.
+            If DownloaderXLManager.FreeProgram Then
+                DownloaderXLManager.ViewFreeForm(DownloaderXLManager.textImportFreeMessage)
+                Exit Sub
+            End If
+            '
+            result = OpenListDialog.ShowDialog()
+            If result = DialogResult.OK Then
+                count = ImportLinesFromFile(OpenListDialog.FileName)
+                ' With zero lines imported, no message is shown and the grid buttons are not
+                ' refreshed. The count replaces the "{0}" placeholder in the message text.
+                If count > 0 Then
+                    MsgBox(Replace(DownloaderXLManager.textImportListTickers, "{0}", count.ToString), MsgBoxStyle.Information, "Application Error")
+                    RefreshGridButtons()
+                End If
+            End If
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.OkOnly, "Application Error")
+        End Try
+        '
+    End Sub
+    '
+End Class
+End Namespace
