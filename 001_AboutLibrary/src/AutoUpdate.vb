@@ -122,13 +122,13 @@ Public Class AutoUpdate
             If Not CurrentVersion Is Nothing Then
                 ' The limit of 3 leaves any further separators inside the third part, which then
                 ' fails to convert.
-                Dim strVersion() As String = Split(CurrentVersion, "**********************", 3)
+                Dim strVersion() As String = Split(CurrentVersion, ".", 3)
                 CurrentV1 = CLng(strVersion(0))
                 CurrentV2 = CLng(strVersion(1))
                 CurrentV3 = CLng(strVersion(2))
             End If
             If Not NewVersion Is Nothing Then
-                Dim strVersion() As String = Split(NewVersion, "**********************", 3)
+                Dim strVersion() As String = Split(NewVersion, ".", 3)
                 NewV1 = CLng(strVersion(0))
                 NewV2 = CLng(strVersion(1))
                 NewV3 = CLng(strVersion(2))

@@ -8,4 +8,12 @@ Friend Module Resources
     
     Private resourceCulture As Global.System.Globalization.CultureInfo
     
+    Friend ReadOnly Property ResourceManager() As Global.System.Resources.ResourceManager
+        Get
+            If Object.ReferenceEquals(resourceMan, Nothing) Then
+                resourceMan = New Global.System.Resources.ResourceManager("AboutLibrary.Resources", GetType(Resources).Assembly)
+            End If
+            Return resourceMan
+        End Get
+    End Property
 End Module

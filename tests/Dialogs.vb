@@ -1,0 +1,40 @@
+Imports System.Threading
+
+''' <summary>
+''' Answers the modal windows a call opens: each one is handed to the check while it is shown,
+''' then closed, so the call returns. Runs on the test's own thread through a WinForms timer,
+''' which ticks inside the modal message loop.
+''' </summary>
+Public Class Dialogs
+    Implements IDisposable
+
+    Public ReadOnly Seen As New List(Of Form)
+    Private ReadOnly _timer As New Windows.Forms.Timer With {.Interval = 50}
+    Private ReadOnly _check As Action(Of Form)
+
+    Public Sub New(Optional check As Action(Of Form) = Nothing)
+        _check = check
+        AddHandler _timer.Tick, AddressOf Tick
+        _timer.Start()
+    End Sub
+
+    Private Sub Tick(sender As Object, e As EventArgs)
+        For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+            If f.Modal AndAlso f.Visible AndAlso Not Seen.Contains(f) Then
+                Seen.Add(f)
+                If _check IsNot Nothing Then _check(f)
+                f.Close()
+            End If
+        Next
+    End Sub
+
+    ''' <summary>The texts of every control on the form, joined, for assertions.</summary>
+    Public Shared Function AllText(f As Control) As String
+        Return f.Text & vbLf & String.Join(vbLf, f.Controls.Cast(Of Control)().Select(Function(c) AllText(c)))
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _timer.Stop()
+        _timer.Dispose()
+    End Sub
+End Class
