@@ -1,5 +1,49 @@
+Imports DownloaderXLLibrary.DownloaderXLManager
+
 Namespace DownloaderXLLibrary
 Public Class CustomUpdateForm
+    Private Const CaptionError As String = TitleProject
+
+    Private ReadOnly Property ButtonCheckUncheckCheck As String
+        Get
+            Return TextBuilder.GetText(94, "Check All")
+        End Get
+    End Property
+
+    Private ReadOnly Property ButtonCheckUncheckUnCheck As String
+        Get
+            Return TextBuilder.GetText(159, "Uncheck All")
+        End Get
+    End Property
+
+    Private ReadOnly Property LabelCountOfText As String
+        Get
+            Return TextBuilder.GetText(160, "Quantity: ")
+        End Get
+    End Property
+
+    Private ReadOnly Property LabelCountOfText2 As String
+        Get
+            Return TextBuilder.GetText(152, " of ")
+        End Get
+    End Property
+
+    Private ReadOnly Property textUserDefinedUpdateMainForm As String
+        Get
+            Return TextBuilder.GetText(92, "Custom Update")
+        End Get
+    End Property
+
+    Private ReadOnly Property textRunSelectedMacros As String
+        Get
+            Return TextBuilder.GetText(93, "Run")
+        End Get
+    End Property
+
+    Private Function GetSettings() As My.MySettings
+        Return My.MySettings.Default
+    End Function
+
     Public Sub New()
         ' Этот вызов является обязательным для конструктора форм Windows Form.
         InitializeComponent()

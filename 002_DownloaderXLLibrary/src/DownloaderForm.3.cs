@@ -152,7 +152,7 @@ namespace DownloaderXLLibrary
                 ListNumberFormats.Add("### ### ### ##0");
                 MasViewCBOE[n, 14] = "Open Int";
                 ListNumberFormats.Add("### ### ### ##0");
-                var loopTo = Conversions.CTypeDynamic<int>(MasViewCBOE.GetUpperBound(0));
+                var loopTo = Conversion.CTypeDynamic<int>(MasViewCBOE.GetUpperBound(0));
                 for (int i = 0 + 1; i <= loopTo; i++)
                 {
                     var struct_ = mArray[i - 1];

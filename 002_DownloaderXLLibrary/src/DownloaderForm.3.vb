@@ -383,7 +383,7 @@ Partial Public Class DownloaderForm
             ' Both lists must be empty to count as no data, so a chain with only calls or only
             ' puts is still written.
             If data.PutOptions.Count = 0 And data.CallOptions.Count = 0 Then
-                message = DownloaderXLManager.textNoDataTicker & _baseSymbol & TextBuilder.aq(154, StringTable.ia(-635232497)) & NameDataCource
+                message = DownloaderXLManager.textNoDataTicker & _baseSymbol & TextBuilder.GetText(154, StringTable.ia(-635232497)) & NameDataCource
                 WriteOutput(message)
             Else
                 If _expirySuffix Is Nothing Then
@@ -396,7 +396,7 @@ Partial Public Class DownloaderForm
                 End If
 
                 Dim sheetName As String = ResolveSheetName(_baseSymbol)
-                message = TextBuilder.aq(86, StringTable.ia(-635233081)) & _baseSymbol & TextBuilder.aq(154, StringTable.ia(-635232497)) & NameDataCource
+                message = TextBuilder.GetText(86, StringTable.ia(-635233081)) & _baseSymbol & TextBuilder.GetText(154, StringTable.ia(-635232497)) & NameDataCource
                 Dim optionRows() As OptionRow = ConvertOptionChain(data)
 
                 Dim keyColumns As New List(Of Integer)
@@ -418,7 +418,7 @@ Partial Public Class DownloaderForm
                         ' BuildQuoteTable.
                         changeColumns.Add(4)
                         changeColumns.Add(12)
-                        lp(sheetName, exportGrid, addressOutput, message, keyColumns, changeColumns, groupStarts, groupEnds)
+                        WriteDataToSheet(sheetName, exportGrid, addressOutput, message, keyColumns, changeColumns, groupStarts, groupEnds)
                     Else
                         Dim grid As Object(,) = BuildFilteredGrid(data, optionRows, Nothing)
                         keyColumns.Clear()
@@ -436,7 +436,7 @@ Partial Public Class DownloaderForm
                         ' BuildOptionChainTable.
                         changeColumns.Add(4)
                         changeColumns.Add(13)
-                        lp(sheetName, grid, addressOutput, message, keyColumns, colorCodes, changeColumns, True)
+                        WriteDataToSheet(sheetName, grid, addressOutput, message, keyColumns, colorCodes, changeColumns, True)
                     End If
                 Else
                     Dim grid As Object(,) = BuildFilteredGrid(data, optionRows, _expirySuffix)
@@ -451,7 +451,7 @@ Partial Public Class DownloaderForm
                     changeColumns.Clear()
                     changeColumns.Add(4)
                     changeColumns.Add(13)
-                    lp(sheetName, grid, addressOutput, message, keyColumns, colorCodes, changeColumns, True)
+                    WriteDataToSheet(sheetName, grid, addressOutput, message, keyColumns, colorCodes, changeColumns, True)
                 End If
             End If
             ' Processes pending window messages so the form stays responsive between tickers. An
@@ -468,7 +468,7 @@ Partial Public Class DownloaderForm
     ''' to the next ticker the same way.
     ''' </summary>
     Private Sub ReportNoData()
-        Dim message As String = DownloaderXLManager.textNoDataTicker & _baseSymbol & TextBuilder.aq(154, StringTable.ia(-635232497)) & NameDataCource
+        Dim message As String = DownloaderXLManager.textNoDataTicker & _baseSymbol & TextBuilder.GetText(154, StringTable.ia(-635232497)) & NameDataCource
         WriteOutput(message)
         Application.DoEvents()
         indexTicker += 1

@@ -6,7 +6,6 @@ using System.Windows.Forms;
 using Microsoft.VisualBasic;
 using Microsoft.VisualBasic.CompilerServices;
 using DownloaderXLLibrary.My;
-using AxdlLibrary;
 
 
 namespace DownloaderXLLibrary

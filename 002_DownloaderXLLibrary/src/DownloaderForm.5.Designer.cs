@@ -3,7 +3,7 @@ using System.Runtime.CompilerServices;
 using System.Runtime.InteropServices;
 using AboutLibrary;
 using AxdlLibrary;
-using DownloaderXLManager;
+using static DownloaderXLLibrary.DownloaderXLManager;
 using Microsoft.VisualBasic;
 using Microsoft.VisualBasic.CompilerServices;
 using Microsoft.Win32;

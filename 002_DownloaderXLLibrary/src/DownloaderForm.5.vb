@@ -4,6 +4,7 @@ Imports Microsoft.Office.Interop
 Namespace DownloaderXLLibrary
 Partial Public Class DownloaderForm
 	Inherits System.Windows.Forms.Form
+	Private Const ErrMsgBoxTitle As String = DownloaderXLManager.TitleProject
 #Region " Methods that deal with Excel Properties "
 	''' <summary>
 	''' Returns path unchanged in every case; an empty path adds nothing.

@@ -41,11 +41,8 @@ namespace DownloaderXLLibrary
             LabelQuery.Text = MLString.ml_string(50, "Query: 1");
         }
 
-        internal virtual Label LabelMessage { get; set; }
 
-        internal virtual Label LabelQuery { get; set; }
 
-        internal virtual Button ButtonCancel { get; set; }
 
         private void DownloaderForm_Disposed(object sender, EventArgs e)
         {

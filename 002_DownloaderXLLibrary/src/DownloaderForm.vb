@@ -593,7 +593,7 @@ Partial Public Class DownloaderForm
         Try
             indexofTickers = indexofTickers + 1
 
-            LabelMessage.Text = TextBuilder.aq(86, StringTable.ia(-635233081)) & textLabel
+            LabelMessage.Text = TextBuilder.GetText(86, StringTable.ia(-635233081)) & textLabel
 
             ' The bar and counter label are updated only while the count is within twice the
             ' total. The message label is always updated.
@@ -601,7 +601,7 @@ Partial Public Class DownloaderForm
 
                 ProgressBarProcess.Value = CType(indexofTickers, Integer)
 
-                LabelQuery.Text = TextBuilder.aq(85, StringTable.ia(-635233064)) & CStr(indexofTickers) & TextBuilder.aq(152, StringTable.ia(-635233257)) & CStr(totalTickers)
+                LabelQuery.Text = TextBuilder.GetText(85, StringTable.ia(-635233064)) & CStr(indexofTickers) & TextBuilder.GetText(152, StringTable.ia(-635233257)) & CStr(totalTickers)
 
             End If
 
@@ -709,7 +709,7 @@ Partial Public Class DownloaderForm
     ''' </summary>
     Private Sub SetWebExceptionMessage(ByVal exceprion As WebException, ByVal request As AxdlRequest)
 
-        _errorMessage = exceprion.Message.ToString() & TextBuilder.aq(153, StringTable.ia(-635233025)) & _baseSymbol & TextBuilder.aq(154, StringTable.ia(-635232497)) & NameDataCource
+        _errorMessage = exceprion.Message.ToString() & TextBuilder.GetText(153, StringTable.ia(-635233025)) & _baseSymbol & TextBuilder.GetText(154, StringTable.ia(-635232497)) & NameDataCource
 
     End Sub
 
@@ -718,7 +718,7 @@ Partial Public Class DownloaderForm
     ''' </summary>
     Private Sub SetRequestErrorMessage(ByVal request As AxdlRequest)
 
-        _errorMessage = request.GetRequestUrl().ToString() & TextBuilder.aq(155, StringTable.ia(-635232487)) & _baseSymbol & TextBuilder.aq(154, StringTable.ia(-635232497)) & NameDataCource
+        _errorMessage = request.GetRequestUrl().ToString() & TextBuilder.GetText(155, StringTable.ia(-635232487)) & _baseSymbol & TextBuilder.GetText(154, StringTable.ia(-635232497)) & NameDataCource
 
     End Sub
 
@@ -889,13 +889,13 @@ Partial Public Class DownloaderForm
             ' A missing data object and an empty parameter list produce the same message, which
             ' names the ticker, the source and the date range.
             If inputData Is Nothing = True Then
-                outputFirstRowToExcel = DownloaderXLManager.textHistoricalQuoteDataUnavailable & TextBuilder.aq(153, StringTable.ia(-635233025)) & _baseSymbol & TextBuilder.aq(154, StringTable.ia(-635232497)) & NameDataCource & TextBuilder.aq(156, StringTable.ia(-635232450)) & CStr(startDate) & TextBuilder.aq(157, StringTable.ia(-635232439)) & CStr(endDate)
+                outputFirstRowToExcel = DownloaderXLManager.textHistoricalQuoteDataUnavailable & TextBuilder.GetText(153, StringTable.ia(-635233025)) & _baseSymbol & TextBuilder.GetText(154, StringTable.ia(-635232497)) & NameDataCource & TextBuilder.GetText(156, StringTable.ia(-635232450)) & CStr(startDate) & TextBuilder.GetText(157, StringTable.ia(-635232439)) & CStr(endDate)
 
                 WriteOutput(outputFirstRowToExcel)
 
             ElseIf inputData.ParameterList.Count = 0 Then
 
-                outputFirstRowToExcel = DownloaderXLManager.textHistoricalQuoteDataUnavailable & TextBuilder.aq(153, StringTable.ia(-635233025)) & _baseSymbol & TextBuilder.aq(154, StringTable.ia(-635232497)) & NameDataCource & TextBuilder.aq(156, StringTable.ia(-635232450)) & CStr(startDate) & TextBuilder.aq(157, StringTable.ia(-635232439)) & CStr(endDate)
+                outputFirstRowToExcel = DownloaderXLManager.textHistoricalQuoteDataUnavailable & TextBuilder.GetText(153, StringTable.ia(-635233025)) & _baseSymbol & TextBuilder.GetText(154, StringTable.ia(-635232497)) & NameDataCource & TextBuilder.GetText(156, StringTable.ia(-635232450)) & CStr(startDate) & TextBuilder.GetText(157, StringTable.ia(-635232439)) & CStr(endDate)
                 WriteOutput(outputFirstRowToExcel)
 
             Else
@@ -912,9 +912,9 @@ Partial Public Class DownloaderForm
 
                 ' The header line joins a prefix, the ticker, TitleTicker and the current date and
                 ' time.
-                outputFirstRowToExcel = TextBuilder.aq(86, StringTable.ia(-635233081)) & inputData.TickerName & StringTable.ia(-635232426) & TitleTicker & FormatDateTime(Now, DateFormat.GeneralDate)
+                outputFirstRowToExcel = TextBuilder.GetText(86, StringTable.ia(-635233081)) & inputData.TickerName & StringTable.ia(-635232426) & TitleTicker & FormatDateTime(Now, DateFormat.GeneralDate)
 
-                AddStringDataFromStringMatrix(ActiveExcelSheet, valuesToExcel, addressOutput, outputFirstRowToExcel, Nothing, Nothing, Nothing, False)
+                WriteDataToSheet(ActiveExcelSheet, valuesToExcel, addressOutput, outputFirstRowToExcel, Nothing, Nothing, Nothing, False)
 
             End If
 

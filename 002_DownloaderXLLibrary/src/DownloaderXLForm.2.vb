@@ -146,7 +146,7 @@ Namespace DownloaderXLLibrary
         Private Function ValidateFieldSelection() As Boolean
             Dim DefaultValue As Boolean = False
             'Проверяем выбрали хотя бы одно поле
-            If LogCheck.Checked = False And rb_High.Checked = False And CompressCheck.Checked = False And rb_Close.Checked = False And rb_Volume.Checked = False And rb_Adj_Close.Checked = False And EnableSslCheck.Checked = False Then
+            If LogCheck.Checked = False And ExtraCheck3.Checked = False And CompressCheck.Checked = False And ExtraCheck2.Checked = False And ExtraCheck1.Checked = False And KeepAliveCheck.Checked = False And EnableSslCheck.Checked = False Then
                 MainTabControl.SelectedIndex = 0
                 MsgBox(DownloaderXLManager.TextNotFieldView, MsgBoxStyle.Critical, StringTable.GetString(-635233236))
             Else

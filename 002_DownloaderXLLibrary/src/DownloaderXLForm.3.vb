@@ -23,7 +23,7 @@ Partial Public Class DownloaderXLForm
         ' NumericUpDown throws if Value falls outside Minimum to Maximum, so the stored number
         ' must fit the control's range. The same applies to the three values set further down.
         Me.ConnectionLimitBox.Value = mMySettingsXL.DownloadDecimalPlaces
-        Me.CheckBoxDrawChart.Checked = mMySettingsXL.DrawChart
+        Me.DateOptionCheckBox.Checked = mMySettingsXL.DrawChart
 
         Me.Location = mMySettingsXL.MainFormPostion
         Me.Size = mMySettingsXL.MainFormSize
@@ -78,14 +78,14 @@ Partial Public Class DownloaderXLForm
         ' The check box to setting mapping here (LogCheck to Date, CompressCheck to High,
         ' EnableSslCheck to AdjClose) must match SaveSettings and BuildSelectedColumns.
         Me.LogCheck.Checked = mMySettingsXL.CheckBoxDate
-        Me.CheckBoxOpen.Checked = mMySettingsXL.CheckBoxOpen
+        Me.ExtraCheck3.Checked = mMySettingsXL.CheckBoxOpen
         Me.CompressCheck.Checked = mMySettingsXL.CheckBoxHigh
-        Me.CheckBoxLow.Checked = mMySettingsXL.CheckBoxLow
-        Me.CheckBoxClose.Checked = mMySettingsXL.CheckBoxClose
-        Me.CheckBoxVolume.Checked = mMySettingsXL.CheckBoxVolume
+        Me.ExtraCheck2.Checked = mMySettingsXL.CheckBoxLow
+        Me.ExtraCheck1.Checked = mMySettingsXL.CheckBoxClose
+        Me.KeepAliveCheck.Checked = mMySettingsXL.CheckBoxVolume
         Me.EnableSslCheck.Checked = mMySettingsXL.CheckBoxAdjClose
 
-        DownloaderXLManager.LoadComboBox(Me.ComboBoxTableStyle, _
+        DownloaderXLManager.LoadComboBox(Me.FormatComboBox, _
                      DownloaderXLManager.ArrayTableStill, _
                      mMySettingsXL.TableStyleIndex)
 
@@ -103,7 +103,7 @@ Partial Public Class DownloaderXLForm
         Me.AdvancedTwoRadio.Checked = mMySettingsXL.RadioButtonPower
         Me.AdvancedOneRadio.Checked = mMySettingsXL.RadioButtonMovingAverage
 
-        Me.NumericUpDownOrder.Value = mMySettingsXL.NumericUpDownOrder
+        Me.TickerLimitUpDown.Value = mMySettingsXL.NumericUpDownOrder
         Me.PeriodUpDown.Value = mMySettingsXL.NumericUpDownPeriod
         Me.MaxRowsUpDown.Value = mMySettingsXL.NumericUpDownForward
 
@@ -157,9 +157,9 @@ Partial Public Class DownloaderXLForm
         HintToolTip.SetToolTip(Me.QueueClearButton, TextBuilder.GetText(145, StringTable.GetString(-635238433)))
         HintToolTip.SetToolTip(Me.QueueRemoveButton, TextBuilder.GetText(89, StringTable.GetString(-635238417)))
         HintToolTip.SetToolTip(Me.QueueAddButton, TextBuilder.GetText(90, StringTable.GetString(-635238430)))
-        HintToolTip.SetToolTip(Me.ButtomDellAllXL, TextBuilder.GetText(146, StringTable.GetString(-635238415)))
+        HintToolTip.SetToolTip(Me.QueueActionButton, TextBuilder.GetText(146, StringTable.GetString(-635238415)))
 
-        HintToolTip.SetToolTip(Me.CheckBoxSortQuotesSheet, _
+        HintToolTip.SetToolTip(Me.PauseButton, _
                                   TextBuilder.GetText(147, StringTable.GetString(-635238870)))
         HintToolTip.SetToolTip(Me.BrowseButton, _
                                   TextBuilder.GetText(148, StringTable.GetString(-635238843)))
@@ -177,7 +177,7 @@ Partial Public Class DownloaderXLForm
             mMySettingsXL.SaveSettings = Me.ShowProgressCheck.Checked
             mMySettingsXL.DownloadDecimalPlaces = _
                 CInt(Me.ConnectionLimitBox.Value)
-            mMySettingsXL.DrawChart = Me.CheckBoxDrawChart.Checked
+            mMySettingsXL.DrawChart = Me.DateOptionCheckBox.Checked
             mMySettingsXL.MainFormSize = Me.Size
             mMySettingsXL.MainFormPostion = Me.Location
 
@@ -195,11 +195,11 @@ Partial Public Class DownloaderXLForm
                 .ArrayDataGridView = _
                 DownloaderXLManager.SaveValueDataGridView(Me.QueueGrid)
                 .CheckBoxDate = Me.LogCheck.Checked
-                .CheckBoxOpen = Me.CheckBoxOpen.Checked
+                .CheckBoxOpen = Me.ExtraCheck3.Checked
                 .CheckBoxHigh = Me.CompressCheck.Checked
-                .CheckBoxLow = Me.CheckBoxLow.Checked
-                .CheckBoxClose = Me.CheckBoxClose.Checked
-                .CheckBoxVolume = Me.CheckBoxVolume.Checked
+                .CheckBoxLow = Me.ExtraCheck2.Checked
+                .CheckBoxClose = Me.ExtraCheck1.Checked
+                .CheckBoxVolume = Me.KeepAliveCheck.Checked
                 .CheckBoxAdjClose = Me.EnableSslCheck.Checked
 
                 .PrefixSheetName = Me.UrlTextBox.Text
@@ -208,7 +208,7 @@ Partial Public Class DownloaderXLForm
                 .SourceOfData = Me.SchedulePresetCombo.SelectedIndex
                 .TypeChart = Me.ThemeComboBox.SelectedIndex
                 .ArrayChartStyle = Me.SheetComboBox.SelectedIndex
-                .TableStyleIndex = Me.ComboBoxTableStyle.SelectedIndex
+                .TableStyleIndex = Me.FormatComboBox.SelectedIndex
                 .ChartSize = Me.HistoryComboBox.SelectedIndex
                 .ComboBoxViewOptions _
                     = Me.LanguageComboBox.SelectedIndex
@@ -221,7 +221,7 @@ Partial Public Class DownloaderXLForm
                 .RadioButtonMovingAverage = _
                     Me.AdvancedOneRadio.Checked
                 .NumericUpDownOrder _
-                    = CInt(Me.NumericUpDownOrder.Value)
+                    = CInt(Me.TickerLimitUpDown.Value)
                 .NumericUpDownPeriod _
                     = CInt(Me.PeriodUpDown.Value)
                 .NumericUpDownForward _
@@ -334,11 +334,9 @@ Partial Public Class DownloaderXLForm
         Dim mCultureMatch As EnumCultureMatch = EnumCultureMatch.None
 
         ' Получаем директорию, в которой находиться исполняемая сборка (программа)
-        mExecutingAssemblyPath = Reflection.Assembly.GetExecutingAssembly.CodeBase
+        mExecutingAssemblyPath = New Uri(Reflection.Assembly.GetExecutingAssembly.CodeBase).LocalPath
         ' Путь с названием папкой
         mDirectoryCultures = System.IO.Path.GetDirectoryName(mExecutingAssemblyPath)
-        ' Удаляем лишние символы пути
-        mDirectoryCultures = mDirectoryCultures.Remove(0, 6)
 
         Dim mArrayCulture As New List(Of String)
 
@@ -425,10 +423,10 @@ Partial Public Class DownloaderXLForm
         Me.CancelButton.Text = TextBuilder.GetText(32, StringTable.GetString(-635238706))
         Me.RangeLinkLabel.Text = TextBuilder.GetText(121, StringTable.GetString(-635238673))
         Me.QueueAddButton.Text = TextBuilder.GetText(5, StringTable.GetString(-635238661))
-        Me.ButtomRunSortQuotesSheet.Text = TextBuilder.GetText(37, StringTable.GetString(-635240181))
+        Me.StartButton.Text = TextBuilder.GetText(37, StringTable.GetString(-635240181))
         Me.ShowProgressCheck.Text = TextBuilder.GetText(34, StringTable.GetString(-635240169))
-        Me.CheckBoxShowVolume.Text = TextBuilder.GetText(116, StringTable.GetString(-635240134))
-        Me.CheckBoxDrawChart.Text = TextBuilder.GetText(7, StringTable.GetString(-635240122))
+        Me.HeadersCheckBox.Text = TextBuilder.GetText(116, StringTable.GetString(-635240134))
+        Me.DateOptionCheckBox.Text = TextBuilder.GetText(7, StringTable.GetString(-635240122))
         Me.HistoryCheck.Text = TextBuilder.GetText(117, StringTable.GetString(-635240107))
         Me.QueueUrlColumn.HeaderText = TextBuilder.GetText(3, StringTable.GetString(-635240093))
         ' Items 0 and 1 take the same texts in the autocomplete source and in the list. The list
@@ -442,14 +440,14 @@ Partial Public Class DownloaderXLForm
         Me.ProxyGroup.Text = TextBuilder.GetText(20, StringTable.GetString(-635240005))
         Me.SourceGroup.Text = TextBuilder.GetText(6, StringTable.GetString(-635239998))
         Me.ThreadGroup.Text = TextBuilder.GetText(16, StringTable.GetString(-635239980))
-        Me.LabelChartStyle.Text = TextBuilder.GetText(23, StringTable.GetString(-635239967))
+        Me.DateGroup.Text = TextBuilder.GetText(23, StringTable.GetString(-635239967))
         Me.AdvancedGroup.Text = TextBuilder.GetText(107, StringTable.GetString(-635240433))
         Me.ThemeLabel.Text = TextBuilder.GetText(28, StringTable.GetString(-635240429))
-        Me.GroupBoxColorStyle.Text = TextBuilder.GetText(100, StringTable.GetString(-635240390))
+        Me.UrlHintLabel.Text = TextBuilder.GetText(100, StringTable.GetString(-635240390))
         Me.EndDateLabel.Text = TextBuilder.GetText(99, StringTable.GetString(-635240376))
         Me.StartDateLabel.Text = TextBuilder.GetText(24, StringTable.GetString(-635240363))
-        Me.GroupBoxPattern.Text = TextBuilder.GetText(120, StringTable.GetString(-635240347))
-        Me.GroupBoxChartSize.Text = TextBuilder.GetText(109, StringTable.GetString(-635240331))
+        Me.TickerCaptionLabel.Text = TextBuilder.GetText(120, StringTable.GetString(-635240347))
+        Me.PeriodUnitLabel.Text = TextBuilder.GetText(109, StringTable.GetString(-635240331))
         Me.PeriodLabel.Text = TextBuilder.GetText(108, StringTable.GetString(-635240312))
         Me.RangeCaptionLabel.Text = TextBuilder.GetText(119, StringTable.GetString(-635240294))
         Me.UrlLabel.Text = TextBuilder.GetText(70, StringTable.GetString(-635240284))
@@ -474,7 +472,7 @@ Partial Public Class DownloaderXLForm
         Me.ThreadMultiRadio.Text = TextBuilder.GetText(18, StringTable.GetString(-635239435))
         Me.FirstTab.Text = TextBuilder.GetText(2, StringTable.GetString(-635239928))
         Me.SecondTab.Text = TextBuilder.GetText(15, StringTable.GetString(-635239920))
-        Me.ComboBoxSourceData.Text = TextBuilder.GetText(31, StringTable.GetString(-635239873))
+        Me.SettingsTab.Text = TextBuilder.GetText(31, StringTable.GetString(-635239873))
         Me.LogTab.Text = TextBuilder.GetText(106, StringTable.GetString(-635239859))
     End Sub
 
@@ -525,8 +523,8 @@ Partial Public Class DownloaderXLForm
     End Sub
 
     ''' <summary>
-    ''' Every grid change routes here so the button states, the count label and the sort controls
-    ''' stay in step with the rows.
+    ''' Every grid change routes here so the button states, the count label and the download and
+    ''' export buttons stay in step with the rows.
     ''' </summary>
     Private Sub RefreshGridButtons()
 
@@ -542,15 +540,15 @@ Partial Public Class DownloaderXLForm
 
     Private Sub UpdateGridButtonsEnabled() Handles MyBase.Load
 
-        ' Sorting needs more than one row, so with zero or one row both sort controls are
-        ' disabled. This also runs on form Load through Handles.
+        ' Download and export need a ticker row besides the grid's new-row line, so with zero or
+        ' one row both buttons are disabled. This also runs on form Load through Handles.
         If Me.QueueGrid.Rows.Count > 1 Then
 
-            Me.ButtomRunSortQuotesSheet.Enabled = True
-            Me.CheckBoxSortQuotesSheet.Enabled = True
+            Me.StartButton.Enabled = True
+            Me.PauseButton.Enabled = True
         Else
-            Me.ButtomRunSortQuotesSheet.Enabled = False
-            Me.CheckBoxSortQuotesSheet.Enabled = False
+            Me.StartButton.Enabled = False
+            Me.PauseButton.Enabled = False
         End If
 
     End Sub
@@ -616,19 +614,19 @@ Partial Public Class DownloaderXLForm
             ' sixth field, and source 3 offers only OpenIntrest. Any other index can yield only
             ' ".Date".
             If SchedulePresetCombo.SelectedIndex = 0 Then
-                If Me.CheckBoxOpen.Checked Then
+                If Me.ExtraCheck3.Checked Then
                     mTmpString = mTmpString & ".Open"
                 End If
                 If Me.CompressCheck.Checked Then
                     mTmpString = mTmpString & ".High"
                 End If
-                If Me.CheckBoxLow.Checked Then
+                If Me.ExtraCheck2.Checked Then
                     mTmpString = mTmpString & ".Low"
                 End If
-                If Me.CheckBoxClose.Checked Then
+                If Me.ExtraCheck1.Checked Then
                     mTmpString = mTmpString & ".Close"
                 End If
-                If Me.CheckBoxVolume.Checked Then
+                If Me.KeepAliveCheck.Checked Then
                     mTmpString = mTmpString & ".Volume"
                 End If
                 If Me.EnableSslCheck.Checked Then
@@ -637,19 +635,19 @@ Partial Public Class DownloaderXLForm
 
             ElseIf SchedulePresetCombo.SelectedIndex = 2 Then
 
-                If Me.CheckBoxOpen.Checked Then
+                If Me.ExtraCheck3.Checked Then
                     mTmpString = mTmpString & ".Open"
                 End If
                 If Me.CompressCheck.Checked Then
                     mTmpString = mTmpString & ".High"
                 End If
-                If Me.CheckBoxLow.Checked Then
+                If Me.ExtraCheck2.Checked Then
                     mTmpString = mTmpString & ".Low"
                 End If
-                If Me.CheckBoxClose.Checked Then
+                If Me.ExtraCheck1.Checked Then
                     mTmpString = mTmpString & ".Close"
                 End If
-                If Me.CheckBoxVolume.Checked Then
+                If Me.KeepAliveCheck.Checked Then
                     mTmpString = mTmpString & ".Volume"
                 End If
                 If Me.EnableSslCheck.Checked Then
@@ -657,24 +655,24 @@ Partial Public Class DownloaderXLForm
                 End If
 
             ElseIf SchedulePresetCombo.SelectedIndex = 3 Then
-                If Me.CheckBoxOpen.Checked Then
+                If Me.ExtraCheck3.Checked Then
                     mTmpString = mTmpString & ".OpenIntrest"
                 End If
 
             ElseIf SchedulePresetCombo.SelectedIndex = 1 Then
-                If Me.CheckBoxOpen.Checked Then
+                If Me.ExtraCheck3.Checked Then
                     mTmpString = mTmpString & ".Open"
                 End If
                 If Me.CompressCheck.Checked Then
                     mTmpString = mTmpString & ".High"
                 End If
-                If Me.CheckBoxLow.Checked Then
+                If Me.ExtraCheck2.Checked Then
                     mTmpString = mTmpString & ".Low"
                 End If
-                If Me.CheckBoxClose.Checked Then
+                If Me.ExtraCheck1.Checked Then
                     mTmpString = mTmpString & ".Close"
                 End If
-                If Me.CheckBoxVolume.Checked Then
+                If Me.KeepAliveCheck.Checked Then
                     mTmpString = mTmpString & ".Volume"
                 End If
             End If

@@ -133,7 +133,7 @@ Partial Public Class DownloaderXLForm
         If ProxyHttpRadio.Checked Then dlgf.DirectionOfData = DownloaderXLManager.TypeDirectionOfData.FTB
         If ProxyNoneRadio.Checked Then dlgf.DirectionOfData = DownloaderXLManager.TypeDirectionOfData.FBT
         '
-        Select Case TableStyleComboBox.SelectedIndex
+        Select Case FormatComboBox.SelectedIndex
             Case 0
                 dlgf.StyleTableExcel = DownloaderXLManager.IndexTableStil.IndexTableStillBlue
             Case 1
@@ -168,8 +168,8 @@ Partial Public Class DownloaderXLForm
                 End Select
         End Select
         '
-        If ShowChartCheck.Enabled Then
-            dlgf.DrawChart = ShowChartCheck.Checked
+        If DateOptionCheckBox.Enabled Then
+            dlgf.DrawChart = DateOptionCheckBox.Checked
         Else
             dlgf.DrawChart = False
         End If
@@ -210,7 +210,7 @@ Partial Public Class DownloaderXLForm
         PeriodMovAvg = -1
         Forward = -1
         '
-        If TrendLineCheck.Checked = False Then Exit Sub
+        If HeadersCheckBox.Checked = False Then Exit Sub
         '
         If ClosePriceRadio.Checked Then
             typeMovAvg = Excel.XlTrendlineType.xlExponential
@@ -223,7 +223,7 @@ Partial Public Class DownloaderXLForm
             Forward = Convert.ToInt32(MaxRowsUpDown.Value)
         ElseIf AdvancedThreeRadio.Checked Then
             typeMovAvg = Excel.XlTrendlineType.xlPolynomial
-            lineOrder = Convert.ToInt32(LineOrderUpDown.Value)
+            lineOrder = Convert.ToInt32(TickerLimitUpDown.Value)
             Forward = Convert.ToInt32(MaxRowsUpDown.Value)
         ElseIf AdvancedTwoRadio.Checked Then
             typeMovAvg = Excel.XlTrendlineType.xlPower
@@ -334,7 +334,7 @@ Partial Public Class DownloaderXLForm
             Case 0
                 '
                 SetInputControlsVisible(True)
-                With PricesCheck
+                With ExtraCheck3
                     .Text = "Prices"
                     .Enabled = True
                 End With
@@ -356,7 +356,7 @@ Partial Public Class DownloaderXLForm
             Case 1
                 '
                 SetInputControlsVisible(True)
-                With PricesCheck
+                With ExtraCheck3
                     .Text = "Prices"
                     .Enabled = True
                 End With
@@ -385,7 +385,7 @@ Partial Public Class DownloaderXLForm
             Case 2
                 '
                 SetInputControlsVisible(True)
-                With PricesCheck
+                With ExtraCheck3
                     .Text = "Prices"
                     .Enabled = True
                 End With
@@ -414,7 +414,7 @@ Partial Public Class DownloaderXLForm
             Case 3
                 '
                 SetInputControlsVisible(True)
-                With PricesCheck
+                With ExtraCheck3
                     .Text = "Dividend"
                     .Checked = True
                     .Enabled = True
@@ -457,9 +457,9 @@ Partial Public Class DownloaderXLForm
         ' For dividends, calling this after SetInputControlsVisible(True) hides controls that the
         ' reset there had just made visible.
         CompressCheck.Visible = valueVisible
-        VerticalDataCheck.Visible = valueVisible
-        PutCheck.Visible = valueVisible
-        CallCheck.Visible = valueVisible
+        ExtraCheck2.Visible = valueVisible
+        ExtraCheck1.Visible = valueVisible
+        KeepAliveCheck.Visible = valueVisible
         '
         EnableSslCheck.Visible = valueVisible
     End Sub
@@ -468,7 +468,7 @@ Partial Public Class DownloaderXLForm
         ' Showing the input groups unlocks the option checkboxes, and hiding them locks the
         ' checkboxes and the chart checkbox. Either way every option is reset to checked, so any
         ' change of download type discards the user's ticks.
-        DividendGroup.Visible = valueVisible
+        DateGroup.Visible = valueVisible
         ThreadGroup.Visible = valueVisible
         ProxyGroup.Visible = valueVisible
         '
@@ -481,7 +481,7 @@ Partial Public Class DownloaderXLForm
 
         If valueDivided Then
 
-            ShowChartCheck.Enabled = False
+            DateOptionCheckBox.Enabled = False
             '
             With LogCheck
                 .Checked = True
@@ -489,7 +489,7 @@ Partial Public Class DownloaderXLForm
                 .Visible = True
                 .Enabled = False
             End With
-            With PricesCheck
+            With ExtraCheck3
                 .Checked = True
                 .Text = "Prices"
                 .Visible = True
@@ -501,19 +501,19 @@ Partial Public Class DownloaderXLForm
                 .Visible = True
                 .Enabled = False
             End With
-            With VerticalDataCheck
+            With ExtraCheck2
                 .Checked = True
                 .Text = "Show data vertical"
                 .Visible = True
                 .Enabled = False
             End With
-            With PutCheck
+            With ExtraCheck1
                 .Checked = True
                 .Text = "Put"
                 .Visible = True
                 .Enabled = False
             End With
-            With CallCheck
+            With KeepAliveCheck
                 .Checked = True
                 .Text = "Call"
                 .Visible = True
@@ -528,7 +528,7 @@ Partial Public Class DownloaderXLForm
 
         Else
 
-            ShowChartCheck.Enabled = True
+            DateOptionCheckBox.Enabled = True
             '
             With LogCheck
                 .Checked = True
@@ -536,7 +536,7 @@ Partial Public Class DownloaderXLForm
                 .Visible = True
                 .Enabled = True
             End With
-            With PricesCheck
+            With ExtraCheck3
                 .Checked = True
                 .Text = "Prices"
                 .Visible = True
@@ -548,19 +548,19 @@ Partial Public Class DownloaderXLForm
                 .Visible = True
                 .Enabled = True
             End With
-            With VerticalDataCheck
+            With ExtraCheck2
                 .Checked = True
                 .Text = "Show data vertical"
                 .Visible = True
                 .Enabled = True
             End With
-            With PutCheck
+            With ExtraCheck1
                 .Checked = True
                 .Text = "Put"
                 .Visible = True
                 .Enabled = True
             End With
-            With CallCheck
+            With KeepAliveCheck
                 .Checked = True
                 .Text = "Call"
                 .Visible = True

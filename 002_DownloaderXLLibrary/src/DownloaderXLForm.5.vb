@@ -58,15 +58,15 @@ Partial Public Class DownloaderXLForm
             Else
                 Dim Flag As Boolean = False
                 Dim FileName As String
-                Dim Result As DialogResult = SaveFileDialogExportTickers.ShowDialog
+                Dim Result As DialogResult = SaveListDialog.ShowDialog
                 If Result = Windows.Forms.DialogResult.OK Then
-                    With SaveFileDialogExportTickers
+                    With SaveListDialog
                         FileName = .FileName
                     End With
                     If SaveGridToFile(FileName) Then
                         ' The vbNewLine in the message template is replaced by the chosen file
                         ' path.
-                        MsgBox(Replace(DownloaderXLManager.textExportListTickers, vbNewLine, CStr(SaveFileDialogExportTickers.FileName)), MsgBoxStyle.Information, DownloaderXLManager.TextValueError)
+                        MsgBox(Replace(DownloaderXLManager.textExportListTickers, vbNewLine, CStr(SaveListDialog.FileName)), MsgBoxStyle.Information, DownloaderXLManager.TextValueError)
                     End If
                 End If
             End If
@@ -120,11 +120,11 @@ Partial Public Class DownloaderXLForm
         Select Case SchedulePresetCombo.SelectedIndex
             Case 4, 5
                 If MainTabControl.SelectedTab Is SecondTab Then
-                    MessageBox.Show(TextBuilder.GetPhrase(149, "The Bloomberg website is not completely localized for Czech readers."))
+                    MessageBox.Show(TextBuilder.GetText(149, "The Bloomberg website is not completely localized for Czech readers."))
                     e.Cancel = True
                 End If
                 If MainTabControl.SelectedTab Is LogTab Then
-                    MessageBox.Show(TextBuilder.GetPhrase(150, "The RealTimeReut program Site is not completely localized for Czech readers."))
+                    MessageBox.Show(TextBuilder.GetText(150, "The RealTimeReut program Site is not completely localized for Czech readers."))
                     e.Cancel = True
                 End If
         End Select
@@ -135,52 +135,52 @@ Partial Public Class DownloaderXLForm
     End Sub
 
     Private Sub UpdateDependentControls()
-        AdvancedGroup.Enabled = CheckBoxQuotesEnabled.Checked
-        ComboBoxSiteCryptoCurrencies.Enabled = CheckBoxQuotesEnabled.Checked
-        If CheckBoxQuotesEnabled.Checked Then UpdateSourceControls()
+        AdvancedGroup.Enabled = HeadersCheckBox.Checked
+        RowsPanel.Enabled = HeadersCheckBox.Checked
+        If HeadersCheckBox.Checked Then UpdateSourceControls()
     End Sub
 
     ''' <summary>
-    ''' Only AdvancedThree enables the history date and row count. Only AdvancedOne enables the
-    ''' period and disables the crypto combo. If no radio is checked, nothing changes.
+    ''' Only AdvancedThree enables the order label and box. Only AdvancedOne enables the period and
+    ''' disables the forecast panel. If no radio is checked, nothing changes.
     ''' </summary>
     Private Sub UpdateSourceControls()
         If ClosePriceRadio.Checked Then
-            DateTimePickerHistoryDataFromYahooQuotes.Enabled = False
-            NumericUpDownHistoryRows.Enabled = False
+            PeriodUnitLabel.Enabled = False
+            TickerLimitUpDown.Enabled = False
             PeriodLabel.Enabled = False
             PeriodUpDown.Enabled = False
-            ComboBoxSiteCryptoCurrencies.Enabled = True
+            RowsPanel.Enabled = True
         ElseIf LowPriceRadio.Checked Then
-            DateTimePickerHistoryDataFromYahooQuotes.Enabled = False
-            NumericUpDownHistoryRows.Enabled = False
+            PeriodUnitLabel.Enabled = False
+            TickerLimitUpDown.Enabled = False
             PeriodLabel.Enabled = False
             PeriodUpDown.Enabled = False
-            ComboBoxSiteCryptoCurrencies.Enabled = True
+            RowsPanel.Enabled = True
         ElseIf OpenPriceRadio.Checked Then
-            DateTimePickerHistoryDataFromYahooQuotes.Enabled = False
-            NumericUpDownHistoryRows.Enabled = False
+            PeriodUnitLabel.Enabled = False
+            TickerLimitUpDown.Enabled = False
             PeriodLabel.Enabled = False
             PeriodUpDown.Enabled = False
-            ComboBoxSiteCryptoCurrencies.Enabled = True
+            RowsPanel.Enabled = True
         ElseIf AdvancedThreeRadio.Checked Then
-            DateTimePickerHistoryDataFromYahooQuotes.Enabled = True
-            NumericUpDownHistoryRows.Enabled = True
+            PeriodUnitLabel.Enabled = True
+            TickerLimitUpDown.Enabled = True
             PeriodLabel.Enabled = False
             PeriodUpDown.Enabled = False
-            ComboBoxSiteCryptoCurrencies.Enabled = True
+            RowsPanel.Enabled = True
         ElseIf AdvancedTwoRadio.Checked Then
-            DateTimePickerHistoryDataFromYahooQuotes.Enabled = False
-            NumericUpDownHistoryRows.Enabled = False
+            PeriodUnitLabel.Enabled = False
+            TickerLimitUpDown.Enabled = False
             PeriodLabel.Enabled = False
             PeriodUpDown.Enabled = False
-            ComboBoxSiteCryptoCurrencies.Enabled = True
+            RowsPanel.Enabled = True
         ElseIf AdvancedOneRadio.Checked Then
-            DateTimePickerHistoryDataFromYahooQuotes.Enabled = False
-            NumericUpDownHistoryRows.Enabled = False
+            PeriodUnitLabel.Enabled = False
+            TickerLimitUpDown.Enabled = False
             PeriodLabel.Enabled = True
             PeriodUpDown.Enabled = True
-            ComboBoxSiteCryptoCurrencies.Enabled = False
+            RowsPanel.Enabled = False
         End If
     End Sub
 

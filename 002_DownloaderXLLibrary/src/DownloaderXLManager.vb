@@ -2,6 +2,7 @@ Option Explicit On
 
 Imports System.Drawing.Point
 Imports Microsoft.VisualBasic.ControlChars
+Imports AxdlLibrary
 
 Namespace DownloaderXLLibrary
 Public Class DownloaderXLManager
@@ -75,6 +76,7 @@ Public Class DownloaderXLManager
 
     Public Shared textImportListTickers As String = Nothing
     Public Shared textExportListTickers As String = Nothing
+    Public Shared TextValueError As String = Nothing
 
     Public Shared ArrayLinkForWebRequest() As String = Nothing
     Public Shared ArrayChartSize() As String = Nothing
@@ -145,7 +147,7 @@ Public Class DownloaderXLManager
 
         ' Two entries, as many as typeChartSize members.
         ArrayChartSize = New String() {TextBuilder.GetText(127, ""), TextBuilder.GetText(128, "")}
-        ' Six entries, as many as TypeWebRequest members.
+        ' Six entries, one per TypeWebRequest source the main window offers.
         ArrayCommentForTypeWebRequest = New String() {TextBuilder.GetText(129, "Web-"), TextBuilder.GetText(130, "Google-"), TextBuilder.GetText(131, "PiFin-"), TextBuilder.GetText(132, " (Dividends)"), TextBuilder.GetText(133, "  (, CSV)"), TextBuilder.GetText(134, "    ")}
         ArrayLinkForWebRequest = New String() {"", "", "", "", "", ""}
         TextErrorPeriodMovAvg = TextBuilder.GetText(135, ",   No. of Periods  .")
@@ -174,6 +176,7 @@ Public Class DownloaderXLManager
     Public Enum TypeViewOptions
         Classic
         Standart
+        VerticalClassic = Classic
     End Enum
 
     ''' <summary>
@@ -192,6 +195,7 @@ Public Class DownloaderXLManager
     Public Enum IndexChartStill
         IndexStyleChartDark
         IndexStyleChartLight
+        IndexStyleChartWhite = IndexStyleChartDark
     End Enum
 
     Public Enum IndexTableStil
@@ -215,6 +219,7 @@ Public Class DownloaderXLManager
         WebYahooServerDividends
         WebCboeServerOptions
         WebYahooServerOptions
+        WebBtcEServer
     End Enum
 
     ''' <summary>
@@ -300,7 +305,7 @@ Public Class DownloaderXLManager
                                                             .URLHomeDownload = "http://www.vendor.example/XL/download.htm",
                                                             .URLHomeNews = "http://www.vendor.example/XL/news.htm",
                                                             .NameProduct = GroupNameProduct,
-                                                            .HKEYCU = "Software\" & GroupNameProduct & "\Update",
+                                                            .RegistryKeyPath = "Software\" & GroupNameProduct & "\Update",
                                                             .KeyReestr = "CheckDate"
              }
             autoUp.RunAutoupdate(Enabled, Shown)

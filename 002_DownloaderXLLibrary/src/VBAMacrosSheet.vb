@@ -15,6 +15,8 @@ Namespace DownloaderXLLibrary
         Private _dateRange As Boolean
         Private _FieldsOutputToSheet As String
         Private _DirectionOfData As DownloaderXLManager.TypeDirectionOfData
+        ' Start of every refresh macro's name; the "_A1" in it is what RerurnListMacrosNameOnBook looks for.
+        Private Const MacrosModuleNameA1 As String = "Refresh_A1"
 
         Property WebRequest() As DownloaderXLManager.TypeWebRequest
             Get

@@ -49,7 +49,7 @@ Public Class DownloaderXLPackageRibbon
 
     Private Sub btnAbout_Click(ByVal sender As System.Object, ByVal e As Microsoft.Office.Tools.Ribbon.RibbonControlEventArgs) Handles btnAbout.Click
         Dim mAboiutForm As New AboutLibrary.AboutForm With {
-            .AssemblyInfoProgect = My.Application.Info
+            .AssemblyInfoProgect = New Microsoft.VisualBasic.ApplicationServices.AssemblyInfo(GetType(DownloaderXLPackageRibbon).Assembly)
             }
         mAboiutForm.ShowDialog()
     End Sub
@@ -79,6 +79,7 @@ Public Class DownloaderXLPackageRibbon
         With DownloaderXlManager
             .GroupNameProduct = GroupNameProduct
             .GroupProduct = GroupProduct
+            DownloaderXLManager.FreeProgram = FreeProgram
             .RunCustomUpdate()
         End With
     End Sub
@@ -94,9 +95,8 @@ Public Class DownloaderXLPackageRibbon
     Private Sub LoadLanguages()
         Dim cul As EnumCultureMatch = EnumCultureMatch.None
 
-        ' CodeBase is a file URI; after GetDirectoryName the first six characters are the
-        ' "file:\" prefix, which is removed to get a plain folder path.
-        Dim aPath As String = IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.CodeBase).Remove(0, 6)
+        ' CodeBase is a file URI; its local path gives the add-in's folder.
+        Dim aPath As String = IO.Path.GetDirectoryName(New Uri(System.Reflection.Assembly.GetExecutingAssembly.CodeBase).LocalPath)
         Dim aListDirectoriesCultureName As New List(Of String)
 
         Dim found As EnumCultureMatch = EnumCultureMatch.None
@@ -160,7 +160,7 @@ Public Class DownloaderXLPackageRibbon
 
     Private Sub btnHelp_Click(ByVal sender As System.Object, ByVal e As Microsoft.Office.Tools.Ribbon.RibbonControlEventArgs) Handles btnHelp.Click
 
-        Dim printHelpXls As String = IO.Path.Combine(IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.GetName().CodeBase), "DownloaderXL.chm")
+        Dim printHelpXls As String = IO.Path.Combine(IO.Path.GetDirectoryName(New Uri(System.Reflection.Assembly.GetExecutingAssembly.GetName().CodeBase).LocalPath), "DownloaderXL.chm")
         System.Windows.Forms.Help.ShowHelp(Nothing, printHelpXls, System.Windows.Forms.HelpNavigator.TableOfContents)
     End Sub
 
