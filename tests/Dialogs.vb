@@ -33,6 +33,12 @@ Public Class Dialogs
         Return f.Text & vbLf & String.Join(vbLf, f.Controls.Cast(Of Control)().Select(Function(c) AllText(c)))
     End Function
 
+    ''' <summary>A message box's text (Mono keeps it in a private field of its message form).</summary>
+    Public Shared Function MessageText(f As Form) As String
+        Dim field = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        Return If(field Is Nothing, Nothing, CStr(field.GetValue(f)))
+    End Function
+
     Public Sub Dispose() Implements IDisposable.Dispose
         _timer.Stop()
         _timer.Dispose()

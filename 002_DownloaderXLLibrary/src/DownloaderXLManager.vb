@@ -158,9 +158,9 @@ Public Class DownloaderXLManager
         textStyleChartLight = TextBuilder.GetText(140, "  ")
         ' The order matches IndexChartStill: dark at 0, light at 1.
         ArrayChartStyle = New String() {textStyleChartDark, textStyleChartLight}
-        ArrayDataSource = New String() {"", "",
-                                        "", "",
-                                        "", ""}
+        ArrayDataSource = New String() {"Yahoo! Finance", "Google Finance",
+                                        "PiFinance", "Yahoo! Finance Dividends",
+                                        "CBOE Options", "Yahoo! Finance Options"}
 
         textEndProcess = TextBuilder.GetText(141, "   ")
         textDividendDataUnavailable = TextBuilder.GetText(143, "   ")
