@@ -382,7 +382,7 @@ Partial Public Class DownloaderForm
 
             For Each oPuts In yod.PutOptions
 
-                If yoLC(cNum).Date = DirectCast(oPuts, AxdlLibrary.Api.Data.CBOEOption).ExpirationDate Then
+                If cNum <= UBound(yoLC) AndAlso yoLC(cNum).Date = DirectCast(oPuts, AxdlLibrary.Api.Data.CBOEOption).ExpirationDate Then
 
                     ' Same expiry and strike, so the put shares the call's row.
                     If yoLC(cNum).Open = DirectCast(oPuts, AxdlLibrary.Api.Data.CBOEOption).Strike Then
@@ -446,7 +446,7 @@ Partial Public Class DownloaderForm
                         pNum = pNum + 1
                     End If
 
-                ElseIf yoLC(cNum).Date < DirectCast(oPuts, AxdlLibrary.Api.Data.CBOEOption).ExpirationDate Then
+                ElseIf cNum <= UBound(yoLC) AndAlso yoLC(cNum).Date < DirectCast(oPuts, AxdlLibrary.Api.Data.CBOEOption).ExpirationDate Then
 
                     ' The put expires later than this row, so search forward for its place.
                     cNum = cNum + 1

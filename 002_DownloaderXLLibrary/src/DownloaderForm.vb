@@ -821,9 +821,7 @@ Partial Public Class DownloaderForm
 
                 Dim response As LoadYahooOptionsDataResponse = CType(request.Response, LoadYahooOptionsDataResponse)
 
-                ' Unlike the other branches, the response is forwarded even when it is Nothing, so
-                ' HandleOptionsResponse must handle that case.
-                If InvokeRequired Then
+                If response IsNot Nothing AndAlso InvokeRequired Then
                     AddStringDataToSheet = False
                     Invoke(New LoadYahooOptionsDataHandler(AddressOf HandleOptionsResponse), New Object() {response})
                 End If

@@ -893,6 +893,7 @@ L0:
                                         Optional ByVal ViewOptions As TypeViewOptions = TypeViewOptions.Classic)
         Dim titleTicker As String = Nothing
         Try
+            LoadAllConstantLanguage()
             Dim newForm As New DownloaderForm
             With newForm
 
