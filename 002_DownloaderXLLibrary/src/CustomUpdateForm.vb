@@ -48,6 +48,7 @@ Public Class CustomUpdateForm
         ' Этот вызов является обязательным для конструктора форм Windows Form.
         InitializeComponent()
         ' Добавьте все инициализирующие действия после вызова InitializeComponent().
+        ml_UpdateControls()
         AddHandler MlRuntime.MlRuntime.LanguageChanged, AddressOf ml_UpdateControls
     End Sub
 
@@ -148,8 +149,8 @@ Public Class CustomUpdateForm
     End Sub
 
     Private Sub ButtonCheckUncheck_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonCheckUncheck.Click
-        ' The button caption doubles as the toggle state. ml_UpdateControls resets it to the check
-        ' caption, so the next click ticks every row.
+        ' The button caption doubles as the toggle state. ml_UpdateControls sets it to the check
+        ' caption at construction and on a language change, so the next click ticks every row.
         If (ButtonCheckUncheck.Text = ButtonCheckUncheckCheck) Then
             SetMacrosChecked(True)
             ButtonCheckUncheck.Text = ButtonCheckUncheckUnCheck
@@ -285,6 +286,14 @@ Public Class CustomUpdateForm
         With DataGridViewMacros
             If .IsCurrentCellDirty Then .CommitEdit(DataGridViewDataErrorContexts.Commit)
         End With
+    End Sub
+
+    ''' <summary>
+    ''' Mono raises no CurrentCellDirtyStateChanged for a check box click and keeps
+    ''' IsCurrentCellDirty False, so the click itself commits too.
+    ''' </summary>
+    Private Sub DataGridViewMacros_CellContentClick(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles DataGridViewMacros.CellContentClick
+        DataGridViewMacros.CommitEdit(DataGridViewDataErrorContexts.Commit)
     End Sub
 
 End Class

@@ -120,9 +120,10 @@ Namespace DownloaderXLLibrary
             Try
                 Dim Macros__Dividends As String
                 Macros__Dividends = Nothing
-                ' The sub name is the prefix, a space, the ticker and the unpadded year, month and
-                ' day. Calling again on the same day with the same ticker gives the same name, and
-                ' InsertMacroCode then replaces the earlier macro instead of adding a second one.
+                ' The sub name is the prefix, the ticker and the unpadded year, month and day
+                ' (ChangeCoding drops the space between them). Calling again on the same day with
+                ' the same ticker gives the same name, and InsertMacroCode then replaces the
+                ' earlier macro instead of adding a second one.
                 MacrosModuleName = Me.ChangeCoding(MacrosModuleNameA1 & " " & TickerName & "" & Now().Year & "" & Now().Month & "" & Now().Day)
 
                 parm1 = Nothing
@@ -236,10 +237,9 @@ Namespace DownloaderXLLibrary
         End Sub
 
         ''' <summary>
-        ''' Lists the macros of the active workbook whose name contains "_A1". Each entry is sheet
-        ''' tab name, workbook name, component name and the name from "A1" on, joined by commas. Any
-        ''' failure, such as refused access to the VBA project, returns Nothing rather than a
-        ''' partial list.
+        ''' Lists the macros of the active workbook whose name contains "_A1". Each entry is the sheet
+        ''' tab name, ";" and the name Application.Run takes, 'Book'!CodeName.Macro. Any failure,
+        ''' such as refused access to the VBA project, returns Nothing rather than a partial list.
         ''' </summary>
         Public Function RerurnListMacrosNameOnBook() As List(Of String)
             Try
@@ -253,7 +253,7 @@ Namespace DownloaderXLLibrary
                 Dim sub_name As String = Nothing
                 Dim l As Integer = 0
                 Dim NameofModule As String = Nothing
-                Dim trennzeichen As String = ","
+                Dim trennzeichen As String = ";"
 
                 list.Clear()
 
@@ -276,15 +276,14 @@ Namespace DownloaderXLLibrary
                             i_pos1 = InStr(i_pos0, text, "()", CompareMethod.Text)
                             If i_pos1 <= 0 Then Exit Do
 
-                            ' The taken text still begins with "Sub ". Mid from l + 1 drops
-                            ' everything before "A1", so "Sub Foo_A1Bar" becomes "A1Bar".
+                            ' The taken text still begins with "Sub "; Mid from 5 keeps the name.
                             sub_name = Mid(text, i_pos0, i_pos1 - i_pos0)
                             l = InStr(1, sub_name, "_A1", CompareMethod.Text)
                             If l > 0 Then
-                                sub_name = ExcelName & "," & sModuleName & "," & Mid(sub_name, l + 1)
+                                sub_name = "'" & ExcelName & "'!" & sModuleName & "." & Mid(sub_name, 5)
                                 ' Maps the component's code name back to a sheet tab name. The
                                 ' result is Nothing for components that are not worksheets, and
-                                ' the entry then starts with a comma.
+                                ' the entry then starts with ";".
                                 NameofModule = GetModuleNameA1(sModuleName)
                                 list.Add(NameofModule & trennzeichen & sub_name)
                             End If
@@ -305,14 +304,14 @@ Namespace DownloaderXLLibrary
         End Function
 
         ''' <summary>
-        ''' Removes only "(", ")", ".", double quote, ":", apostrophe, CR and LF. All other
-        ''' characters pass through, so "a(b).c" becomes "abc".
+        ''' Removes only "(", ")", ".", double quote, ":", apostrophe, space, CR and LF. All other
+        ''' characters pass through, so "a(b).c d" becomes "abcd".
         ''' </summary>
         Private Function ChangeCoding(ByVal Addr As String) As String
             Dim Str As String
             Dim il, i As Integer
             ChangeCoding = Addr
-            Str = "()." & Chr(34) & ":'" & vbCr & vbLf
+            Str = "()." & Chr(34) & ":' " & vbCr & vbLf
             il = Len(Str)
             For i = 1 To il
                 ChangeCoding = Replace(ChangeCoding, Mid(Str, i, 1), "")
