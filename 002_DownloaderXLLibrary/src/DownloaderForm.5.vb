@@ -65,8 +65,8 @@ Partial Public Class DownloaderForm
 						Exit Do
 					End If
 					' The counter is appended to InString, not to the last try: "Data", then
-					' "Data[1]", "Data[2]".
-					NewName = InString & "[" & n & "]"
+					' "Data(1)", "Data(2)".
+					NewName = InString & "(" & n & ")"
 					n += 1
 				Loop
 				xSheets.Add().Name = NewName

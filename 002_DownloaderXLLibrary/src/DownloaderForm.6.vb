@@ -12,7 +12,7 @@ Partial Class DownloaderForm
 
         Dim no_style As Integer = -4142
 
-        With MyExcel.Range(cellAddress)
+        With MyExcel.Worksheets(sheetName).Range(cellAddress)
             .Clear()
 
             .Borders(Excel.XlBordersIndex.xlDiagonalDown).LineStyle = no_style
@@ -68,7 +68,7 @@ Partial Class DownloaderForm
                         ' Text starting with "=" is stored as a formula; other text is stored as a
                         ' plain value.
                         .formula = contents
-                        .Font.Color = 3
+                        .Font.ColorIndex = 3
                     End With
                 End With
             End With

@@ -284,9 +284,9 @@ Partial Public Class DownloaderForm
                 PointColumn = SheetX.Range(sContent).Column + i - 1
                 colorRange = SheetX.Range(sContent)
                 ' End(xlDown) jumps from the header cell to the last filled cell of its contiguous
-                ' block. Only a value below 32000 is read, so CInt cannot overflow an Integer.
-                If SheetX.Cells(colorRange.Row, colorRange.Column + i - 1).End(Excel.XlDirection.xlDown).Value < 32000 Then
-                    cellBeginRange = CInt(SheetX.Cells(colorRange.Row, colorRange.Column + i - 1).End(Excel.XlDirection.xlDown).Value)
+                ' block. Only a row below 32000 is read, so CInt cannot overflow an Integer.
+                If SheetX.Cells(colorRange.Row, colorRange.Column + i - 1).End(Excel.XlDirection.xlDown).Row < 32000 Then
+                    cellBeginRange = CInt(SheetX.Cells(colorRange.Row, colorRange.Column + i - 1).End(Excel.XlDirection.xlDown).Row)
                 End If
                 colorRange = Nothing
                 ' A column counts only when that value is positive. Its header text then picks

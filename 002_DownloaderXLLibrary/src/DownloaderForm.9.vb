@@ -295,7 +295,7 @@ Partial Public Class DownloaderForm
     End Sub
 
 
-    Private Sub HandleCancelClick(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub HandleCancelClick(ByVal sender As Object, ByVal e As EventArgs) Handles ButtonCancel.Click
         ' Stops the running download before the form closes.
         AbortActiveDataLoad()
         ' Set before Close so the flag is already True while the closing events run, since Close

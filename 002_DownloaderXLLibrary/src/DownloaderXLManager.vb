@@ -786,6 +786,7 @@ L0:
                                  Optional ByVal StyleTableExcel As IndexTableStil = IndexTableStil.IndexTableStillBlue,
                                  Optional ByVal SheetNameRunVBAMacros As String = Nothing)
         Try
+            LoadAllConstantLanguage()
             Dim titleTicker As String = Nothing
             Dim newForm As New DownloaderForm
             With newForm
@@ -849,6 +850,7 @@ L0:
                                       Optional ByVal StyleTableExcel As IndexTableStil = IndexTableStil.IndexTableStillBlue,
                                       Optional ByVal SheetNameRunVBAMacros As String = Nothing)
         Try
+            LoadAllConstantLanguage()
             Dim titleTicker As String = Nothing
             Dim newForm As New DownloaderForm
             With newForm
