@@ -9,18 +9,31 @@ Public Class Dialogs
     Implements IDisposable
 
     Public ReadOnly Seen As New List(Of Form)
-    Private ReadOnly _timer As New Windows.Forms.Timer With {.Interval = 50}
+    ''' <summary>True when a window of the call's own type was still open after the wait, and was closed.</summary>
+    Public Hung As Boolean
+    Private ReadOnly _timer As New Windows.Forms.Timer With {.Interval = 20}
     Private ReadOnly _check As Action(Of Form)
+    Private ReadOnly _own As Type
+    Private ReadOnly _wait As Integer
+    Private ReadOnly _clock As Stopwatch = Stopwatch.StartNew()
 
-    Public Sub New(Optional check As Action(Of Form) = Nothing)
+    ''' <summary>Windows of type own (a dialog that closes itself) are left alone for wait milliseconds.</summary>
+    Public Sub New(Optional check As Action(Of Form) = Nothing, Optional own As Type = Nothing, Optional wait As Integer = 20000)
         _check = check
+        _own = own
+        _wait = wait
         AddHandler _timer.Tick, AddressOf Tick
         _timer.Start()
     End Sub
 
     Private Sub Tick(sender As Object, e As EventArgs)
         For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
-            If f.Modal AndAlso f.Visible AndAlso Not Seen.Contains(f) Then
+            If _own IsNot Nothing AndAlso _own.IsInstanceOfType(f) Then
+                If f.Visible AndAlso _clock.ElapsedMilliseconds > _wait Then
+                    Hung = True
+                    f.Close()
+                End If
+            ElseIf f.Modal AndAlso f.Visible AndAlso Not Seen.Contains(f) Then
                 Seen.Add(f)
                 If _check IsNot Nothing Then _check(f)
                 f.Close()

@@ -44,21 +44,9 @@ Public Class DownloadTests
 
     ''' <summary>Runs a download, answering its message boxes; a dialog still open after 20 s is closed.</summary>
     Private Sub Run(download As Action)
-        Dim clock = Stopwatch.StartNew()
-        Using t As New Timer With {.Interval = 20}
-            AddHandler t.Tick, Sub()
-                                   For Each f In Application.OpenForms.Cast(Of Form)().ToList()
-                                       If TypeOf f IsNot DownloaderForm AndAlso f.Modal AndAlso f.Visible Then
-                                           Messages.Add(Dialogs.MessageText(f))
-                                           f.Close()
-                                       ElseIf TypeOf f Is DownloaderForm AndAlso clock.ElapsedMilliseconds > 20000 AndAlso Not Messages.Contains("hung") Then
-                                           Messages.Add("hung")
-                                           f.Close()
-                                       End If
-                                   Next
-                               End Sub
-            t.Start()
+        Using d As New Dialogs(Sub(f) Messages.Add(Dialogs.MessageText(f)), GetType(DownloaderForm))
             download()
+            If d.Hung Then Messages.Add("hung")
         End Using
     End Sub
 

@@ -30,32 +30,16 @@ Public Class OptionTests
         _excel = New Excel.ApplicationClass()
         MyExcelProperties.MyExcel = _excel
         Try
-            Using d As New Dialogs(Sub(f) If TypeOf f Is DownloaderForm Then Hold(f))
+            Using d As New Dialogs(own:=GetType(DownloaderForm), wait:=5000)
                 start()
-                Return d.Seen.Where(Function(f) Not TypeOf f Is DownloaderForm).ToList()
+                _stuck = d.Hung
+                Return d.Seen
             End Using
         Finally
             AxdlLibrary.MainLoader.DataSource = old
             IO.Directory.Delete(folder, True)
         End Try
     End Function
-
-    ''' <summary>Lets the dialog close itself; one still open after 5 s counts as stuck and is closed.</summary>
-    Private Sub Hold(f As Form)
-        Dim first = True
-        Dim deadline As New Windows.Forms.Timer With {.Interval = 5000}
-        AddHandler f.FormClosing, Sub(o, e)
-                                      e.Cancel = first
-                                      first = False
-                                  End Sub
-        AddHandler deadline.Tick, Sub()
-                                      deadline.Stop()
-                                      _stuck = f.Visible
-                                      f.Close()
-                                  End Sub
-        AddHandler f.FormClosed, Sub() deadline.Stop()
-        deadline.Start()
-    End Sub
 
     Private Function Cell(sheet As String, address As String) As Object
         Return _excel.Worksheets(sheet).Range(address).Value
