@@ -75,16 +75,6 @@ Partial Public Class DownloaderXLForm
                 Me.StartDatePicker.Enabled = False
         End Select
 
-        ' The check box to setting mapping here (LogCheck to Date, CompressCheck to High,
-        ' EnableSslCheck to AdjClose) must match SaveSettings and BuildSelectedColumns.
-        Me.LogCheck.Checked = mMySettingsXL.CheckBoxDate
-        Me.ExtraCheck3.Checked = mMySettingsXL.CheckBoxOpen
-        Me.CompressCheck.Checked = mMySettingsXL.CheckBoxHigh
-        Me.ExtraCheck2.Checked = mMySettingsXL.CheckBoxLow
-        Me.ExtraCheck1.Checked = mMySettingsXL.CheckBoxClose
-        Me.KeepAliveCheck.Checked = mMySettingsXL.CheckBoxVolume
-        Me.EnableSslCheck.Checked = mMySettingsXL.CheckBoxAdjClose
-
         DownloaderXLManager.LoadComboBox(Me.FormatComboBox, _
                      DownloaderXLManager.ArrayTableStill, _
                      mMySettingsXL.TableStyleIndex)
@@ -140,6 +130,16 @@ Partial Public Class DownloaderXLForm
         DownloaderXLManager.DataGridCount(Me.QueueGrid, Me.QueueLabel)
 
         ApplyDownloadTypeLayout()
+        ' The check box to setting mapping here (LogCheck to Date, CompressCheck to High,
+        ' EnableSslCheck to AdjClose) must match SaveSettings and BuildSelectedColumns. Restored
+        ' after the layout, which ticks every field box.
+        Me.LogCheck.Checked = mMySettingsXL.CheckBoxDate
+        Me.ExtraCheck3.Checked = mMySettingsXL.CheckBoxOpen
+        Me.CompressCheck.Checked = mMySettingsXL.CheckBoxHigh
+        Me.ExtraCheck2.Checked = mMySettingsXL.CheckBoxLow
+        Me.ExtraCheck1.Checked = mMySettingsXL.CheckBoxClose
+        Me.KeepAliveCheck.Checked = mMySettingsXL.CheckBoxVolume
+        Me.EnableSslCheck.Checked = mMySettingsXL.CheckBoxAdjClose
         UpdateGridButtonsEnabled()
 
         ' In the non-free build the options tab is removed, which also happens again each time
@@ -298,7 +298,7 @@ Partial Public Class DownloaderXLForm
     End Sub
 
     Private Sub OnResetClick(ByVal sender As Object, _
-                                              ByVal e As System.EventArgs)
+                                              ByVal e As System.EventArgs) Handles CancelButton.Click
 
         ResetSettings()
 
@@ -397,7 +397,7 @@ Partial Public Class DownloaderXLForm
     End Sub
 
     Private Sub OnLanguageChanged _
-                    (ByVal sender As Object, ByVal e As System.EventArgs)
+                    (ByVal sender As Object, ByVal e As System.EventArgs) Handles QualityComboBox.SelectedIndexChanged
 
         ' Items in QualityComboBox are CultureInfo objects added by LoadCultures. With no
         ' selection, SelectedItem is Nothing and the cast passes Nothing on.
@@ -491,7 +491,7 @@ Partial Public Class DownloaderXLForm
 
 
     Private Sub OnMoveUpClick(ByVal sender As Object, _
-                                 ByVal e As System.EventArgs)
+                                 ByVal e As System.EventArgs) Handles QueueMoveUpButton.Click
 
         DownloaderXLManager.DataGridViewUp(Me.QueueGrid)
         RefreshGridButtons()
@@ -499,7 +499,7 @@ Partial Public Class DownloaderXLForm
     End Sub
 
     Private Sub OnMoveDownClick(ByVal sender As Object, _
-                                   ByVal e As System.EventArgs)
+                                   ByVal e As System.EventArgs) Handles QueueClearButton.Click
 
         DownloaderXLManager.DataGridViewDown(Me.QueueGrid)
         RefreshGridButtons()
@@ -507,7 +507,7 @@ Partial Public Class DownloaderXLForm
     End Sub
 
     Private Sub OnDeleteClick(ByVal sender As Object, _
-                                   ByVal e As System.EventArgs)
+                                   ByVal e As System.EventArgs) Handles QueueRemoveButton.Click
 
         DownloaderXLManager.DataGridViewDel(Me.QueueGrid)
         RefreshGridButtons()
@@ -515,7 +515,7 @@ Partial Public Class DownloaderXLForm
     End Sub
 
     Private Sub OnDeleteAllClick(ByVal sender As Object, _
-                                      ByVal e As System.EventArgs)
+                                      ByVal e As System.EventArgs) Handles QueueAddButton.Click
 
         DownloaderXLManager.DataGridViewDelAll(Me.QueueGrid)
         RefreshGridButtons()
@@ -555,7 +555,7 @@ Partial Public Class DownloaderXLForm
 
     Private Sub OnGridCellChanged( _
         ByVal sender As System.Object, _
-        ByVal e As System.Windows.Forms.DataGridViewCellEventArgs)
+        ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles QueueGrid.CellValueChanged
 
         RefreshGridButtons()
 
@@ -563,14 +563,14 @@ Partial Public Class DownloaderXLForm
 
     Private Sub OnGridCellRemoved( _
         ByVal sender As System.Object, _
-        ByVal e As System.Windows.Forms.DataGridViewCellEventArgs)
+        ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles QueueGrid.CellEndEdit
 
         RefreshGridButtons()
     End Sub
 
     Private Sub OnGridRowRemoved( _
         ByVal sender As System.Object, _
-        ByVal e As System.Windows.Forms.DataGridViewRowEventArgs)
+        ByVal e As System.Windows.Forms.DataGridViewRowEventArgs) Handles QueueGrid.UserDeletedRow
 
         RefreshGridButtons()
 
@@ -578,7 +578,7 @@ Partial Public Class DownloaderXLForm
 
     Private Sub OnGridRowChanged( _
         ByVal sender As System.Object, _
-        ByVal e As System.Windows.Forms.DataGridViewRowEventArgs)
+        ByVal e As System.Windows.Forms.DataGridViewRowEventArgs) Handles QueueGrid.UserAddedRow
 
         RefreshGridButtons()
 

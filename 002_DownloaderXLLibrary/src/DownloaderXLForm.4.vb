@@ -10,7 +10,7 @@ Partial Public Class DownloaderXLForm
     Inherits System.Windows.Forms.Form
 
     '
-    Private Sub DownloadButtonClick(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub DownloadButtonClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles StartButton.Click
         '
         Dim str As String = Nothing
         Dim dlgf As DownloaderForm = Nothing
@@ -174,9 +174,7 @@ Partial Public Class DownloaderXLForm
             dlgf.DrawChart = False
         End If
         '
-        If LanguageComboBox.Visible Then
-            dlgf.typeViewOptions = LanguageComboBox.SelectedIndex
-        End If
+        dlgf.typeViewOptions = LanguageComboBox.SelectedIndex
 
         dlgf.DateRange = SourceRadioTwo.Checked
         '
@@ -196,7 +194,8 @@ Partial Public Class DownloaderXLForm
         ReadTrendLineOptions(dlgf.typeTrendLyne, dlgf.OrderTrendLine, dlgf.PeriodMovAvg, dlgf.Forward)
         '
         dlgf.TitleTicker = str
-        '
+        ' The dialog splits option tickers at the separator it reads from the settings.
+        AppConfig.MySettingsXLFactory.SeparatorForOption = TickerTextBox.Text
         dlgf.ShowDialog()
         dlgf = Nothing
         '
@@ -261,15 +260,15 @@ Partial Public Class DownloaderXLForm
     End Function
 
     ''' <summary>
-    ''' Both grid events only refresh which date controls are enabled.
+    ''' Both date-mode radios only refresh which date controls are enabled.
     ''' </summary>
-    Private Sub RefreshImportState(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub RefreshImportState(ByVal sender As Object, ByVal e As System.EventArgs) Handles SourceRadioTwo.CheckedChanged
         '
         UpdateDateRangeEnabled()
         '
     End Sub
 
-    Private Sub RefreshImportStateOnEdit(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub RefreshImportStateOnEdit(ByVal sender As Object, ByVal e As System.EventArgs) Handles SourceRadioOne.CheckedChanged
         '
         UpdateDateRangeEnabled()
         '
@@ -322,7 +321,7 @@ Partial Public Class DownloaderXLForm
         '
     End Function
 
-    Private Sub DownloadTypeChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub DownloadTypeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles SchedulePresetCombo.SelectedIndexChanged
         '
         ApplyDownloadTypeLayout()
         '
@@ -447,7 +446,8 @@ Partial Public Class DownloaderXLForm
                 HistoryCheck.Enabled = False
 
         End Select
-        '
+        ' Dividends enable both pickers; the price sources follow the date mode again.
+        If SchedulePresetCombo.SelectedIndex < 3 Then UpdateDateRangeEnabled()
         VersionLabel.Text = DownloaderXLManager.ArrayCommentForTypeWebRequest(SchedulePresetCombo.SelectedIndex)
 
     End Sub
@@ -583,7 +583,7 @@ Partial Public Class DownloaderXLForm
         '
     End Sub
     '
-    Private Sub OnEditingControlShowing(ByVal sender As Object, ByVal e As DataGridViewEditingControlShowingEventArgs)
+    Private Sub OnEditingControlShowing(ByVal sender As Object, ByVal e As DataGridViewEditingControlShowingEventArgs) Handles QueueGrid.EditingControlShowing
         '
         If TypeOf e.Control Is TextBox Then
             ' Upper-cases text as it is typed into a cell; values imported from a file don't pass
@@ -593,7 +593,7 @@ Partial Public Class DownloaderXLForm
         '
     End Sub
     '
-    Private Sub ImportTickersClick(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ImportTickersClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles QueueActionButton.Click
         '
         Dim result As DialogResult
         Dim count As Integer

@@ -50,7 +50,7 @@ Partial Public Class DownloaderXLForm
         Return CountLines
     End Function
 
-    Private Sub ExportButtonClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ExportButtonClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PauseButton.Click
         Try
             ' The free edition shows a notice instead of exporting.
             If DownloaderXLManager.FreeProgram Then
@@ -114,7 +114,7 @@ Partial Public Class DownloaderXLForm
     ''' <summary>
     ''' Přepínání karet ve formuláři s nastavením
     ''' </summary>
-    Private Sub ValidateTabSelection(ByVal sender As System.Object, ByVal e As System.Windows.Forms.TabControlCancelEventArgs)
+    Private Sub ValidateTabSelection(ByVal sender As System.Object, ByVal e As System.Windows.Forms.TabControlCancelEventArgs) Handles MainTabControl.Selecting
         ' With preset 4 or 5, SecondTab and LogTab cannot be shown. Setting e.Cancel keeps the
         ' current tab.
         Select Case SchedulePresetCombo.SelectedIndex
@@ -130,7 +130,7 @@ Partial Public Class DownloaderXLForm
         End Select
     End Sub
 
-    Private Sub OnDependentCheckChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub OnDependentCheckChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles HeadersCheckBox.CheckedChanged
         UpdateDependentControls()
     End Sub
 
@@ -188,39 +188,39 @@ Partial Public Class DownloaderXLForm
     ''' Each of these handlers recomputes the whole state, so the result does not depend on which
     ''' control changed.
     ''' </summary>
-    Private Sub OnSourceOptionChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub OnSourceOptionChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ClosePriceRadio.CheckedChanged
         UpdateSourceControls()
     End Sub
 
-    Private Sub OnSourceModeChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub OnSourceModeChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LowPriceRadio.CheckedChanged
         UpdateSourceControls()
     End Sub
 
-    Private Sub OnSourceRangeChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub OnSourceRangeChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OpenPriceRadio.CheckedChanged
         UpdateSourceControls()
     End Sub
 
-    Private Sub OnSourceFilterChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub OnSourceFilterChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AdvancedThreeRadio.CheckedChanged
         UpdateSourceControls()
     End Sub
 
-    Private Sub OnSourceSortChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub OnSourceSortChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AdvancedTwoRadio.CheckedChanged
         UpdateSourceControls()
     End Sub
 
-    Private Sub OnSourceLimitChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub OnSourceLimitChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AdvancedOneRadio.CheckedChanged
         UpdateSourceControls()
     End Sub
 
-    Private Sub OnFormatOptionChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub OnFormatOptionChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AllSheetsRadio.CheckedChanged
         UpdateFormatControls()
     End Sub
 
-    Private Sub OnFormatTypeChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub OnFormatTypeChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SelectedRangeRadio.CheckedChanged
         UpdateFormatControls()
     End Sub
 
-    Private Sub OnFormatDelimiterChanged(sender As Object, e As EventArgs)
+    Private Sub OnFormatDelimiterChanged(sender As Object, e As EventArgs) Handles ActiveSheetRadio.CheckedChanged
         UpdateFormatControls()
     End Sub
 
@@ -236,7 +236,7 @@ Partial Public Class DownloaderXLForm
         UrlTextBox.Enabled = Flag
     End Sub
 
-    Private Sub OpenSelectedTabLink(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs)
+    Private Sub OpenSelectedTabLink(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles RangeLinkLabel.LinkClicked
         Dim itm As Integer = SchedulePresetCombo.SelectedIndex
         ' The bounds check skips a selected index of -1 (no selection) and any index past the end
         ' of the link array.
@@ -246,7 +246,7 @@ Partial Public Class DownloaderXLForm
         End If
     End Sub
 
-    Private Sub ShowHelpClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ShowHelpClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BrowseButton.Click
         Dim NameKeyWordHelp As String = "Obsah"
         ' Tabs 0 to 3 have their own topics. Any other tab keeps the default topic.
         If MainTabControl.SelectedIndex = 0 Then
@@ -258,20 +258,20 @@ Partial Public Class DownloaderXLForm
         ElseIf MainTabControl.SelectedIndex = 3 Then
             NameKeyWordHelp = "Google Australia"
         End If
-        Dim dirPath As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase)
+        Dim dirPath As String = System.IO.Path.GetDirectoryName(New Uri(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase).LocalPath)
         Dim Filename As String = System.IO.Path.Combine(dirPath, "DXL_HelpRu.chm")
         System.Windows.Forms.Help.ShowHelp(Me, Filename, HelpNavigator.Topic, NameKeyWordHelp)
     End Sub
 
-    Private Sub OpenFirstLink(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs)
+    Private Sub OpenFirstLink(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles ForumLinkLabel.LinkClicked
         System.Diagnostics.Process.Start("http://forums.brinorel.com/showthread.php?145-Quotes")
     End Sub
 
-    Private Sub OpenSecondLink(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs)
+    Private Sub OpenSecondLink(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles HelpLinkLabel.LinkClicked
         System.Diagnostics.Process.Start("http://downloaderxl.brinorel.com/documentation/")
     End Sub
 
-    Private Sub OpenThirdLink(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs)
+    Private Sub OpenThirdLink(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles SiteLinkLabel.LinkClicked
         System.Diagnostics.Process.Start("https://www.youtube.com/watch?v=DTDGiFAUFf4")
     End Sub
 
