@@ -15,13 +15,6 @@ Public Class MainWindowTests
         Return GetType(DownloaderXLForm).GetProperty(name, Hidden).GetValue(w)
     End Function
 
-    ''' <summary>Host's fresh settings: on Mono the first Reset of a process saves and reloads the stored values.</summary>
-    Private Shared Function Start(free As Boolean) As Host
-        Dim h As New Host(free)
-        Settings.Default.Reset()
-        Return h
-    End Function
-
     Private Sub OpenFree(host As Host)
         Shown(Sub() host.Click("btnDownloaderXL"))
         w = Host.OpenWindows().OfType(Of DownloaderXLForm)().Single()
@@ -63,7 +56,7 @@ Public Class MainWindowTests
 
     <Fact>
     Public Sub TickerListIsTypedMovedDeletedAndCounted()
-        Using host = Start(True)
+        Using host As New Host(True)
             OpenFree(host)
             Dim grid As DataGridView = X("QueueGrid")
             grid(0, 0).Value = "AAA"
@@ -94,13 +87,13 @@ Public Class MainWindowTests
 
     <Fact>
     Public Sub ExportAndImportOneTickerALineButNotInTheFreeEdition()
-        Using host = Start(True)
+        Using host As New Host(True)
             OpenFree(host)
             Assert.Equal(M.textExportFreeMessage, Notice(Click("PauseButton").Single()))
             Assert.Equal(M.textImportFreeMessage, Notice(Click("QueueActionButton").Single()))
         End Using
         Dim file = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString() & ".txt")
-        Using Start(False)
+        Using New Host(False)
             OpenPro("MSFT", "IBM")
             Assert.Equal(2, Click("PauseButton", Sub(f) Choose(f, file)).Count)
             Assert.Equal("MSFT" & vbCrLf & "IBM" & vbCrLf, IO.File.ReadAllText(file))
@@ -113,7 +106,7 @@ Public Class MainWindowTests
 
     <Fact>
     Public Sub SourceChoiceLaysOutFieldsPeriodicityAndDates()
-        Using host = Start(True)
+        Using host As New Host(True)
             OpenFree(host)
             Dim source As ComboBox = X("SchedulePresetCombo"), tabs As TabControl = X("MainTabControl")
             Assert.Equal(M.ArrayDataSource, source.Items.Cast(Of String)())
@@ -145,7 +138,7 @@ Public Class MainWindowTests
 
     <Fact>
     Public Sub DownloadChecksEachOptionAndSelectsItsTab()
-        Using host = Start(True)
+        Using host As New Host(True)
             OpenFree(host)
             Dim refused = Function() As (Text As String, Tab As Integer)
                               Dim seen = Click("StartButton")
@@ -190,7 +183,7 @@ Public Class MainWindowTests
         AxdlLibrary.MainLoader.DataSource = "http://127.0.0.1:" & DirectCast(Silent.LocalEndpoint, Net.IPEndPoint).Port & "/"
         AxdlLibrary.MainLoader.TimeoutMilliseconds = Threading.Timeout.Infinite
         Try
-            Using host = Start(True)
+            Using host As New Host(True)
                 OpenFree(host)
                 X("QueueGrid")(0, 0).Value = "IBM"
                 X("RangeRefEdit").RefEditValue = "B2"
@@ -230,8 +223,13 @@ Public Class MainWindowTests
 
     <Fact>
     Public Sub SettingsAreKeptWhenAskedAndDefaultsRestored()
-        Using host = Start(True)
+        Using host As New Host(True)
             OpenFree(host)
+            ' Closed unticked: only the flag is stored; what the first start saved must read back whole.
+            w.Close()
+            Settings.Default.Reload()
+            OpenFree(host)
+            Assert.Equal("|", X("TickerTextBox").Text)
             Dim kept = Function() (X("SchedulePresetCombo").SelectedIndex, X("KeepAliveCheck").Checked, X("UrlTextBox").Text, Tickers())
             X("ShowProgressCheck").Checked = True
             X("SchedulePresetCombo").SelectedIndex = 2
@@ -239,11 +237,13 @@ Public Class MainWindowTests
             X("UrlTextBox").Text = "Q_"
             X("QueueGrid")(0, 0).Value = "IBM"
             w.Close()
+            Settings.Default.Reload()
             OpenFree(host)
             Assert.Equal((2, False, "Q_", "IBM"), kept())
             X("ShowProgressCheck").Checked = False
             X("UrlTextBox").Text = "Z_"
             w.Close()
+            Settings.Default.Reload()
             OpenFree(host)
             Assert.False(X("ShowProgressCheck").Checked)
             Assert.Equal((2, False, "Q_", "IBM"), kept())
@@ -255,7 +255,7 @@ Public Class MainWindowTests
 
     <Fact>
     Public Sub HelpAndTheFreeEditionsLinksRunTheirHandlers()
-        Using host = Start(True)
+        Using host As New Host(True)
             OpenFree(host)
             Dim events As ComponentModel.EventHandlerList = GetType(ComponentModel.Component).GetProperty("Events", Hidden).GetValue(X("BrowseButton"))
             Assert.Equal("ShowHelpClick", events(GetType(Control).GetField("ClickEvent", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)).Method.Name)

@@ -14,6 +14,28 @@ Namespace DownloaderXLLibrary.My
             End Get
         End Property
 
+        ''' <summary>
+        ''' Mono's settings provider writes a setting still at its default as an empty value, so
+        ''' every setting is set to its own value before the values are saved.
+        ''' </summary>
+        Public Overrides Sub Save()
+            For Each setting As Global.System.Configuration.SettingsProperty In Properties
+                Me(setting.Name) = Me(setting.Name)
+            Next
+            MyBase.Save()
+        End Sub
+
+        ''' <summary>
+        ''' Mono's Reset saves the values in memory again, so each setting is set back to its
+        ''' default here and then saved.
+        ''' </summary>
+        Public Shadows Sub Reset()
+            For Each setting As Global.System.Configuration.SettingsProperty In Properties
+                Me(setting.Name) = New Global.System.Configuration.SettingsPropertyValue(setting).PropertyValue
+            Next
+            Save()
+        End Sub
+
         <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("False")> _
         Public Property SaveSettings() As Boolean
             Get
