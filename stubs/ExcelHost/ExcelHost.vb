@@ -73,6 +73,8 @@ Namespace ExcelHost
     Module Program
         Sub Main()
             Application.EnableVisualStyles()
+            ' As Excel does, an add-in's failing command is reported and Excel goes on.
+            AddHandler Application.ThreadException, Sub(sender, e) MsgBox(e.Exception.Message, MsgBoxStyle.Critical)
             Application.Run(New HostWindow())
         End Sub
     End Module
