@@ -82,11 +82,7 @@ Public Class CustomUpdateTests
             Dim f = Opened(host)
             Dim run = DirectCast(f.Controls("ButtonRun"), Button)
             DirectCast(f.Controls("ButtonCheckUncheck"), Button).PerformClick()
-            Dim seen As List(Of Form)
-            Using d As New Dialogs()
-                run.PerformClick()
-                seen = d.Seen
-            End Using
+            Dim seen = Dialogs.During(AddressOf run.PerformClick)
             Dim refusal = Assert.IsType(Of FreeProgramForm)(seen.Single())
             Assert.Equal(DownloaderXLManager.textMaxTickerCountFreeMessage, refusal.GetLabelWarningMessage().Text)
             Assert.Empty(host.Excel.RunCalls)

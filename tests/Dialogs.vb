@@ -41,6 +41,14 @@ Public Class Dialogs
         Next
     End Sub
 
+    ''' <summary>Runs the action, answering the modal windows it opens; returns them in order.</summary>
+    Public Shared Function During(action As Action, Optional check As Action(Of Form) = Nothing) As List(Of Form)
+        Using d As New Dialogs(check)
+            action()
+            Return d.Seen
+        End Using
+    End Function
+
     ''' <summary>The texts of every control on the form, joined, for assertions.</summary>
     Public Shared Function AllText(f As Control) As String
         Return f.Text & vbLf & String.Join(vbLf, f.Controls.Cast(Of Control)().Select(Function(c) AllText(c)))

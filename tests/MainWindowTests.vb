@@ -16,7 +16,7 @@ Public Class MainWindowTests
     End Function
 
     Private Sub OpenFree(host As Host)
-        Shown(Sub() host.Click("btnDownloaderXL"))
+        Dialogs.During(Sub() host.Click("btnDownloaderXL"))
         w = Host.OpenWindows().OfType(Of DownloaderXLForm)().Single()
     End Sub
 
@@ -29,14 +29,7 @@ Public Class MainWindowTests
     End Sub
 
     Private Function Click(button As String, Optional check As Action(Of Form) = Nothing) As List(Of Form)
-        Return Shown(Sub() X(button).PerformClick(), check)
-    End Function
-
-    Private Shared Function Shown(action As Action, Optional check As Action(Of Form) = Nothing) As List(Of Form)
-        Using d As New Dialogs(check)
-            action()
-            Return d.Seen
-        End Using
+        Return Dialogs.During(Sub() X(button).PerformClick(), check)
     End Function
 
     Private Function Tickers() As String
@@ -125,7 +118,7 @@ Public Class MainWindowTests
                 Assert.Equal(M.ArrayCommentForTypeWebRequest(i), X("VersionLabel").Text)
             Next
             source.SelectedIndex = 4
-            Assert.Single(Shown(Sub() tabs.SelectedIndex = 2))
+            Assert.Single(Dialogs.During(Sub() tabs.SelectedIndex = 2))
             Assert.Equal(0, tabs.SelectedIndex)
             source.SelectedIndex = 0
             X("SourceRadioOne").Checked = True

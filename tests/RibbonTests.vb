@@ -3,10 +3,7 @@ Imports DownloaderXLLibrary
 ''' <summary>The ribbon's jobs, through its buttons as the Excel host raises them.</summary>
 Public Class RibbonTests
     Private Shared Function Clicked(host As Host, name As String) As List(Of Form)
-        Using d As New Dialogs()
-            host.Click(name)
-            Return d.Seen
-        End Using
+        Return Dialogs.During(Sub() host.Click(name))
     End Function
 
     <Fact>
