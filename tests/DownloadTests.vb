@@ -157,6 +157,7 @@ Public Class DownloadTests
         Assert.Empty(Messages)
         Dim ws = Sheet("Div")
         Assert.EndsWith("Yahoo! Finance Dividends", CStr(ws.Range("A1").Value))
+        Assert.Contains("12/01/2022 - 02/01/2023", CStr(ws.Range("A1").Value))
         Assert.Equal(New Object() {#1/4/2023#, 0.7D, #1/5/2023#, 0.71D}, Cells(ws, "A3:B4"))
         Assert.Null(ws.Range("A5").Value)
     End Sub
@@ -180,6 +181,7 @@ Public Class DownloadTests
         Dim code = Function(s As String) X.ActiveWorkbook.VBProject.VBComponents.Item(Sheet(s).CodeName).CodeModule
         Assert.Contains("sSheetName  =""MSFT""", code("MSFT").Lines(1, code("MSFT").CountOfLines))
         Assert.Equal(0, code("IBM").CountOfLines)
+        Assert.Contains("01/03/2023 - 01/05/2023", CStr(Sheet("IBM").Range("A1").Value))
     End Sub
 
     <Fact>

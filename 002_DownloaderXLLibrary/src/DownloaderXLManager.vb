@@ -800,7 +800,7 @@ L0:
                 ' title as "Daily, FullData, " before the dates.
                 titleTicker = Replace(Periodicity, " ", String.Empty) & ", "
                 titleTicker &= Replace(TypeOutput, " ", String.Empty) & ", "
-                titleTicker &= Format(StartDate, "spanish") & " - " & Format(EndDate, "spanish") & ", "
+                titleTicker &= Format(StartDate, "MM/dd/yyyy") & " - " & Format(EndDate, "MM/dd/yyyy") & ", "
 
                 ' Only these three servers set WebRequest and a source name in the title. Any
                 ' other TypeServer leaves the form's own WebRequest value and no source in the
@@ -860,7 +860,7 @@ L0:
                 .startDate = StartDate
                 .endDate = EndDate
                 .periodicity = Nothing
-                titleTicker = titleTicker & Format(StartDate, "spanish") & " - " & Format(EndDate, "spanish") & ", "
+                titleTicker = titleTicker & Format(StartDate, "MM/dd/yyyy") & " - " & Format(EndDate, "MM/dd/yyyy") & ", "
                 .WebRequest = DownloaderXLManager.TypeWebRequest.WebYahooServerDividends
                 titleTicker &= "Yahoo! Finance"
                 titleTicker &= TextBuilder.GetText(83, "")
