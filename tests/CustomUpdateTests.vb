@@ -2,7 +2,7 @@ Imports DownloaderXLLibrary
 
 ''' <summary>The Custom Update window's jobs, opened from the ribbon over macros that VBAMacrosSheet wrote.</summary>
 Public Class CustomUpdateTests
-    Private Shared ReadOnly Day As String = Now.Year & "" & Now.Month & "" & Now.Day
+    Private Shared ReadOnly Day As String = Now.ToString("yyyyMMdd")
 
     ''' <summary>Four refresh macros (Sheet1: MSFT, IBM; "Quotes": AAPL dividends, GOOG), then the window as the ribbon opens it.</summary>
     Private Shared Function Opened(host As Host) As CustomUpdateForm

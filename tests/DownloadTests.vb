@@ -1,3 +1,4 @@
+Imports System.Text.RegularExpressions
 Imports AxdlLibrary
 Imports DownloaderXLLibrary
 Imports Excel = Microsoft.Office.Interop.Excel
@@ -174,14 +175,33 @@ Public Class DownloadTests
         Next
     End Sub
 
+    ''' <summary>
+    ''' What VBA refuses in a module under Option Explicit: a line that starts with "&amp;", several arguments in
+    ''' parentheses without Call, a variable assigned but never declared, a Sub without End Sub.
+    ''' </summary>
+    Private Shared Function VbaFaults(code As String) As List(Of String)
+        Dim lines = code.Split({vbCrLf}, StringSplitOptions.None).Select(Function(l) l.Trim()).ToArray()
+        Dim declared = lines.Where(Function(l) l.StartsWith("Dim ")).SelectMany(Function(l) Regex.Matches(l, "(?:Dim|,)\s*(\w+)").Cast(Of Match)().Select(Function(m) m.Groups(1).Value)).ToList()
+        Dim faults = lines.Where(Function(l) l.StartsWith("&") OrElse Regex.IsMatch(l, "^\w+\(.*,.*\)$")).ToList()
+        faults.AddRange(lines.Select(Function(l) Regex.Match(l, "^(\w+)\s*=").Groups(1).Value).Where(Function(v) v <> "" AndAlso Not declared.Contains(v)))
+        If lines.Count(Function(l) l.StartsWith("Sub ")) <> lines.Count(Function(l) l = "End Sub") Then faults.Add("End Sub")
+        Return faults
+    End Function
+
     <Fact>
     Public Sub TheWindowWritesTheRefreshMacroIntoTheTickerSheet()
         Window({"MSFT"}, M.TypeWebRequest.WebYahooServer, M.CreateSheet.TickerSheet)
         Macro(Sub() M.Downloader("IBM", M.TypeWebRequest.WebYahooServer, #1/3/2023#, #1/5/2023#, "d", ".Date", "Full Data", M.TypeDirectionOfData.FTB, "A1", SheetNameRunVBAMacros:="IBM"))
         Dim code = Function(s As String) X.ActiveWorkbook.VBProject.VBComponents.Item(Sheet(s).CodeName).CodeModule
-        Assert.Contains("sSheetName  =""MSFT""", code("MSFT").Lines(1, code("MSFT").CountOfLines))
+        Dim text = Function() code("MSFT").Lines(1, code("MSFT").CountOfLines)
+        Assert.Contains("sSheetName  =""MSFT""", text())
+        Assert.Empty(VbaFaults(text()))
         Assert.Equal(0, code("IBM").CountOfLines)
         Assert.Contains("01/03/2023 - 01/05/2023", CStr(Sheet("IBM").Range("A1").Value))
+        ' The dividends macro takes the same name, so it replaces the quotes macro.
+        Window({"MSFT"}, M.TypeWebRequest.WebYahooServerDividends, M.CreateSheet.TickerSheet)
+        Assert.Contains("Dividends", text())
+        Assert.Empty(VbaFaults(text()))
     End Sub
 
     <Fact>

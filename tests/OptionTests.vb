@@ -16,13 +16,14 @@ Public Class OptionTests
 
     Private _excel As Excel.ApplicationClass
     Private _stuck As Boolean
+    Private _chain As String = Chain
 
     ''' <summary>Runs the download against AAA, BBB (Yahoo) and IBM (CBOE) in a temp folder; returns the message boxes.</summary>
     Private Function Download(start As Action) As List(Of Form)
         Dim folder = IO.Path.Combine(IO.Path.GetTempPath(), "options-" & Guid.NewGuid().ToString("N"))
         IO.Directory.CreateDirectory(folder)
         For Each t In {"AAA", "BBB", "IBM"}
-            IO.File.WriteAllText(IO.Path.Combine(folder, t & ".options.csv"), String.Format(Chain, t))
+            IO.File.WriteAllText(IO.Path.Combine(folder, t & ".options.csv"), String.Format(_chain, t))
         Next
         IO.File.WriteAllText(IO.Path.Combine(folder, "IBM.quote.csv"), "Name,Price,Net,Date,Bid,Ask,Size,Volume" & vbLf & "IBM,128.81,-0.95,2023-03-29,128.78,128.84,100,4500000")
         Dim old = AxdlLibrary.MainLoader.DataSource
@@ -52,14 +53,14 @@ Public Class OptionTests
     End Function
 
     <Fact>
-    Public Sub CboeOptionsWriteTheStockBlockThenStopAtTheHiddenAnchorLookup()
-        Assert.Empty(Macro(TypeWebRequest.WebCboeServerOptions, TypeViewOptions.Standart))
+    Public Sub CboeOptionsWriteTheStockBlockThenReportTheHiddenAnchorLookupAndClose()
+        Assert.Single(Macro(TypeWebRequest.WebCboeServerOptions, TypeViewOptions.Standart))
         Assert.Equal("IBMCBOE Options", Cell("Opt", "B2"))
         Assert.Null(Cell("Opt", "B3"))
         Assert.Equal(New Object() {128.81D, -0.95D, #3/29/2023#, 128.78D, 128.84D, 100L, 4500000L}, {"B4", "C4", "D4", "E4", "F4", "G4", "H4"}.Select(Function(a) Cell("Opt", a)))
-        ' The option table's anchor is read through a hidden member name (""): the handler stops there, dialog open.
+        ' The option table's anchor is read through a hidden member name (""): the handler reports it and moves on.
         Assert.Null(Cell("Opt", "B6"))
-        Assert.True(_stuck)
+        Assert.False(_stuck)
     End Sub
 
     <Fact>
@@ -75,6 +76,20 @@ Public Class OptionTests
                       CStr(#5/19/2023#) & "        " & CStr(#5/19/2023#) & "      ",
                       "AAAB110C 7.8 8.1 7.9 0.8 191 4193 110 AAAB110P 2.8 3.1 2.9 0.3 21 558",
                       "       115 AAAB115P 5.0 5.2 5.1 0.9 478 2461"}, rows)
+    End Sub
+
+    <Fact>
+    Public Sub YahooOptionsClassicViewPlacesPutsWithoutACallInExpiryAndStrikeOrder()
+        ' Puts at 130, above every April and June call, and a May expiry with no calls at all.
+        _chain = "Type,Name,Expiration,Strike,Last,Change,Bid,Ask,Volume,OpenInterest" & vbLf &
+            String.Join(vbLf, {"C,A110,2023-04-21,110", "C,A120,2023-04-21,120", "C,C110,2023-06-16,110", "C,C115,2023-06-16,115", "C,C120,2023-06-16,120",
+                               "P,A130,2023-04-21,130", "P,B110,2023-05-19,110", "P,C110,2023-06-16,110", "P,C130,2023-06-16,130"}.Select(Function(r) r & ",1,1,1,1,1,1"))
+        Assert.Empty(Macro(TypeWebRequest.WebYahooServerOptions, TypeViewOptions.Classic))
+        ' Call, strike and put per row, under a date row per expiry.
+        Dim rows = Enumerable.Range(4, 11).Select(Function(r) Cell("Opt", "B" & r) & " " & Cell("Opt", "I" & r) & " " & Cell("Opt", "J" & r))
+        Dim day = Function(d As Date) CStr(d) & "  " & CStr(d)
+        Assert.Equal({day(#4/21/2023#), "A110 110 ", "A120 120 ", " 130 A130", day(#5/19/2023#), " 110 B110",
+                      day(#6/16/2023#), "C110 110 C110", "C115 115 ", "C120 120 ", " 130 C130"}, rows)
     End Sub
 
     <Fact>

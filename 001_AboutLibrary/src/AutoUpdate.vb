@@ -20,6 +20,7 @@ Public Class AutoUpdate
         Try
             Dim LicenseKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(Me.RegistryKeyPath)
             Dim ReadTirm As String = LicenseKey.GetValue(Me.KeyReestr)
+            LicenseKey.Close()
             If Not String.IsNullOrEmpty(ReadTirm) Then
                 objReturns = ReadTirm
             End If
@@ -100,6 +101,7 @@ Public Class AutoUpdate
                     CheckBoxAutomatically = .CheckBoxAutomatically.Checked
                 End With
             End If
+            frm.Dispose()
             frm = Nothing
         Catch ex As Exception
         End Try
@@ -171,11 +173,11 @@ Public Class AutoUpdate
                 req.Method = "GET"
                 req.UserAgent = "Mozilla/5.0"
                 req.Timeout = Timeout
-                Dim resp As System.Net.WebResponse = req.GetResponse()
-                Dim sr As New System.IO.StreamReader(resp.GetResponseStream())
-                strReply = sr.ReadToEnd()
-                sr.Close()
-                resp.Close()
+                Using resp As System.Net.WebResponse = req.GetResponse(), sr As New System.IO.StreamReader(resp.GetResponseStream())
+                    strReply = sr.ReadToEnd()
+                    sr.Close()
+                    resp.Close()
+                End Using
                 req = Nothing
             Catch ex As Exception
                 ErMessage = ex.Message

@@ -99,6 +99,8 @@ Partial Public Class DownloaderForm
                 liPos = .FormatConditions.Count
                 .FormatConditions(liPos).ShowValue = True
                 .FormatConditions(liPos).SetFirstPriority()
+                ' The new rule now comes first, ahead of any rule the range already had.
+                liPos = 1
                 With .FormatConditions(1)
                     ' Bar lengths scale from the smallest to the largest value in the range rather
                     ' than from fixed numbers.
@@ -159,9 +161,11 @@ Partial Public Class DownloaderForm
             iPos = 0
 
             With lr
-                iPos = 1
                 .FormatConditions.AddColorScale(3)
+                ' The colour scale is appended after any rule the range already has, then moved first.
+                iPos = .FormatConditions.Count
                 .FormatConditions(iPos).SetFirstPriority()
+                iPos = 1
                 .FormatConditions(iPos).ColorScaleCriteria(1).Type = Excel.XlConditionValueTypes.xlConditionValueLowestValue
                 With .FormatConditions(iPos).ColorScaleCriteria(1).FormatColor
                     .Color = 8109667

@@ -19,7 +19,7 @@ namespace DownloaderXLLibrary
             int nbrow, nbcol, j;
             string NF, NumFormat, rangeW, scell0;
             string rangeClear, rangeHeader, rangeRow, rangeFirstColumn, rangeNinthColumn, rangeDate, rangeConditions;
-            long xlThin = 1L, xlMedium = 2L, xlCenter = -4108L, xlBottom = -4107L, xlAutomatic = -4105L, xlEdgeLeft = 7L, xlEdgeTop = 8L, xlEdgeBottom = 9L, xlEdgeRight = 10L, xlInsideVertical = 11L;
+            long xlThin = 1L, xlMedium = -4138L, xlCenter = -4108L, xlBottom = -4107L, xlAutomatic = -4105L, xlEdgeLeft = 7L, xlEdgeTop = 8L, xlEdgeBottom = 9L, xlEdgeRight = 10L, xlInsideVertical = 11L;
             object WSheet = null;
 
             try

@@ -379,8 +379,7 @@ namespace DownloaderXLLibrary
 
         /// <summary>
         /// Writes one PiFin ticker and advances to the next ticker. Any exception is shown in a
-        /// message box, and in that case indexTicker is not advanced and StartProcess is not
-        /// called.
+        /// message box, and the next ticker is then started all the same.
         /// </summary>
         void InvokePIFINHistoricalData(ref AxdlLibrary.Api.Responses.LoadPIFINHistoricalDataResponse response)
         {
@@ -425,6 +424,8 @@ namespace DownloaderXLLibrary
                 ProjectData.SetProjectError(ex);
                 Interaction.MsgBox(ex.Message, MsgBoxStyle.OkOnly, "DownloaderXL Package");
                 ProjectData.ClearProjectError();
+                ++this.indexTicker;
+                this.StartProcess();
             }
         }
 
@@ -635,6 +636,8 @@ namespace DownloaderXLLibrary
                 ProjectData.SetProjectError(ex);
                 Interaction.MsgBox(ex.Message, MsgBoxStyle.OkOnly, "DownloaderXL Package");
                 ProjectData.ClearProjectError();
+                ++this.indexTicker;
+                StartProcess();
             }
         }
 
@@ -820,7 +823,10 @@ namespace DownloaderXLLibrary
             catch (Exception ex1)
             {
                 ProjectData.SetProjectError(ex1);
+                Interaction.MsgBox(ex1.Message, MsgBoxStyle.OkOnly, "DownloaderXL Package");
                 ProjectData.ClearProjectError();
+                ++indexTicker;
+                StartProcess();
             }
         }
     }

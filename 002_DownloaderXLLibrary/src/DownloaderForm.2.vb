@@ -276,8 +276,8 @@ Partial Public Class DownloaderForm
     ''' </summary>
     ''' <param name="response">Ответ сервера</param>
     Private Sub ProcessPifinHistoricalResponse(ByRef response As LoadPIFINHistoricalDataResponse)
-        ' Any failure is shown in a message box titled by Key_00316. The ticker counter is then
-        ' not advanced and the next ticker is not requested.
+        ' Any failure is shown in a message box titled by Key_00316, and the download then moves
+        ' on to the next ticker.
         Try
             Dim historicalData = response.PIFINHistoricalData
             ' BuildPifinHistoryArray returns Nothing on any internal failure, and that Nothing is
@@ -294,6 +294,8 @@ Partial Public Class DownloaderForm
             ProcessNextTicker()
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.OkOnly, Message.Get(CType("Key_00316", String)))
+            indexTicker += 1
+            ProcessNextTicker()
         End Try
     End Sub
 
@@ -456,6 +458,8 @@ Partial Public Class DownloaderForm
             ProcessNextTicker()
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.OkOnly, Message.Get(CType("Key_00316", String)))
+            indexTicker += 1
+            ProcessNextTicker()
         End Try
     End Sub
 
@@ -607,7 +611,10 @@ Partial Public Class DownloaderForm
                 indexTicker += 1
                 ProcessNextTicker()
             End If
-        Catch ignored As Exception
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.OkOnly, Message.Get(CType("Key_00316", String)))
+            indexTicker += 1
+            ProcessNextTicker()
         End Try
     End Sub
 End Class

@@ -484,8 +484,8 @@ namespace DownloaderXLLibrary
         /// <summary>
         /// Writes one Yahoo options response to a sheet, or a no-data message when both lists are
         /// empty. In every case that completes without an exception it then moves on to the next
-        /// ticker. If an exception is thrown it is swallowed, StartProcess is never reached, and
-        /// the run stops on this ticker.
+        /// ticker. If an exception is thrown it is shown, and the run then moves on to the next
+        /// ticker as well.
         /// </summary>
         private void InvokeYahooOptionsData(ref AxdlLibrary.Api.Responses.LoadYahooOptionsDataResponse response)
         {
@@ -607,7 +607,10 @@ namespace DownloaderXLLibrary
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
+                Interaction.MsgBox(ex.Message, MsgBoxStyle.OkOnly, "DownloaderXL Package");
                 ProjectData.ClearProjectError();
+                indexTicker = checked(indexTicker + 1);
+                StartProcess();
             }
         }
         /// <summary>

@@ -455,11 +455,14 @@ Partial Public Class DownloaderForm
                 End If
             End If
             ' Processes pending window messages so the form stays responsive between tickers. An
-            ' exception above skips these three lines, so this handler then starts no next ticker.
+            ' exception above is shown, and the next ticker is then started from the Catch.
             Application.DoEvents()
             indexTicker += 1
             ProcessNextTicker()
         Catch ex As Exception
+            MsgBox(ex.Message, , StringTable.ia(-635233236))
+            indexTicker += 1
+            ProcessNextTicker()
         End Try
     End Sub
 

@@ -368,7 +368,8 @@ namespace DownloaderXLLibrary
                     while (enumerator.MoveNext())
                     {
                         objShape = RuntimeHelpers.GetObjectValue(enumerator.Current);
-                        if (Operators.ConditionalCompareObjectEqual(NewLateBinding.LateGet(NewLateBinding.LateGet(NewLateBinding.LateGet(NewLateBinding.LateGet(objShape, null, "OLEFormat", new object[] { }, null, null, null), null, "Object", new object[] { }, null, null, null), null, "Chart", new object[] { }, null, null, null), null, "HasTitle", new object[] { }, null, null, null), true, false))
+                        // Only chart shapes are read as charts; pictures and buttons are passed over.
+                        if (Conversions.ToBoolean(NewLateBinding.LateGet(objShape, null, "HasChart", new object[] { }, null, null, null)) && Operators.ConditionalCompareObjectEqual(NewLateBinding.LateGet(NewLateBinding.LateGet(NewLateBinding.LateGet(NewLateBinding.LateGet(objShape, null, "OLEFormat", new object[] { }, null, null, null), null, "Object", new object[] { }, null, null, null), null, "Chart", new object[] { }, null, null, null), null, "HasTitle", new object[] { }, null, null, null), true, false))
                         {
                             if (Operators.ConditionalCompareObjectEqual(NewLateBinding.LateGet(NewLateBinding.LateGet(NewLateBinding.LateGet(NewLateBinding.LateGet(NewLateBinding.LateGet(objShape, null, "OLEFormat", new object[] { }, null, null, null), null, "Object", new object[] { }, null, null, null), null, "Chart", new object[] { }, null, null, null), null, "ChartTitle", new object[] { }, null, null, null), null, "Text", new object[] { }, null, null, null), myChartTitle, false))
                             {

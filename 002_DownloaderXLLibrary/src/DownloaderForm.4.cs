@@ -29,7 +29,7 @@ namespace DownloaderXLLibrary
                 mArray[index].BidCall = mArray[index - 1].BidCall;
                 mArray[index].LastSalePriceCall = mArray[index - 1].LastSalePriceCall;
                 mArray[index].NameCall = mArray[index - 1].NameCall;
-                mArray[index].ChangePut = mArray[index - 1].ChangePut;
+                mArray[index].ChangeCall = mArray[index - 1].ChangeCall;
                 mArray[index].OpenInterestCall = mArray[index - 1].OpenInterestCall;
                 mArray[index].VolumeCall = mArray[index - 1].VolumeCall;
                 // ExpirationDate and Strike are copied up as well, so the sort keys stay with
@@ -45,7 +45,7 @@ namespace DownloaderXLLibrary
             mArray[iCall].BidCall = new Decimal();
             mArray[iCall].LastSalePriceCall = new Decimal();
             mArray[iCall].NameCall = (string)null;
-            mArray[iCall].ChangePut = new Decimal();
+            mArray[iCall].ChangeCall = new Decimal();
             mArray[iCall].OpenInterestCall = new Decimal();
             mArray[iCall].VolumeCall = new Decimal();
         }
@@ -53,8 +53,8 @@ namespace DownloaderXLLibrary
         /// <summary>
         /// Scans forward from iCall for the record with this expiry and strike, relying on the
         /// array being ordered by expiry and then strike. Returns true with iCall at the match; on
-        /// no match returns false, with iCall at the first greater strike of the same expiry, or at
-        /// the slot before the first later expiry.
+        /// no match returns false, with iCall at the first greater strike of the same expiry, at
+        /// the first later expiry, or past the last record.
         /// </summary>
         private bool FindNICall(ref TypeYahooOptions[] mArray, ref int iCall, DateTime ExpirationDate, Decimal Strike)
         {
@@ -81,22 +81,24 @@ namespace DownloaderXLLibrary
                 }
                 else if (DateTime.Compare(mArray[index].ExpirationDate, ExpirationDate) > 0)
                 {
-                    // A later expiry means the date is absent, so iCall points one slot before it;
-                    // if that later expiry is at index 0, iCall becomes -1.
-                    iCall = index - 1;
+                    // A later expiry means the date is absent, so iCall points at that later
+                    // expiry, where moveRecord opens the new slot.
+                    iCall = index;
                     break;
                 }
-                // If the scan reaches the end without a match or a later key, iCall keeps its
-                // starting value.
+                // If the scan reaches the end without a match or a later key, iCall becomes the
+                // slot after the last record.
                 ++index;
             }
+            if (index > num)
+                iCall = index;
             return flag;
         }
 
         /// <summary>
         /// Writes one ticker's history to its own sheet, or an error line when the response has no
         /// rows, then advances indexTicker and calls StartProcess for the next ticker. Any
-        /// exception is swallowed, and in that case StartProcess is not reached.
+        /// exception is shown, and the next ticker is then started the same way.
         /// </summary>
         private void InvokeBtcEData(ref AxdlLibrary.Api.Responses.LoadBtcEDataResponse response)
         {
@@ -152,7 +154,10 @@ namespace DownloaderXLLibrary
             {
                 ProjectData.SetProjectError(ex);
                 Exception exception = ex;
+                Interaction.MsgBox(exception.Message, MsgBoxStyle.OkOnly, "DownloaderXL Package");
                 ProjectData.ClearProjectError();
+                indexTicker = indexTicker + 1;
+                StartProcess();
             }
         }
 

@@ -540,9 +540,9 @@ Partial Public Class DownloaderForm
 
     ''' <summary>
     ''' Scans from cNum for a row with this expiry and strike. Returns True and moves cNum there on
-    ''' an exact match. When it meets the first same-expiry row with a higher strike, cNum becomes
-    ''' that row. When it meets the first later expiry, cNum becomes the row before it. If the scan
-    ''' ends without either, cNum is unchanged.
+    ''' an exact match. When it meets the first same-expiry row with a higher strike, or the first
+    ''' later expiry, cNum becomes that row, where InsertRowAt puts the new row. If the scan ends
+    ''' without either, cNum becomes the row after the last.
     ''' </summary>
     Private Function FindInsertPosition(ByRef yoLC() As OptionRow, ByRef cNum As Integer, ByVal dtExpiry As System.DateTime, ByVal dStrike As Decimal) As Boolean
 
@@ -560,9 +560,10 @@ Partial Public Class DownloaderForm
                     Exit For
                 End If
             ElseIf yoLC(i).Date > dtExpiry Then
-                cNum = i - 1
+                cNum = i
                 Exit For
             End If
+            If i = UBound(yoLC) Then cNum = i + 1
         Next
 
         Return bFound

@@ -119,7 +119,7 @@ namespace DownloaderXLLibrary
 				NewLateBinding.LateSetComplex(MyAxes, null, "Crosses", new object[] { Excel.Constants.xlAutomatic }, null, null, false, true);
 				NewLateBinding.LateSetComplex(MyAxes, null, "AxisBetweenCategories", new object[] { true }, null, null, false, true);
 				NewLateBinding.LateSetComplex(MyAxes, null, "ReversePlotOrder", new object[] { false }, null, null, false, true);
-				NewLateBinding.LateSetComplex(MyAxes, null, "HasMajorGridlines", new object[] { false }, null, null, false, true);
+				NewLateBinding.LateSetComplex(MyAxes, null, "HasMajorGridlines", new object[] { true }, null, null, false, true);
 				NewLateBinding.LateSetComplex(MyAxes, null, "HasMinorGridlines", new object[] { false }, null, null, false, true);
 				object MyBorder = NewLateBinding.LateGet(NewLateBinding.LateGet(MyAxes, null, "MajorGridlines", new object[] { }, null, null, null), null, "Border", new object[] { }, null, null, null);
 				NewLateBinding.LateSetComplex(MyBorder, null, "Weight", new object[] { Excel.XlBorderWeight.xlHairline }, null, null, false, true);
@@ -350,6 +350,8 @@ namespace DownloaderXLLibrary
 				ColorIndexEx = fcRange.FormatConditions.Count;
 				NewLateBinding.LateSetComplex(fcRange.FormatConditions[ColorIndexEx], null, "ShowValue", new object[] { true }, null, null, false, true);
 				NewLateBinding.LateCall(fcRange.FormatConditions[ColorIndexEx], null, "SetFirstPriority", new object[] { }, null, null, null, true);
+				// The new rule now comes first, ahead of any rule the range already had.
+				ColorIndexEx = 1;
 				var FormatConditionsRule = fcRange.FormatConditions[1];
 				NewLateBinding.LateCall(NewLateBinding.LateGet(FormatConditionsRule, null, "MinPoint", new object[] { }, null, null, null), null, "Modify", new object[] { Excel.XlConditionValueTypes.xlConditionValueLowestValue }, new[] { "newtype" }, null, null, true);
 				NewLateBinding.LateCall(NewLateBinding.LateGet(FormatConditionsRule, null, "MaxPoint", new object[] { }, null, null, null), null, "Modify", new object[] { Excel.XlConditionValueTypes.xlConditionValueHighestValue }, new[] { "newtype" }, null, null, true);
@@ -414,10 +416,11 @@ namespace DownloaderXLLibrary
 
 				ColorIndexEx = 0;
 				var fcRange = cRange;
-				ColorIndexEx = 1;
-				// add coloring scale
+				// add coloring scale; it is appended after any rule the range already has, then moved first
 				fcRange.FormatConditions.AddColorScale(3);
+				ColorIndexEx = fcRange.FormatConditions.Count;
 				NewLateBinding.LateCall(fcRange.FormatConditions[ColorIndexEx], null, "SetFirstPriority", new object[] { }, null, null, null, true);
+				ColorIndexEx = 1;
 
 				NewLateBinding.LateSetComplex(NewLateBinding.LateGet(fcRange.FormatConditions[ColorIndexEx], null, "ColorScaleCriteria", new object[] { 1 }, null, null, null), null, "Type", new object[] { Excel.XlConditionValueTypes.xlConditionValueLowestValue }, null, null, false, true);
 				object myType = NewLateBinding.LateGet(NewLateBinding.LateGet(fcRange.FormatConditions[ColorIndexEx], null, "ColorScaleCriteria", new object[] { 1 }, null, null, null), null, "FormatColor", new object[] { }, null, null, null);

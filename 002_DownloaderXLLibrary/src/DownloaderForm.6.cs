@@ -511,7 +511,7 @@ namespace DownloaderXLLibrary
 
                 {
                     var argobj = argwsho.Parent;
-                    NewLateBinding.LateSetComplex(argobj, null, "Top", new object[] { top }, null, null, false, true);
+                    NewLateBinding.LateSetComplex(argobj, null, "Top", new object[] { top + DopTop }, null, null, false, true);
                     NewLateBinding.LateSetComplex(argobj, null, "Left", new object[] { left + width + DopLeft }, null, null, false, true);
                     NewLateBinding.LateSetComplex(argobj, null, "Width", new object[] { WithChart }, null, null, false, true);
                     NewLateBinding.LateSetComplex(argobj, null, "Height", new object[] { HeightChart }, null, null, false, true);

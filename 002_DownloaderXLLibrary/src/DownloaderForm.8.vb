@@ -391,9 +391,9 @@ Partial Public Class DownloaderForm
     Private Sub DeleteShapesNamed(ByRef SheetX As Excel.Worksheet, ByRef descr As String)
         Try
             For Each Shape As Object In SheetX.Shapes
-                ' Only shapes whose chart has a title are compared, and the ones whose title text
-                ' equals descr are deleted.
-                If CallByName(CallByName(CallByName(Shape, StringTable.ia(-635234638), CallType.Get), StringTable.ia(-635234622), CallType.Get), StringTable.ia(-635234603), CallType.Get).HasTitle = True Then
+                ' Only chart shapes whose chart has a title are compared, and the ones whose title
+                ' text equals descr are deleted; pictures and buttons are passed over.
+                If Shape.HasChart AndAlso CallByName(CallByName(CallByName(Shape, StringTable.ia(-635234638), CallType.Get), StringTable.ia(-635234622), CallType.Get), StringTable.ia(-635234603), CallType.Get).HasTitle = True Then
                     If CallByName(CallByName(CallByName(CallByName(CallByName(Shape, StringTable.ia(-635234638), CallType.Get), StringTable.ia(-635234622), CallType.Get), StringTable.ia(-635234603), CallType.Get), StringTable.ia(-635234583), CallType.Get), StringTable.ia(-635234568), CallType.Get) = descr Then
                         Shape.Delete()
                     End If

@@ -976,6 +976,8 @@ namespace DownloaderXLLibrary
                 Exception exprojectError = ex;
                 Interaction.MsgBox(exprojectError.Message, MsgBoxStyle.OkOnly, "DownloaderXL Package");
                 ProjectData.ClearProjectError();
+                indexTicker = checked(indexTicker + 1);
+                StartProcess();
             }
         }
     }

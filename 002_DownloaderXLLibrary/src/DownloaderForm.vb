@@ -926,6 +926,8 @@ Partial Public Class DownloaderForm
 
         Catch exception As Exception
             MsgBox(exception.Message, , StringTable.ia(-635233236))
+            indexTicker = indexTicker + 1
+            ProcessNextTicker()
         End Try
 
 

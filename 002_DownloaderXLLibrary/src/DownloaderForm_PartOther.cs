@@ -407,8 +407,8 @@ namespace DownloaderXLLibrary
             try
             {
                 object result = null;
-                // With no calls, maxcnt is -1 and mArray is empty. The first put then reads
-                // mArray[0], which throws, and the method returns null.
+                // With no calls, maxcnt is -1 and mArray is empty. Each put then gets a row of
+                // its own, as does every put left once cnt has passed the last row.
                 int maxcnt = checked(data.CallOptions.Count() - 1);
                 var mArray = new TypeYahooOptions[checked(maxcnt + 1)];
                 int cnt = -1;
@@ -433,7 +433,7 @@ namespace DownloaderXLLibrary
                     // cnt is the call row the next put is compared with and j is the row the put
                     // is written to. When the expiration and strike both match, the put joins that
                     // row and both indexes move on by one.
-                    if (DateTime.Compare(mArray[cnt].ExpirationDate, ((CBOEOption)option).ExpirationDate) == 0)
+                    if (cnt <= maxcnt && DateTime.Compare(mArray[cnt].ExpirationDate, ((CBOEOption)option).ExpirationDate) == 0)
                     {
                         if (Decimal.Compare(mArray[cnt].Strike, ((CBOEOption)option).Strike) == 0)
                         {
@@ -506,7 +506,7 @@ namespace DownloaderXLLibrary
                             j = checked(j + 1);
                         }
                     }
-                    else if (DateTime.Compare(mArray[cnt].ExpirationDate, ((CBOEOption)option).ExpirationDate) < 0)
+                    else if (cnt <= maxcnt && DateTime.Compare(mArray[cnt].ExpirationDate, ((CBOEOption)option).ExpirationDate) < 0)
                     {
                         cnt = checked(cnt + 1);
                         if (FindNICall(ref mArray, ref cnt, ((CBOEOption)option).ExpirationDate, ((CBOEOption)option).Strike))
@@ -541,8 +541,8 @@ namespace DownloaderXLLibrary
                     }
                     else
                     {
-                        // The put's expiration is earlier than the current row's, so a row is
-                        // inserted in front of it. cnt does not move.
+                        // The put's expiration is earlier than the current row's, or cnt is past
+                        // the last row, so a row is inserted at cnt. cnt does not move.
                         maxcnt = checked(maxcnt + 1);
                         moveRecord(ref mArray, ref cnt, maxcnt);
                         j = cnt;

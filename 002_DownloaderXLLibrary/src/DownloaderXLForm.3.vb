@@ -377,17 +377,18 @@ Partial Public Class DownloaderXLForm
                     Else
                         mCurrentCultureMatch = EnumCultureMatch.Language
                     End If
-
-                    ' A later folder replaces the current choice only with a strictly higher
-                    ' EnumCultureMatch value, so on ties the first folder found wins. This relies
-                    ' on the enum values rising with match quality.
-                    If mCurrentCultureMatch > mCultureMatch Then
-                        mCultureMatch = mCurrentCultureMatch
-                        Me._bestCultureIndex = mIndexCulture
-                    End If
-
-                    mIndexCulture = mIndexCulture + 1
                 End If
+
+                ' A later folder replaces the current choice only with a strictly higher
+                ' EnumCultureMatch value, so on ties the first folder found wins. This relies
+                ' on the enum values rising with match quality. The index counts every listed
+                ' folder, so it is the folder's position in the combo.
+                If mCurrentCultureMatch > mCultureMatch Then
+                    mCultureMatch = mCurrentCultureMatch
+                    Me._bestCultureIndex = mIndexCulture
+                End If
+
+                mIndexCulture = mIndexCulture + 1
             Catch ex As Exception
                 ' Угадывание не получилось
             End Try

@@ -197,6 +197,7 @@ Partial Public Class DownloaderXLForm
         ' The dialog splits option tickers at the separator it reads from the settings.
         AppConfig.MySettingsXLFactory.SeparatorForOption = TickerTextBox.Text
         dlgf.ShowDialog()
+        dlgf.Dispose()
         dlgf = Nothing
         '
         Me.Close()
@@ -290,21 +291,21 @@ Partial Public Class DownloaderXLForm
                 '
                 If StrComp(sheetName, xlNamePropertyWorksheet, CompareMethod.Text) = 0 Then
                     '---------------------------
-                    xlWorkShitActive = xlsheet.Item(i).ToString
+                    xlWorkShitActive = xlsheet.Item(i).CodeName
                     '--------------------------------
                     If String.IsNullOrEmpty(xlWorkShitActive) Then
-                        ' If the sheet's string form comes back empty, one blank line is inserted
-                        ' at the top of the sheet's VBA code module and then deleted, which leaves
-                        ' the module text as it was, and the value is read again. This needs
+                        ' If the sheet's code name comes back empty, one blank line is inserted
+                        ' at the top of the workbook's VBA code module and then deleted, which
+                        ' leaves the module text as it was, and the value is read again. This needs
                         ' programmatic access to the workbook's VBA project.
-                        With MyExcelProperties.MyExcel.ActiveWorkbook.VBProject.VBComponents.Item(xlNamePropertyWorksheet).CodeModule()
+                        With MyExcelProperties.MyExcel.ActiveWorkbook.VBProject.VBComponents.Item(MyExcelProperties.MyExcel.ActiveWorkbook.CodeName).CodeModule()
                             '
                             .InsertLines(1, " ")
                             .DeleteLines(1, 1)
                             '
                         End With
                         '--------------------------------
-                        xlWorkShitActive = xlsheet.Item(i).ToString
+                        xlWorkShitActive = xlsheet.Item(i).CodeName
                         '--------------------------
                     End If
                     '--------------------

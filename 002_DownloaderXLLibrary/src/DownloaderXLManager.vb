@@ -833,6 +833,7 @@ L0:
                 .FormLocationValue = LocationDownloaderForm
                 .ShowDialog()
             End With
+            newForm.Dispose()
             newForm = Nothing
         Catch ex As Exception
         End Try
@@ -878,6 +879,7 @@ L0:
                 .FormLocationValue = LocationDownloaderForm
                 .ShowDialog()
             End With
+            newForm.Dispose()
             newForm = Nothing
         Catch ex As Exception
         End Try
@@ -917,6 +919,7 @@ L0:
                 .ShowDialog()
 
             End With
+            newForm.Dispose()
             newForm = Nothing
         Catch ex As Exception
         End Try
@@ -988,6 +991,7 @@ L0:
         Dim regKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\" & GroupNameProduct & "\Update")
         If Not regKey Is Nothing Then
             Dim result As String = CStr(regKey.GetValue("PathDowloandFiles"))
+            regKey.Close()
             If Not String.IsNullOrEmpty(result) Then
                 Return result
             Else

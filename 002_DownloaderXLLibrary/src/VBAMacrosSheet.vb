@@ -120,11 +120,11 @@ Namespace DownloaderXLLibrary
             Try
                 Dim Macros__Dividends As String
                 Macros__Dividends = Nothing
-                ' The sub name is the prefix, the ticker and the unpadded year, month and day
-                ' (ChangeCoding drops the space between them). Calling again on the same day with
+                ' The sub name is the prefix, the ticker and the date as yyyyMMdd (ChangeCoding
+                ' drops the space between them). Calling again on the same day with
                 ' the same ticker gives the same name, and InsertMacroCode then replaces the
                 ' earlier macro instead of adding a second one.
-                MacrosModuleName = Me.ChangeCoding(MacrosModuleNameA1 & " " & TickerName & "" & Now().Year & "" & Now().Month & "" & Now().Day)
+                MacrosModuleName = Me.ChangeCoding(MacrosModuleNameA1 & " " & TickerName & "" & Format(Now(), "yyyyMMdd"))
 
                 parm1 = Nothing
                 parm2 = Nothing
@@ -135,6 +135,7 @@ Namespace DownloaderXLLibrary
                 Macros__Dividends = "Sub " & MacrosModuleName & "()" & vbCrLf & _
                        "  Dim sStr as String" & vbCrLf & _
                        "  Dim sSheetName as String" & vbCrLf & _
+                       "  Dim sMaURL, nTable, nTableParam, sUserSheet" & vbCrLf & _
                        "  Application.DisplayAlerts = False" & vbCrLf & _
                        " sStr = " & Chr(34) & "'" & VbaText(TickerName) & ";  Data loaded " & Now.Date & "  " & TimeOfDay() & ";  " & Chr(34) & _
                        " &" & Chr(34) & "  " & NameDataCource & ";  " & Chr(34) & _
@@ -147,7 +148,8 @@ Namespace DownloaderXLLibrary
                 "  sMaURL = """ & VbaText(_addressOutput) & """" & vbCrLf & _
                 "  nTable = " & Me.WebRequest & vbCrLf & "  nTableParam = " & Me.StyleTableExcel & vbCrLf & _
                 "  sUserSheet = """ & VbaText(SheetName) & """" & vbCrLf & _
-                "  MyModule_URL(sStr ,sSheetName ,sMaURL, nTable, nTableParam)" & vbCrLf
+                "  Call MyModule_URL(sStr ,sSheetName ,sMaURL, nTable, nTableParam)" & vbCrLf & _
+                "End Sub" & vbCrLf
 
                 InsertMacroCode(Macros__Dividends, SheetName, MacrosModuleName)
 
@@ -165,13 +167,14 @@ Namespace DownloaderXLLibrary
             Try
                 Dim Macros__Dividends As String
                 Macros__Dividends = Nothing
-                MacrosModuleName = Me.ChangeCoding(MacrosModuleNameA1 & " " & TickerName & "" & Now().Year & "" & Now().Month & "" & Now().Day)
+                MacrosModuleName = Me.ChangeCoding(MacrosModuleNameA1 & " " & TickerName & "" & Format(Now(), "yyyyMMdd"))
 
                 parm1 = Nothing
                 parm2 = Nothing
                 Macros__Dividends = "Sub " & MacrosModuleName & "()" & vbCrLf & _
                        "  Dim sStr as String" & vbCrLf & _
                        "  Dim sSheetName as String" & vbCrLf & _
+                       "  Dim sMaURL, nTable, nTableParam, sUserSheet, nOption" & vbCrLf & _
                        "  Application.DisplayAlerts = False" & vbCrLf & _
                        "  sStr = " & Chr(34) & "'" & VbaText(TickerName) & ";  Data loaded " & Now().Date & "  " & TimeOfDay() & ";  " & Chr(34) & _
                        " &" & Chr(34) & "  " & NameDataCource & ";  " & Chr(34) & vbCrLf
@@ -181,7 +184,8 @@ Namespace DownloaderXLLibrary
                 "  sMaURL = """ & CType(Me.WebRequest, Integer) & """" & vbCrLf & _
                 "  nTable = ""'" & VbaText(_addressOutput) & """" & vbCrLf & "  nTableParam = " & CType(Me.StyleTableExcel, Integer) & vbCrLf & _
                 "  sUserSheet = """ & VbaText(SheetName) & """" & vbCrLf & _
-                "  nOption = " & CType(Me.typeViewOptions, Integer) & vbCrLf
+                "  nOption = " & CType(Me.typeViewOptions, Integer) & vbCrLf & _
+                "End Sub" & vbCrLf
 
                 InsertMacroCode(Macros__Dividends, SheetName, MacrosModuleName)
 
@@ -195,15 +199,16 @@ Namespace DownloaderXLLibrary
             Try
                 Dim Macros__Dividends As String
                 Macros__Dividends = Nothing
-                MacrosModuleName = Me.ChangeCoding(MacrosModuleNameA1 & " " & TickerName & "" & Now().Year & "" & Now().Month & "" & Now().Day)
+                MacrosModuleName = Me.ChangeCoding(MacrosModuleNameA1 & " " & TickerName & "" & Format(Now(), "yyyyMMdd"))
                 parm1 = Nothing
                 parm2 = Nothing
                 Macros__Dividends = "Sub " & MacrosModuleName & "()" & vbCrLf & _
                        "  Dim sStr as String" & vbCrLf & _
+                       "  Dim sSheetName, sMaURL, nTable, nTableParam, nOption" & vbCrLf & _
                        "  Application.DisplayAlerts = False" & vbCrLf & _
                        "   sStr = " & Chr(34) & "'" & VbaText(TickerName) & ";  Data loaded " & Now().Date & "  " & TimeOfDay() & ";  " & Chr(34) & _
                        " &" & Chr(34) & "  " & NameDataCource & ";  " & Chr(34) & _
-                       " &" & Chr(34) & " Periodicity: " & VbaText(periodicity) & ";" & Chr(34) & vbCrLf
+                       " &" & Chr(34) & " Periodicity: " & VbaText(periodicity) & ";" & Chr(34)
 
                 ' With DateRange set, the explicit start and end dates are stored. Otherwise only
                 ' the span in days is stored, so a start and an end 30 days apart give "Range of
@@ -228,7 +233,8 @@ Namespace DownloaderXLLibrary
                 "  sSheetName  =""" & VbaText(TickerName) & """" & vbCrLf & _
                 "  sMaURL = """ & CType(Me.WebRequest, Integer) & """" & vbCrLf & _
                 "  nTable = """ & parm2 & """" & vbCrLf & "  nTableParam = """ & VbaText(_addressOutput) & """" & vbCrLf & _
-                "  nOption = """ & VbaText(SheetName) & """" & vbCrLf
+                "  nOption = """ & VbaText(SheetName) & """" & vbCrLf & _
+                "End Sub" & vbCrLf
 
                 InsertMacroCode(Macros__Dividends, SheetName, MacrosModuleName)
 
@@ -387,10 +393,11 @@ Namespace DownloaderXLLibrary
                 CurSheetName = shsColl(vari).Name
                 If StrComp(ModuleName, CurSheetName, CompareMethod.Text) = 0 Then
                     strSheetName = shsColl.Item(vari).CodeName.ToString
-                    ' An empty CodeName is refreshed by inserting and then deleting one line,
-                    ' which leaves the module text unchanged, and is then read again.
+                    ' An empty CodeName is refreshed by inserting and then deleting one line in
+                    ' the workbook's own module, which leaves its text unchanged, and is then read
+                    ' again.
                     If String.IsNullOrEmpty(strSheetName) Then
-                        With MyExcelProperties.MyExcel.ActiveWorkbook.VBProject.VBComponents.Item(CurSheetName).CodeModule
+                        With MyExcelProperties.MyExcel.ActiveWorkbook.VBProject.VBComponents.Item(MyExcelProperties.MyExcel.ActiveWorkbook.CodeName).CodeModule
                             .InsertLines(1, MacrosModuleNameA1)
                             .DeleteLines(1, 1)
                         End With
@@ -436,7 +443,7 @@ Namespace DownloaderXLLibrary
                 CurSheetName = shsColl(vari).Name
                 strSheetName = shsColl.Item(vari).CodeName.ToString
                 If String.IsNullOrEmpty(strSheetName) Then
-                    With MyExcelProperties.MyExcel.ActiveWorkbook.VBProject.VBComponents.Item(CurSheetName).CodeModule
+                    With MyExcelProperties.MyExcel.ActiveWorkbook.VBProject.VBComponents.Item(MyExcelProperties.MyExcel.ActiveWorkbook.CodeName).CodeModule
                         .InsertLines(1, MacrosModuleNameA1)
                         .DeleteLines(1, 1)
                     End With

@@ -115,8 +115,9 @@ Public Class DownloaderXLPackageRibbon
                 ' A folder name that is not a culture throws here; i is not advanced, so the
                 ' next valid folder takes that slot.
                 Dim c As New CultureInfo(len)
-                ' Only the two items made in the designer exist; each valid culture folder
-                ' fills the next one by position.
+                ' Each valid culture folder fills the next item by position; past the two items
+                ' made in the designer, a new one is added for it.
+                If i >= cboxLanguage.Items.Count Then cboxLanguage.Items.Add(Globals.Factory.GetRibbonFactory().CreateRibbonDropDownItem)
                 cboxLanguage.Items.Item(i).Label = c.EnglishName
                 cboxLanguage.Items.Item(i).Tag = c
 

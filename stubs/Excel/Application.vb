@@ -121,11 +121,13 @@ Namespace Microsoft.Office.Interop.Excel
         Friend Sub New(app As ApplicationClass, name As String)
             Me.App = app
             Me.Name = name
-            Components.Add("ThisWorkbook")
+            Components.Add(CodeName)
             AddWorksheet()
         End Sub
 
         Public ReadOnly Property Name As String Implements Workbook.Name
+        ''' <summary>The name of the workbook's own code module.</summary>
+        Public ReadOnly Property CodeName As String = "ThisWorkbook" Implements Workbook.CodeName
         Public ReadOnly Property VBProject As VBProject = New VBProjectClass() Implements Workbook.VBProject
 
         Public ReadOnly Property Worksheets As Sheets Implements Workbook.Worksheets

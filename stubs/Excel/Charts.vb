@@ -402,6 +402,9 @@ Namespace Microsoft.Office.Interop.Excel
             _holder = holder
         End Sub
 
+        ''' <summary>Every shape here holds a chart.</summary>
+        Public ReadOnly Property HasChart As MsoTriState = MsoTriState.msoTrue
+
         Public ReadOnly Property OLEFormat As OLEFormat
             Get
                 Return New OLEFormat(_holder)

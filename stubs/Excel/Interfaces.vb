@@ -39,6 +39,7 @@ Namespace Microsoft.Office.Interop.Excel
     <ComImport, Guid("3C9A7E10-5B2D-4F00-8E61-000000000003")>
     Public Interface Workbook
         ReadOnly Property Name As String
+        ReadOnly Property CodeName As String
         ReadOnly Property VBProject As Microsoft.Vbe.Interop.VBProject
         ReadOnly Property Worksheets As Sheets
         ReadOnly Property ActiveSheet As Object
