@@ -205,6 +205,19 @@ Public Class DownloadTests
     End Sub
 
     <Fact>
+    Public Sub TheActiveSheetChoiceReportsItsHiddenMemberNameForEachTickerAndGoesOn()
+        Dim sources = {M.TypeWebRequest.WebYahooServer, M.TypeWebRequest.WebGoogleServer, M.TypeWebRequest.WebPiFinServer, M.TypeWebRequest.WebYahooServerDividends}
+        For Each source In sources
+            Window({"MSFT", "IBM"}, source, M.CreateSheet.ActiveSheet)
+        Next
+        ' The active sheet's name is read through a hidden member name (""): each ticker reports it, then the next one starts.
+        Assert.Equal(8, Messages.Count)
+        Assert.DoesNotContain("hung", Messages)
+        Assert.Equal(sources.SelectMany(Function(s) {"MSFT 1/2", "IBM 2/2"}), Progress)
+        Assert.Equal({"Sheet1"}, Names())
+    End Sub
+
+    <Fact>
     Public Sub AFailedAnEmptyAndATimedOutTickerEachGiveOneRedLine()
         Window({"NOPE", "EMPTY", "MSFT"}, M.TypeWebRequest.WebYahooServer, M.CreateSheet.NewSheet)
         Silent(300)

@@ -143,24 +143,30 @@ Partial Public Class DownloaderForm
     ''' </summary>
     ''' <param name="response">Ответ сервера с историческими данными</param>
     Private Sub ProcessGoogleHistoricalResponse(ByRef response As LoadGoogleHistoricalDataResponse)
-        ' There is no Try in this handler, so an exception reaches the caller and the next ticker
-        ' is not requested from here.
-        Dim arr = CType(BuildGoogleHistoryArray(response.HistoricalData), Object(,))
-        Dim buf = ResolveSheetName(response.HistoricalData.TickerName)
-        ' The macro sheet is created for the resolved sheet name, and only in append mode.
-        If _appendToSheet Then CreateMacrosSheet(buf, response.HistoricalData.TickerName)
-        Dim nameSheet =
-            Message.Get("Key_00302") & response.HistoricalData.TickerName & Message.Get("TextSheetAdd") &
-            FormatDateTime(Now(), DateFormat.GeneralDate) & Message.Get("TextSheetAddend2") & NameDataCource
-        WriteDataToSheet(buf, arr, addressOutput, nameSheet, Nothing, Nothing, Nothing, False)
-        ' Lets pending window messages run after the sheet write and before the next request
-        ' starts.
-        Application.DoEvents()
-        ' indexTicker must be advanced before ProcessNextTicker so the following ticker is chosen.
-        ' Each response handler starts the next download, and this chain walks through all
-        ' tickers.
-        indexTicker += 1
-        ProcessNextTicker()
+        ' Any failure is shown in a message box titled by Key_00316, and the download then moves
+        ' on to the next ticker.
+        Try
+            Dim arr = CType(BuildGoogleHistoryArray(response.HistoricalData), Object(,))
+            Dim buf = ResolveSheetName(response.HistoricalData.TickerName)
+            ' The macro sheet is created for the resolved sheet name, and only in append mode.
+            If _appendToSheet Then CreateMacrosSheet(buf, response.HistoricalData.TickerName)
+            Dim nameSheet =
+                Message.Get("Key_00302") & response.HistoricalData.TickerName & Message.Get("TextSheetAdd") &
+                FormatDateTime(Now(), DateFormat.GeneralDate) & Message.Get("TextSheetAddend2") & NameDataCource
+            WriteDataToSheet(buf, arr, addressOutput, nameSheet, Nothing, Nothing, Nothing, False)
+            ' Lets pending window messages run after the sheet write and before the next request
+            ' starts.
+            Application.DoEvents()
+            ' indexTicker must be advanced before ProcessNextTicker so the following ticker is chosen.
+            ' Each response handler starts the next download, and this chain walks through all
+            ' tickers.
+            indexTicker += 1
+            ProcessNextTicker()
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.OkOnly, Message.Get(CType("Key_00316", String)))
+            indexTicker += 1
+            ProcessNextTicker()
+        End Try
     End Sub
 
     ''' <summary>
