@@ -57,7 +57,7 @@ Public Class DownloadTests
         Run(download)
     End Sub
 
-    ''' <summary>The dialog as the main window's Download button builds and shows it (DownloaderXLForm.4.vb).</summary>
+    ''' <summary>The dialog as the main window's Download button builds and shows it (DownloaderXLForm.Download.vb).</summary>
     Private Sub Window(tickers As String(), source As M.TypeWebRequest, sheets As M.CreateSheet, Optional chart As Boolean = False, Optional cancel As Boolean = False)
         Dim f As New DownloaderForm
         f.FormLocationValue = New Point(0, 150)
