@@ -22,19 +22,19 @@ Partial Public Class DownloaderForm
                 If Not .SeriesCollection(4) Is Nothing Then
                     ' The trendline object is reached through late-bound property lookups on the
                     ' chosen series.
-                    Trendline = CallByName(CallByName(.SeriesCollection(4), StringTable.ia(-635234327), CallType.Get), StringTable.ia(-635234112), CallType.Get)
+                    Trendline = CallByName(CallByName(.SeriesCollection(4), StringTable.GetString(-635234327), CallType.Get), StringTable.GetString(-635234112), CallType.Get)
                 Else
-                    Trendline = CallByName(CallByName(.SeriesCollection(1), StringTable.ia(-635234327), CallType.Get), StringTable.ia(-635234112), CallType.Get)
+                    Trendline = CallByName(CallByName(.SeriesCollection(1), StringTable.GetString(-635234327), CallType.Get), StringTable.GetString(-635234112), CallType.Get)
                 End If
             Else
                 If .SeriesCollection(Type.Missing).Count >= 3 Then
                     If Not .SeriesCollection(3) Is Nothing Then
-                        Trendline = CallByName(CallByName(.SeriesCollection(3), StringTable.ia(-635234327), CallType.Get), StringTable.ia(-635234112), CallType.Get)
+                        Trendline = CallByName(CallByName(.SeriesCollection(3), StringTable.GetString(-635234327), CallType.Get), StringTable.GetString(-635234112), CallType.Get)
                     Else
-                        Trendline = CallByName(CallByName(.SeriesCollection(1), StringTable.ia(-635234327), CallType.Get), StringTable.ia(-635234112), CallType.Get)
+                        Trendline = CallByName(CallByName(.SeriesCollection(1), StringTable.GetString(-635234327), CallType.Get), StringTable.GetString(-635234112), CallType.Get)
                     End If
                 Else
-                    Trendline = CallByName(CallByName(.SeriesCollection(1), StringTable.ia(-635234327), CallType.Get), StringTable.ia(-635234112), CallType.Get)
+                    Trendline = CallByName(CallByName(.SeriesCollection(1), StringTable.GetString(-635234327), CallType.Get), StringTable.GetString(-635234112), CallType.Get)
                 End If
             End If
         End With
@@ -150,11 +150,11 @@ Partial Public Class DownloaderForm
                 With valueAxis
                     ' The value-axis label font is recoloured only when this late-bound flag is
                     ' true.
-                    If CBool(CallByName(valueAxis, StringTable.ia(-635234312), CallType.Get)) Then
-                        Dim labelFont As Object = CallByName(valueAxis, StringTable.ia(-635234368), CallType.Get).Font
+                    If CBool(CallByName(valueAxis, StringTable.GetString(-635234312), CallType.Get)) Then
+                        Dim labelFont As Object = CallByName(valueAxis, StringTable.GetString(-635234368), CallType.Get).Font
                         labelFont.Color = colorID
-                        CallByName(labelFont, StringTable.ia(-635234798), CallType.Let, True)
-                        CallByName(labelFont, StringTable.ia(-635233846), CallType.Let, True)
+                        CallByName(labelFont, StringTable.GetString(-635234798), CallType.Let, True)
+                        CallByName(labelFont, StringTable.GetString(-635233846), CallType.Let, True)
                         labelFont = Nothing
                     End If
                     If .HasTitle Then
@@ -193,7 +193,7 @@ Partial Public Class DownloaderForm
                 End If
             End With
         Catch ex As Exception
-            MsgBox(ex.Message, MsgBoxStyle.Critical, StringTable.ia(-635233236))
+            MsgBox(ex.Message, MsgBoxStyle.Critical, StringTable.GetString(-635233236))
         End Try
     End Sub
 
@@ -295,47 +295,47 @@ Partial Public Class DownloaderForm
                     Find = CStr(SheetX.Cells(FirstColorRowEnd, PointColumn).Value)
                     ' When two columns carry the same header, the one further right overwrites the
                     ' earlier triplet.
-                    If Find = StringTable.ia(-635232341) Then
+                    If Find = StringTable.GetString(-635232341) Then
                         FirstPoint(0) = FirstColorRowEnd
                         FirstPoint(1) = cellBeginRange
                         FirstPoint(2) = PointColumn
                     End If
-                    If Find = StringTable.ia(-635234714) Then
+                    If Find = StringTable.GetString(-635234714) Then
                         FirstColorRowBeginP(0) = FirstColorRowEnd
                         FirstColorRowBeginP(1) = cellBeginRange
                         FirstColorRowBeginP(2) = PointColumn
                     End If
-                    If Find = StringTable.ia(-635232315) Then
+                    If Find = StringTable.GetString(-635232315) Then
                         SecondPoint(0) = FirstColorRowEnd
                         SecondPoint(1) = cellBeginRange
                         SecondPoint(2) = PointColumn
                     End If
-                    If Find = StringTable.ia(-635232294) Then
+                    If Find = StringTable.GetString(-635232294) Then
                         ThirdPoint(0) = FirstColorRowEnd
                         ThirdPoint(1) = cellBeginRange
                         ThirdPoint(2) = PointColumn
                     End If
-                    If Find = StringTable.ia(-635232273) Then
+                    If Find = StringTable.GetString(-635232273) Then
                         FirstLineFindP(0) = FirstColorRowEnd
                         FirstLineFindP(1) = cellBeginRange
                         FirstLineFindP(2) = PointColumn
                     End If
-                    If Find = StringTable.ia(-635232283) Then
+                    If Find = StringTable.GetString(-635232283) Then
                         SecondLineFindP(0) = FirstColorRowEnd
                         SecondLineFindP(1) = cellBeginRange
                         SecondLineFindP(2) = PointColumn
                     End If
-                    If Find = StringTable.ia(-635232263) Then
+                    If Find = StringTable.GetString(-635232263) Then
                         ThirdLineFindP(0) = FirstColorRowEnd
                         ThirdLineFindP(1) = cellBeginRange
                         ThirdLineFindP(2) = PointColumn
                     End If
-                    If Find = StringTable.ia(-635232746) Then
+                    If Find = StringTable.GetString(-635232746) Then
                         SecondColorRowBeginP(0) = FirstColorRowEnd
                         SecondColorRowBeginP(1) = cellBeginRange
                         SecondColorRowBeginP(2) = PointColumn
                     End If
-                    If Find = StringTable.ia(-635232698) Then
+                    If Find = StringTable.GetString(-635232698) Then
                         ThirdColorRowBeginP(0) = FirstColorRowEnd
                         ThirdColorRowBeginP(1) = cellBeginRange
                         ThirdColorRowBeginP(2) = PointColumn
@@ -354,7 +354,7 @@ Partial Public Class DownloaderForm
             Return result
         Catch ex As Exception
             ' After an error the function returns Nothing rather than the array.
-            MsgBox(ex.Message, MsgBoxStyle.OkOnly, StringTable.ia(-635233236))
+            MsgBox(ex.Message, MsgBoxStyle.OkOnly, StringTable.GetString(-635233236))
         End Try
     End Function
 
@@ -370,7 +370,7 @@ Partial Public Class DownloaderForm
                 .HasSeriesLines = Var
             End With
         Catch ex As Exception
-            MsgBox(ex.Message, MsgBoxStyle.OkOnly, StringTable.ia(-635233236))
+            MsgBox(ex.Message, MsgBoxStyle.OkOnly, StringTable.GetString(-635233236))
         End Try
     End Function
 
@@ -384,7 +384,7 @@ Partial Public Class DownloaderForm
                 Next
             End If
         Catch ex As Exception
-            MsgBox(ex.Message, MsgBoxStyle.OkOnly, StringTable.ia(-635233236))
+            MsgBox(ex.Message, MsgBoxStyle.OkOnly, StringTable.GetString(-635233236))
         End Try
     End Sub
 
@@ -393,14 +393,14 @@ Partial Public Class DownloaderForm
             For Each Shape As Object In SheetX.Shapes
                 ' Only chart shapes whose chart has a title are compared, and the ones whose title
                 ' text equals descr are deleted; pictures and buttons are passed over.
-                If Shape.HasChart AndAlso CallByName(CallByName(CallByName(Shape, StringTable.ia(-635234638), CallType.Get), StringTable.ia(-635234622), CallType.Get), StringTable.ia(-635234603), CallType.Get).HasTitle = True Then
-                    If CallByName(CallByName(CallByName(CallByName(CallByName(Shape, StringTable.ia(-635234638), CallType.Get), StringTable.ia(-635234622), CallType.Get), StringTable.ia(-635234603), CallType.Get), StringTable.ia(-635234583), CallType.Get), StringTable.ia(-635234568), CallType.Get) = descr Then
+                If Shape.HasChart AndAlso CallByName(CallByName(CallByName(Shape, StringTable.GetString(-635234638), CallType.Get), StringTable.GetString(-635234622), CallType.Get), StringTable.GetString(-635234603), CallType.Get).HasTitle = True Then
+                    If CallByName(CallByName(CallByName(CallByName(CallByName(Shape, StringTable.GetString(-635234638), CallType.Get), StringTable.GetString(-635234622), CallType.Get), StringTable.GetString(-635234603), CallType.Get), StringTable.GetString(-635234583), CallType.Get), StringTable.GetString(-635234568), CallType.Get) = descr Then
                         Shape.Delete()
                     End If
                 End If
             Next
         Catch ex As Exception
-            MsgBox(ex.Message, MsgBoxStyle.OkOnly, StringTable.ia(-635233236))
+            MsgBox(ex.Message, MsgBoxStyle.OkOnly, StringTable.GetString(-635233236))
         End Try
     End Sub
 

@@ -59,7 +59,7 @@ Partial Public Class DownloaderForm
             Titoloprov = Nothing
             ' TitoloKey is both the volume chart title and the name passed to DeleteShapesNamed
             ' before the volume chart is rebuilt.
-            TitoloKey = Still & StringTable.ia(-635233692)
+            TitoloKey = Still & StringTable.GetString(-635233692)
             indexChar = 0
             ThemeforeColor = MsoThemeColorIndex.msoThemeColorAccent1
             ThemeforeColorChar = MsoThemeColorIndex.msoThemeColorBackground1
@@ -84,7 +84,7 @@ Partial Public Class DownloaderForm
             ' Every interval comparison below runs on this upper-cased value.
             IntervalV = UCase(IntervalV)
 
-            Dim cellName As Object = ReadHeaderPositions(Still & StringTable.ia(-635233676) & IntervalV & StringTable.ia(-635233891), DataName, Decimal2)
+            Dim cellName As Object = ReadHeaderPositions(Still & StringTable.GetString(-635233676) & IntervalV & StringTable.GetString(-635233891), DataName, Decimal2)
             ' wksAppend is passed ByRef, so when Nothing it is replaced by the active sheet and
             ' the caller receives that sheet as well.
             If wksAppend Is Nothing Then
@@ -95,24 +95,24 @@ Partial Public Class DownloaderForm
             ' HLC and OHLC keep the name returned by ReadHeaderPositions. Other intervals build it
             ' from Still and the same suffix their title uses below.
             Select Case IntervalV
-                Case StringTable.ia(-635233757)
+                Case StringTable.GetString(-635233757)
                     RowName = cellName(0)
-                Case StringTable.ia(-635233746)
+                Case StringTable.GetString(-635233746)
                     RowName = cellName(0)
                 Case Else
-                    If IntervalV = StringTable.ia(-635233653) Or IntervalV = StringTable.ia(-635232412) Then
-                        RowName = Still & StringTable.ia(-635233636)
+                    If IntervalV = StringTable.GetString(-635233653) Or IntervalV = StringTable.GetString(-635232412) Then
+                        RowName = Still & StringTable.GetString(-635233636)
                     End If
-                    If IntervalV = StringTable.ia(-635233618) Or IntervalV = StringTable.ia(-635232388) Then
-                        RowName = Still & StringTable.ia(-635233601)
+                    If IntervalV = StringTable.GetString(-635233618) Or IntervalV = StringTable.GetString(-635232388) Then
+                        RowName = Still & StringTable.GetString(-635233601)
                     End If
-                    If IntervalV = StringTable.ia(-635233615) Or IntervalV = StringTable.ia(-635232396) Then
-                        RowName = Still & StringTable.ia(-635233597)
+                    If IntervalV = StringTable.GetString(-635233615) Or IntervalV = StringTable.GetString(-635232396) Then
+                        RowName = Still & StringTable.GetString(-635233597)
                     End If
-                    If IntervalV = StringTable.ia(-635233578) Or IntervalV = StringTable.ia(-635232372) Then
-                        RowName = Still & StringTable.ia(-635233562)
+                    If IntervalV = StringTable.GetString(-635233578) Or IntervalV = StringTable.GetString(-635232372) Then
+                        RowName = Still & StringTable.GetString(-635233562)
                     End If
-                    If IntervalV = StringTable.ia(-635233545) Or IntervalV = StringTable.ia(-635232690) Then
+                    If IntervalV = StringTable.GetString(-635233545) Or IntervalV = StringTable.GetString(-635232690) Then
                         RowName = Still
                     End If
             End Select
@@ -122,9 +122,9 @@ Partial Public Class DownloaderForm
             With MyExcelProperties.MyExcel
 
                 Select Case IntervalV
-                    Case StringTable.ia(-635233757)
+                    Case StringTable.GetString(-635233757)
                         indexChar = 3
-                        Titoloprov = Still & StringTable.ia(-635235068)
+                        Titoloprov = Still & StringTable.GetString(-635235068)
                         ' Series are cleared only when the version number is 12 or more. Below
                         ' that, existing series are reused through the count check in the loop.
                         If Val(VersioneExcel) >= 12 Then
@@ -134,8 +134,8 @@ Partial Public Class DownloaderForm
                             ' A series is added only when the collection holds fewer than i. After
                             ' the loop, series 1 to 3 exist, and older ones are overwritten rather
                             ' than duplicated.
-                            If CallByName(Chart1.SeriesCollection, StringTable.ia(-635234302), CallType.Get) < i Then
-                                CallByName(Chart1.SeriesCollection, StringTable.ia(-635235049), CallType.Method)
+                            If CallByName(Chart1.SeriesCollection, StringTable.GetString(-635234302), CallType.Get) < i Then
+                                CallByName(Chart1.SeriesCollection, StringTable.GetString(-635235049), CallType.Method)
                             End If
                             ' HLC takes its series from entries 3 to 5; the OHLC branch starts one
                             ' entry earlier, at entry 2.
@@ -149,13 +149,13 @@ Partial Public Class DownloaderForm
                             ' starting one row lower. Only one row is skipped, so a second text
                             ' row stays in the range; text in row 3 makes the range start at row
                             ' 4.
-                            If Not IsNumeric(CallByName(wksAppend.Cells(EndPeriodX, cellName(1)(2)), StringTable.ia(-635233887), CallType.Get)) Then
+                            If Not IsNumeric(CallByName(wksAppend.Cells(EndPeriodX, cellName(1)(2)), StringTable.GetString(-635233887), CallType.Get)) Then
                                 EndPeriodX = EndPeriodX + 1
                             End If
-                            If Not IsNumeric(CallByName(wksAppend.Cells(StartPeriodX, cellName(i + 2)(2)), StringTable.ia(-635233887), CallType.Get)) Then
+                            If Not IsNumeric(CallByName(wksAppend.Cells(StartPeriodX, cellName(i + 2)(2)), StringTable.GetString(-635233887), CallType.Get)) Then
                                 StartPeriodX = StartPeriodX + 1
                             End If
-                            HighCell = CallByName(wksAppend.Cells(cellName(i + 2)(0), cellName(i + 2)(2)), StringTable.ia(-635233887), CallType.Get)
+                            HighCell = CallByName(wksAppend.Cells(cellName(i + 2)(0), cellName(i + 2)(2)), StringTable.GetString(-635233887), CallType.Get)
 
                             ' Each cellName entry from 1 up is read as first row, last row,
                             ' column. The X range runs from row EndPeriodX to the last row of
@@ -163,15 +163,15 @@ Partial Public Class DownloaderForm
                             ' series' last row. Both start rows may have been moved down one row
                             ' just above.
                             seriesC = Chart1.SeriesCollection(i)
-                            CallByName(seriesC, StringTable.ia(-635235033), CallType.Let,
-                                StringTable.ia(-635235015) & wksAppend.Name & StringTable.ia(-635235024) & EndPeriodX & StringTable.ia(-635232372) &
-                                cellName(1)(2) & StringTable.ia(-635235002) & cellName(1)(1) & StringTable.ia(-635232372) & cellName(1)(2))
-                            CallByName(seriesC, StringTable.ia(-635234979), CallType.Let,
-                                StringTable.ia(-635235015) & wksAppend.Name & StringTable.ia(-635235024) & StartPeriodX & StringTable.ia(-635232372) &
-                                cellName(i + 2)(2) & StringTable.ia(-635235002) & cellName(i + 2)(1) & StringTable.ia(-635232372) & cellName(i + 2)(2))
+                            CallByName(seriesC, StringTable.GetString(-635235033), CallType.Let,
+                                StringTable.GetString(-635235015) & wksAppend.Name & StringTable.GetString(-635235024) & EndPeriodX & StringTable.GetString(-635232372) &
+                                cellName(1)(2) & StringTable.GetString(-635235002) & cellName(1)(1) & StringTable.GetString(-635232372) & cellName(1)(2))
+                            CallByName(seriesC, StringTable.GetString(-635234979), CallType.Let,
+                                StringTable.GetString(-635235015) & wksAppend.Name & StringTable.GetString(-635235024) & StartPeriodX & StringTable.GetString(-635232372) &
+                                cellName(i + 2)(2) & StringTable.GetString(-635235002) & cellName(i + 2)(1) & StringTable.GetString(-635232372) & cellName(i + 2)(2))
                             ' The series name comes from the column's first cell, read before the
                             ' header skip, so it is the header text when one exists.
-                            CallByName(seriesC, StringTable.ia(-635233046), CallType.Let, HighCell)
+                            CallByName(seriesC, StringTable.GetString(-635233046), CallType.Let, HighCell)
                             ' Drops this series reference before the next series is fetched.
                             seriesC = Nothing
                         Next i
@@ -195,17 +195,17 @@ Partial Public Class DownloaderForm
                         NumMaxColumns = 1
                         FirstRowForChart = 2
                         LastRowForChart = 4
-                    Case StringTable.ia(-635233746)
+                    Case StringTable.GetString(-635233746)
                         indexChar = 4
-                        Titoloprov = Still & StringTable.ia(-635234992)
+                        Titoloprov = Still & StringTable.GetString(-635234992)
 
                         If Val(VersioneExcel) >= 12 Then
                             ClearChartSeries(Chart1)
                         End If
 
                         For i = 1 To 4
-                            If CallByName(Chart1.SeriesCollection, StringTable.ia(-635234302), CallType.Get) < i Then
-                                CallByName(Chart1.SeriesCollection, StringTable.ia(-635235049), CallType.Method)
+                            If CallByName(Chart1.SeriesCollection, StringTable.GetString(-635234302), CallType.Get) < i Then
+                                CallByName(Chart1.SeriesCollection, StringTable.GetString(-635235049), CallType.Method)
                             End If
                             StartPeriodX = cellName(i + 1)(0)
                             EndPeriodX = cellName(1)(0)
@@ -213,22 +213,22 @@ Partial Public Class DownloaderForm
                             If k > MaxLen Then
                                 MaxLen = k
                             End If
-                            If Not IsNumeric(CallByName(wksAppend.Cells(EndPeriodX, cellName(1)(2)), StringTable.ia(-635233887), CallType.Get)) Then
+                            If Not IsNumeric(CallByName(wksAppend.Cells(EndPeriodX, cellName(1)(2)), StringTable.GetString(-635233887), CallType.Get)) Then
                                 EndPeriodX = EndPeriodX + 1
                             End If
-                            If Not IsNumeric(CallByName(wksAppend.Cells(StartPeriodX, cellName(i + 1)(2)), StringTable.ia(-635233887), CallType.Get)) Then
+                            If Not IsNumeric(CallByName(wksAppend.Cells(StartPeriodX, cellName(i + 1)(2)), StringTable.GetString(-635233887), CallType.Get)) Then
                                 StartPeriodX = StartPeriodX + 1
                             End If
-                            HighCell = CallByName(wksAppend.Cells(cellName(i + 1)(0), cellName(i + 1)(2)), StringTable.ia(-635233887), CallType.Get)
+                            HighCell = CallByName(wksAppend.Cells(cellName(i + 1)(0), cellName(i + 1)(2)), StringTable.GetString(-635233887), CallType.Get)
 
                             seriesC = Chart1.SeriesCollection(i)
-                            CallByName(seriesC, StringTable.ia(-635235033), CallType.Let,
-                                StringTable.ia(-635235015) & wksAppend.Name & StringTable.ia(-635235024) & EndPeriodX & StringTable.ia(-635232372) &
-                                cellName(1)(2) & StringTable.ia(-635235002) & cellName(1)(1) & StringTable.ia(-635232372) & cellName(1)(2))
-                            CallByName(seriesC, StringTable.ia(-635234979), CallType.Let,
-                                StringTable.ia(-635235015) & wksAppend.Name & StringTable.ia(-635235024) & StartPeriodX & StringTable.ia(-635232372) &
-                                cellName(i + 1)(2) & StringTable.ia(-635235002) & cellName(i + 1)(1) & StringTable.ia(-635232372) & cellName(i + 1)(2))
-                            CallByName(seriesC, StringTable.ia(-635233046), CallType.Let, HighCell)
+                            CallByName(seriesC, StringTable.GetString(-635235033), CallType.Let,
+                                StringTable.GetString(-635235015) & wksAppend.Name & StringTable.GetString(-635235024) & EndPeriodX & StringTable.GetString(-635232372) &
+                                cellName(1)(2) & StringTable.GetString(-635235002) & cellName(1)(1) & StringTable.GetString(-635232372) & cellName(1)(2))
+                            CallByName(seriesC, StringTable.GetString(-635234979), CallType.Let,
+                                StringTable.GetString(-635235015) & wksAppend.Name & StringTable.GetString(-635235024) & StartPeriodX & StringTable.GetString(-635232372) &
+                                cellName(i + 1)(2) & StringTable.GetString(-635235002) & cellName(i + 1)(1) & StringTable.GetString(-635232372) & cellName(i + 1)(2))
+                            CallByName(seriesC, StringTable.GetString(-635233046), CallType.Let, HighCell)
                             seriesC = Nothing
                         Next i
                         Chart1.ChartType = Excel.XlChartType.xlStockOHLC
@@ -252,23 +252,23 @@ Partial Public Class DownloaderForm
                         ' Each interval is accepted under two spellings. The same pairs set
                         ' RowName above and are listed again before the series fill styling, so a
                         ' new interval has to be added in all three places.
-                        If IntervalV = StringTable.ia(-635233653) Or IntervalV = StringTable.ia(-635232412) Then
+                        If IntervalV = StringTable.GetString(-635233653) Or IntervalV = StringTable.GetString(-635232412) Then
                             i = 2
-                            Titoloprov = Still & StringTable.ia(-635233636)
+                            Titoloprov = Still & StringTable.GetString(-635233636)
                         End If
-                        If IntervalV = StringTable.ia(-635233618) Or IntervalV = StringTable.ia(-635232388) Then
+                        If IntervalV = StringTable.GetString(-635233618) Or IntervalV = StringTable.GetString(-635232388) Then
                             i = 3
-                            Titoloprov = Still & StringTable.ia(-635233601)
+                            Titoloprov = Still & StringTable.GetString(-635233601)
                         End If
-                        If IntervalV = StringTable.ia(-635233615) Or IntervalV = StringTable.ia(-635232396) Then
+                        If IntervalV = StringTable.GetString(-635233615) Or IntervalV = StringTable.GetString(-635232396) Then
                             i = 4
-                            Titoloprov = Still & StringTable.ia(-635233597)
+                            Titoloprov = Still & StringTable.GetString(-635233597)
                         End If
-                        If IntervalV = StringTable.ia(-635233578) Or IntervalV = StringTable.ia(-635232372) Then
+                        If IntervalV = StringTable.GetString(-635233578) Or IntervalV = StringTable.GetString(-635232372) Then
                             i = 5
-                            Titoloprov = Still & StringTable.ia(-635233562)
+                            Titoloprov = Still & StringTable.GetString(-635233562)
                         End If
-                        If IntervalV = StringTable.ia(-635233545) Or IntervalV = StringTable.ia(-635232690) Then
+                        If IntervalV = StringTable.GetString(-635233545) Or IntervalV = StringTable.GetString(-635232690) Then
                             ' Entry 9 is read for this interval, so cellName must hold at least 10
                             ' elements when it is chosen.
                             i = 9
@@ -286,28 +286,28 @@ Partial Public Class DownloaderForm
                         If k > MaxLen Then
                             MaxLen = k
                         End If
-                        If Not IsNumeric(CallByName(wksAppend.Cells(EndPeriodX, cellName(1)(2)), StringTable.ia(-635233887), CallType.Get)) Then
+                        If Not IsNumeric(CallByName(wksAppend.Cells(EndPeriodX, cellName(1)(2)), StringTable.GetString(-635233887), CallType.Get)) Then
                             EndPeriodX = EndPeriodX + 1
                         End If
-                        If Not IsNumeric(CallByName(wksAppend.Cells(StartPeriodX, cellName(i)(2)), StringTable.ia(-635233887), CallType.Get)) Then
+                        If Not IsNumeric(CallByName(wksAppend.Cells(StartPeriodX, cellName(i)(2)), StringTable.GetString(-635233887), CallType.Get)) Then
                             StartPeriodX = StartPeriodX + 1
                         End If
-                        HighCell = CallByName(wksAppend.Cells(cellName(i)(0), cellName(i)(2)), StringTable.ia(-635233887), CallType.Get)
+                        HighCell = CallByName(wksAppend.Cells(cellName(i)(0), cellName(i)(2)), StringTable.GetString(-635233887), CallType.Get)
 
                         If Val(VersioneExcel) >= 12 Then
                             ClearChartSeries(Chart1)
                         End If
-                        If CallByName(Chart1.SeriesCollection, StringTable.ia(-635234302), CallType.Get) < 1 Then
-                            CallByName(Chart1.SeriesCollection, StringTable.ia(-635235049), CallType.Method)
+                        If CallByName(Chart1.SeriesCollection, StringTable.GetString(-635234302), CallType.Get) < 1 Then
+                            CallByName(Chart1.SeriesCollection, StringTable.GetString(-635235049), CallType.Method)
                         End If
                         seriesC = Chart1.SeriesCollection(1)
-                        CallByName(seriesC, StringTable.ia(-635235033), CallType.Let,
-                            StringTable.ia(-635235015) & wksAppend.Name & StringTable.ia(-635235024) & EndPeriodX & StringTable.ia(-635232372) &
-                            cellName(1)(2) & StringTable.ia(-635235002) & cellName(1)(1) & StringTable.ia(-635232372) & cellName(1)(2))
-                        CallByName(seriesC, StringTable.ia(-635234979), CallType.Let,
-                            StringTable.ia(-635235015) & wksAppend.Name & StringTable.ia(-635235024) & StartPeriodX & StringTable.ia(-635232372) &
-                            cellName(i)(2) & StringTable.ia(-635235002) & cellName(i)(1) & StringTable.ia(-635232372) & cellName(i)(2))
-                        CallByName(seriesC, StringTable.ia(-635233046), CallType.Let, HighCell)
+                        CallByName(seriesC, StringTable.GetString(-635235033), CallType.Let,
+                            StringTable.GetString(-635235015) & wksAppend.Name & StringTable.GetString(-635235024) & EndPeriodX & StringTable.GetString(-635232372) &
+                            cellName(1)(2) & StringTable.GetString(-635235002) & cellName(1)(1) & StringTable.GetString(-635232372) & cellName(1)(2))
+                        CallByName(seriesC, StringTable.GetString(-635234979), CallType.Let,
+                            StringTable.GetString(-635235015) & wksAppend.Name & StringTable.GetString(-635235024) & StartPeriodX & StringTable.GetString(-635232372) &
+                            cellName(i)(2) & StringTable.GetString(-635235002) & cellName(i)(1) & StringTable.GetString(-635232372) & cellName(i)(2))
+                        CallByName(seriesC, StringTable.GetString(-635233046), CallType.Let, HighCell)
                         seriesC = Nothing
                         Chart1.ChartType = Excel.XlChartType.xlLine
 
@@ -360,8 +360,8 @@ Partial Public Class DownloaderForm
 
                 ' Counts the numeric cells in the minimum series; the trendline step compares this
                 ' count with the moving-average period.
-                whichColumnExist = CInt(.Application.WorksheetFunction.Count(CallByName(Chart1.SeriesCollection(FirstRowForChart), StringTable.ia(-635234979), CallType.Get)))
-                MinValueC = .Application.WorksheetFunction.Min(CallByName(Chart1.SeriesCollection(FirstRowForChart), StringTable.ia(-635234979), CallType.Get))
+                whichColumnExist = CInt(.Application.WorksheetFunction.Count(CallByName(Chart1.SeriesCollection(FirstRowForChart), StringTable.GetString(-635234979), CallType.Get)))
+                MinValueC = .Application.WorksheetFunction.Min(CallByName(Chart1.SeriesCollection(FirstRowForChart), StringTable.GetString(-635234979), CallType.Get))
                 ' Widens both limits by 5% away from the data whatever the sign. A minimum of 40
                 ' becomes 38 and -20 becomes -21; a maximum of 120 becomes 126 and -10 becomes
                 ' -9.5. A zero limit stays zero, so the axis then starts or ends exactly at zero.
@@ -374,7 +374,7 @@ Partial Public Class DownloaderForm
                 ' FirstRowForChart, set per branch. HLC reads its maximum from series 1 and
                 ' minimum from series 2, OHLC from series 2 and 3, and the line chart uses series
                 ' 1 for both. Reordering the series in a branch means moving these indices too.
-                MaxValueC = .Application.WorksheetFunction.Max(CallByName(Chart1.SeriesCollection(NumMaxColumns), StringTable.ia(-635234979), CallType.Get))
+                MaxValueC = .Application.WorksheetFunction.Max(CallByName(Chart1.SeriesCollection(NumMaxColumns), StringTable.GetString(-635234979), CallType.Get))
                 If MaxValueC > 0 Then
                     MaxValueC = MaxValueC * 1.05
                 Else
@@ -386,18 +386,18 @@ Partial Public Class DownloaderForm
                 xAxis = Chart1.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary)
 
                 ' This code sets the minimum and maximum values on the value axis.
-                CallByName(xAxis, StringTable.ia(-635234974), CallType.Let, MinValueC)
-                CallByName(xAxis, StringTable.ia(-635234929), CallType.Let, MaxValueC)
-                CallByName(xAxis, StringTable.ia(-635234916), CallType.Let, True)
-                CallByName(xAxis, StringTable.ia(-635234906), CallType.Let, True)
-                CallByName(xAxis, StringTable.ia(-635234896), CallType.Let, Excel.Constants.xlAutomatic)
-                CallByName(xAxis, StringTable.ia(-635234878), CallType.Let, False)
-                CallByName(xAxis, StringTable.ia(-635234837), CallType.Let, Excel.Constants.xlNone)
-                CallByName(xAxis, StringTable.ia(-635234823), CallType.Let, True)
-                CallByName(xAxis, StringTable.ia(-635235327), CallType.Let, False)
-                axisBorderC = CallByName(CallByName(xAxis, StringTable.ia(-635235287), CallType.Get), StringTable.ia(-635235276), CallType.Get)
-                CallByName(axisBorderC, StringTable.ia(-635234146), CallType.Let, Excel.XlBorderWeight.xlHairline)
-                CallByName(axisBorderC, StringTable.ia(-635234162), CallType.Let, Excel.XlLineStyle.xlContinuous)
+                CallByName(xAxis, StringTable.GetString(-635234974), CallType.Let, MinValueC)
+                CallByName(xAxis, StringTable.GetString(-635234929), CallType.Let, MaxValueC)
+                CallByName(xAxis, StringTable.GetString(-635234916), CallType.Let, True)
+                CallByName(xAxis, StringTable.GetString(-635234906), CallType.Let, True)
+                CallByName(xAxis, StringTable.GetString(-635234896), CallType.Let, Excel.Constants.xlAutomatic)
+                CallByName(xAxis, StringTable.GetString(-635234878), CallType.Let, False)
+                CallByName(xAxis, StringTable.GetString(-635234837), CallType.Let, Excel.Constants.xlNone)
+                CallByName(xAxis, StringTable.GetString(-635234823), CallType.Let, True)
+                CallByName(xAxis, StringTable.GetString(-635235327), CallType.Let, False)
+                axisBorderC = CallByName(CallByName(xAxis, StringTable.GetString(-635235287), CallType.Get), StringTable.GetString(-635235276), CallType.Get)
+                CallByName(axisBorderC, StringTable.GetString(-635234146), CallType.Let, Excel.XlBorderWeight.xlHairline)
+                CallByName(axisBorderC, StringTable.GetString(-635234162), CallType.Let, Excel.XlLineStyle.xlContinuous)
                 axisBorderC = Nothing
                 xAxis = Nothing
 
@@ -409,20 +409,20 @@ Partial Public Class DownloaderForm
 
                 PositionPlotArea(Chart1, 0, 0)
 
-                If IntervalV = StringTable.ia(-635233653) Or IntervalV = StringTable.ia(-635232412) Or
-                   IntervalV = StringTable.ia(-635233618) Or IntervalV = StringTable.ia(-635232388) Or
-                   IntervalV = StringTable.ia(-635233615) Or IntervalV = StringTable.ia(-635232396) Or
-                   IntervalV = StringTable.ia(-635233578) Or IntervalV = StringTable.ia(-635232372) Or
-                   IntervalV = StringTable.ia(-635233545) Or IntervalV = StringTable.ia(-635232690) Then
+                If IntervalV = StringTable.GetString(-635233653) Or IntervalV = StringTable.GetString(-635232412) Or
+                   IntervalV = StringTable.GetString(-635233618) Or IntervalV = StringTable.GetString(-635232388) Or
+                   IntervalV = StringTable.GetString(-635233615) Or IntervalV = StringTable.GetString(-635232396) Or
+                   IntervalV = StringTable.GetString(-635233578) Or IntervalV = StringTable.GetString(-635232372) Or
+                   IntervalV = StringTable.GetString(-635233545) Or IntervalV = StringTable.GetString(-635232690) Then
                     seriesC = Chart1.SeriesCollection(1)
-                    myFormatFill = CallByName(CallByName(seriesC, StringTable.ia(-635235257), CallType.Get), StringTable.ia(-635235238), CallType.Get)
-                    CallByName(myFormatFill, StringTable.ia(-635235217), CallType.Let, True)
-                    CallByName(CallByName(myFormatFill, StringTable.ia(-635235231), CallType.Get), StringTable.ia(-635235215), CallType.Let, MsoThemeColorIndex.msoThemeColorText2)
-                    CallByName(CallByName(myFormatFill, StringTable.ia(-635235231), CallType.Get), StringTable.ia(-635235174), CallType.Let, 0)
-                    CallByName(CallByName(myFormatFill, StringTable.ia(-635235231), CallType.Get), StringTable.ia(-635235161), CallType.Let, -0.25)
-                    CallByName(myFormatFill, StringTable.ia(-635235146), CallType.Let, 0)
+                    myFormatFill = CallByName(CallByName(seriesC, StringTable.GetString(-635235257), CallType.Get), StringTable.GetString(-635235238), CallType.Get)
+                    CallByName(myFormatFill, StringTable.GetString(-635235217), CallType.Let, True)
+                    CallByName(CallByName(myFormatFill, StringTable.GetString(-635235231), CallType.Get), StringTable.GetString(-635235215), CallType.Let, MsoThemeColorIndex.msoThemeColorText2)
+                    CallByName(CallByName(myFormatFill, StringTable.GetString(-635235231), CallType.Get), StringTable.GetString(-635235174), CallType.Let, 0)
+                    CallByName(CallByName(myFormatFill, StringTable.GetString(-635235231), CallType.Get), StringTable.GetString(-635235161), CallType.Let, -0.25)
+                    CallByName(myFormatFill, StringTable.GetString(-635235146), CallType.Let, 0)
                     myFormatFill = Nothing
-                    CallByName(CallByName(CallByName(seriesC, StringTable.ia(-635235257), CallType.Get), StringTable.ia(-635235133), CallType.Get), StringTable.ia(-635234066), CallType.Let, MsoShadowType.msoShadow21)
+                    CallByName(CallByName(CallByName(seriesC, StringTable.GetString(-635235257), CallType.Get), StringTable.GetString(-635235133), CallType.Get), StringTable.GetString(-635234066), CallType.Let, MsoShadowType.msoShadow21)
                     seriesC = Nothing
                 End If
                 StyleChartTitle(Chart1, TitleChartSize)
@@ -441,7 +441,7 @@ Partial Public Class DownloaderForm
                     End If
                 End If
                 Titolo = ExtractSuffixAfterSeparator(Chart1.Name)
-                NumCOlChart = CallByName(Chart1.Parent, StringTable.ia(-635235114), CallType.Get)
+                NumCOlChart = CallByName(Chart1.Parent, StringTable.GetString(-635235114), CallType.Get)
                 ' Steps back one row, never below row 1, for placing the chart and for the cell
                 ' call after drawing. StartPeriodX here is the start row of the last series
                 ' handled.
@@ -453,42 +453,42 @@ Partial Public Class DownloaderForm
                 ColChart = 1
                 With wksAppend
                     ColChart = .Range(addressOutput).Column
-                    xxx = CallByName(.Cells(StartPeriodX, 1), StringTable.ia(-635235094), CallType.Get)
-                    yyy = CallByName(.Cells(1, Decimal2 + ColChart), StringTable.ia(-635235104), CallType.Get)
-                    MaxLenRow = CallByName(.Cells(1, Decimal2), StringTable.ia(-635235083), CallType.Get)
+                    xxx = CallByName(.Cells(StartPeriodX, 1), StringTable.GetString(-635235094), CallType.Get)
+                    yyy = CallByName(.Cells(1, Decimal2 + ColChart), StringTable.GetString(-635235104), CallType.Get)
+                    MaxLenRow = CallByName(.Cells(1, Decimal2), StringTable.GetString(-635235083), CallType.Get)
                 End With
                 If _chartStyleIndex = DownloaderXLManager.IndexChartStill.IndexStyleChartDark Then
                     FormatChartAxes(Chart1, RGB(255, 255, 255))
                 End If
 
                 chartParentC = Chart1.Parent
-                CallByName(chartParentC, StringTable.ia(-635235094), CallType.Let, xxx)
+                CallByName(chartParentC, StringTable.GetString(-635235094), CallType.Let, xxx)
                 ' The offset adds three parts: the value read from row 1 in column Decimal2 +
                 ' ColChart, the value read from column Decimal2 with the property that later takes
                 ' WithChart, and the caller's LenData2.
-                CallByName(chartParentC, StringTable.ia(-635235104), CallType.Let, yyy + MaxLenRow + LenData2)
-                CallByName(chartParentC, StringTable.ia(-635235083), CallType.Let, WithChart)
-                CallByName(chartParentC, StringTable.ia(-635234551), CallType.Let, HeightChart)
+                CallByName(chartParentC, StringTable.GetString(-635235104), CallType.Let, yyy + MaxLenRow + LenData2)
+                CallByName(chartParentC, StringTable.GetString(-635235083), CallType.Let, WithChart)
+                CallByName(chartParentC, StringTable.GetString(-635234551), CallType.Let, HeightChart)
                 ' Z is the price chart's position plus its height, both read back after
                 ' assignment. The volume chart placed at Z therefore starts where the price chart
                 ' ends, beneath it, and reuses the other position and width saved here.
-                Z = CallByName(chartParentC, StringTable.ia(-635235094), CallType.Get) + CallByName(chartParentC, StringTable.ia(-635234551), CallType.Get)
+                Z = CallByName(chartParentC, StringTable.GetString(-635235094), CallType.Get) + CallByName(chartParentC, StringTable.GetString(-635234551), CallType.Get)
                 ' The volume chart is 2/3.5 as tall as the price chart, truncated by Int: 350
                 ' gives 200 and 300 gives 171.
-                RiquadroY = Int(CallByName(chartParentC, StringTable.ia(-635234551), CallType.Get) * 2 / 3.5)
-                RiquadroPos = CallByName(chartParentC, StringTable.ia(-635235104), CallType.Get)
-                RiquadroX = CallByName(chartParentC, StringTable.ia(-635235083), CallType.Get)
+                RiquadroY = Int(CallByName(chartParentC, StringTable.GetString(-635234551), CallType.Get) * 2 / 3.5)
+                RiquadroPos = CallByName(chartParentC, StringTable.GetString(-635235104), CallType.Get)
+                RiquadroX = CallByName(chartParentC, StringTable.GetString(-635235083), CallType.Get)
                 ' With xlMove the chart follows its cells when rows or columns change, without
                 ' changing its own size.
-                CallByName(chartParentC, StringTable.ia(-635234532), CallType.Let, Excel.XlPlacement.xlMove)
+                CallByName(chartParentC, StringTable.GetString(-635234532), CallType.Let, Excel.XlPlacement.xlMove)
                 chartParentC = Nothing
 
                 ' This code sets the minimum and maximum values on the value axis.
                 xAxis = Chart1.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary)
                 ' The limits are applied again after the axis styling, resizing and placement
                 ' calls, so the chart ends with the computed MinValueC and MaxValueC.
-                CallByName(xAxis, StringTable.ia(-635234974), CallType.Let, MinValueC)
-                CallByName(xAxis, StringTable.ia(-635234929), CallType.Let, MaxValueC)
+                CallByName(xAxis, StringTable.GetString(-635234974), CallType.Let, MinValueC)
+                CallByName(xAxis, StringTable.GetString(-635234929), CallType.Let, MaxValueC)
                 xAxis = Nothing
 
                 ' No trendline is added when the order is 1, the period is -1 and the date-range
@@ -511,7 +511,7 @@ Partial Public Class DownloaderForm
 
                 ' MaxLen is the largest column number met among the series, starting from 0, so
                 ' this call acts on that column at the anchor row.
-                CallByName(wksAppend.Cells(StartPeriodX, MaxLen), StringTable.ia(-635234516), CallType.Method)
+                CallByName(wksAppend.Cells(StartPeriodX, MaxLen), StringTable.GetString(-635234516), CallType.Method)
 
                 ' ********************************************************
                 ' *
@@ -534,8 +534,8 @@ Partial Public Class DownloaderForm
                             If Val(VersioneExcel) >= 12 Then
                                 ClearChartSeries(Chart2)
                             End If
-                            If CallByName(Chart2.SeriesCollection, StringTable.ia(-635234302), CallType.Get) < 1 Then
-                                CallByName(Chart2.SeriesCollection, StringTable.ia(-635235049), CallType.Method)
+                            If CallByName(Chart2.SeriesCollection, StringTable.GetString(-635234302), CallType.Get) < 1 Then
+                                CallByName(Chart2.SeriesCollection, StringTable.GetString(-635235049), CallType.Method)
                             End If
                             StartPeriodX = cellName(i)(0)
                             EndPeriodX = cellName(1)(0)
@@ -543,22 +543,22 @@ Partial Public Class DownloaderForm
                             If k > MaxLen Then
                                 MaxLen = k
                             End If
-                            If Not IsNumeric(CallByName(wksAppend.Cells(EndPeriodX, cellName(1)(2)), StringTable.ia(-635233887), CallType.Get)) Then
+                            If Not IsNumeric(CallByName(wksAppend.Cells(EndPeriodX, cellName(1)(2)), StringTable.GetString(-635233887), CallType.Get)) Then
                                 EndPeriodX = EndPeriodX + 1
                             End If
-                            If Not IsNumeric(CallByName(wksAppend.Cells(StartPeriodX, cellName(i)(2)), StringTable.ia(-635233887), CallType.Get)) Then
+                            If Not IsNumeric(CallByName(wksAppend.Cells(StartPeriodX, cellName(i)(2)), StringTable.GetString(-635233887), CallType.Get)) Then
                                 StartPeriodX = StartPeriodX + 1
                             End If
-                            HighCell = CallByName(wksAppend.Cells(cellName(i)(0), cellName(i)(2)), StringTable.ia(-635233887), CallType.Get)
+                            HighCell = CallByName(wksAppend.Cells(cellName(i)(0), cellName(i)(2)), StringTable.GetString(-635233887), CallType.Get)
 
                             seriesC = Chart2.SeriesCollection(1)
-                            CallByName(seriesC, StringTable.ia(-635235033), CallType.Let,
-                                StringTable.ia(-635235015) & wksAppend.Name & StringTable.ia(-635235024) & EndPeriodX & StringTable.ia(-635232372) &
-                                cellName(1)(2) & StringTable.ia(-635235002) & cellName(1)(1) & StringTable.ia(-635232372) & cellName(1)(2))
-                            CallByName(seriesC, StringTable.ia(-635234979), CallType.Let,
-                                StringTable.ia(-635235015) & wksAppend.Name & StringTable.ia(-635235024) & StartPeriodX & StringTable.ia(-635232372) &
-                                cellName(i)(2) & StringTable.ia(-635235002) & cellName(i)(1) & StringTable.ia(-635232372) & cellName(i)(2))
-                            CallByName(seriesC, StringTable.ia(-635233046), CallType.Let, HighCell)
+                            CallByName(seriesC, StringTable.GetString(-635235033), CallType.Let,
+                                StringTable.GetString(-635235015) & wksAppend.Name & StringTable.GetString(-635235024) & EndPeriodX & StringTable.GetString(-635232372) &
+                                cellName(1)(2) & StringTable.GetString(-635235002) & cellName(1)(1) & StringTable.GetString(-635232372) & cellName(1)(2))
+                            CallByName(seriesC, StringTable.GetString(-635234979), CallType.Let,
+                                StringTable.GetString(-635235015) & wksAppend.Name & StringTable.GetString(-635235024) & StartPeriodX & StringTable.GetString(-635232372) &
+                                cellName(i)(2) & StringTable.GetString(-635235002) & cellName(i)(1) & StringTable.GetString(-635232372) & cellName(i)(2))
+                            CallByName(seriesC, StringTable.GetString(-635233046), CallType.Let, HighCell)
                             seriesC = Nothing
 
                             With Chart2.ChartArea.Format.Fill
@@ -590,24 +590,24 @@ Partial Public Class DownloaderForm
                                 .Format.Line.Style = MsoLineStyle.msoLineSingle
                             End With
 
-                            seriesFormatC = CallByName(Chart2.SeriesCollection(1), StringTable.ia(-635235257), CallType.Get)
-                            myFormatFill = CallByName(seriesFormatC, StringTable.ia(-635234497), CallType.Get)
-                            CallByName(myFormatFill, StringTable.ia(-635235217), CallType.Let, True)
-                            CallByName(CallByName(myFormatFill, StringTable.ia(-635235231), CallType.Get), StringTable.ia(-635234508), CallType.Let, RGB(255, 153, 0))
-                            CallByName(myFormatFill, StringTable.ia(-635235146), CallType.Let, 0)
-                            CallByName(myFormatFill, StringTable.ia(-635234486), CallType.Method)
+                            seriesFormatC = CallByName(Chart2.SeriesCollection(1), StringTable.GetString(-635235257), CallType.Get)
+                            myFormatFill = CallByName(seriesFormatC, StringTable.GetString(-635234497), CallType.Get)
+                            CallByName(myFormatFill, StringTable.GetString(-635235217), CallType.Let, True)
+                            CallByName(CallByName(myFormatFill, StringTable.GetString(-635235231), CallType.Get), StringTable.GetString(-635234508), CallType.Let, RGB(255, 153, 0))
+                            CallByName(myFormatFill, StringTable.GetString(-635235146), CallType.Let, 0)
+                            CallByName(myFormatFill, StringTable.GetString(-635234486), CallType.Method)
                             myFormatFill = Nothing
-                            myShadowC = CallByName(seriesFormatC, StringTable.ia(-635235133), CallType.Get)
-                            CallByName(myShadowC, StringTable.ia(-635234066), CallType.Let, MsoShadowType.msoShadow21)
-                            CallByName(myShadowC, StringTable.ia(-635235217), CallType.Let, True)
-                            CallByName(myShadowC, StringTable.ia(-635234466), CallType.Let, MsoShadowStyle.msoShadowStyleOuterShadow)
-                            CallByName(myShadowC, StringTable.ia(-635234478), CallType.Let, 3)
-                            CallByName(myShadowC, StringTable.ia(-635234457), CallType.Let, 1.4142135624)
-                            CallByName(myShadowC, StringTable.ia(-635234439), CallType.Let, 1.4142135624)
-                            CallByName(myShadowC, StringTable.ia(-635234421), CallType.Let, False)
-                            CallByName(CallByName(myShadowC, StringTable.ia(-635235231), CallType.Get), StringTable.ia(-635234508), CallType.Let, RGB(0, 0, 0))
-                            CallByName(myShadowC, StringTable.ia(-635235146), CallType.Let, 0.599999994)
-                            CallByName(myShadowC, StringTable.ia(-635232521), CallType.Let, 100)
+                            myShadowC = CallByName(seriesFormatC, StringTable.GetString(-635235133), CallType.Get)
+                            CallByName(myShadowC, StringTable.GetString(-635234066), CallType.Let, MsoShadowType.msoShadow21)
+                            CallByName(myShadowC, StringTable.GetString(-635235217), CallType.Let, True)
+                            CallByName(myShadowC, StringTable.GetString(-635234466), CallType.Let, MsoShadowStyle.msoShadowStyleOuterShadow)
+                            CallByName(myShadowC, StringTable.GetString(-635234478), CallType.Let, 3)
+                            CallByName(myShadowC, StringTable.GetString(-635234457), CallType.Let, 1.4142135624)
+                            CallByName(myShadowC, StringTable.GetString(-635234439), CallType.Let, 1.4142135624)
+                            CallByName(myShadowC, StringTable.GetString(-635234421), CallType.Let, False)
+                            CallByName(CallByName(myShadowC, StringTable.GetString(-635235231), CallType.Get), StringTable.GetString(-635234508), CallType.Let, RGB(0, 0, 0))
+                            CallByName(myShadowC, StringTable.GetString(-635235146), CallType.Let, 0.599999994)
+                            CallByName(myShadowC, StringTable.GetString(-635232521), CallType.Let, 100)
                             myShadowC = Nothing
                             seriesFormatC = Nothing
 
@@ -623,7 +623,7 @@ Partial Public Class DownloaderForm
                                 .HasLegend = False
                             End With
 
-                            MaxVolumeC = .Application.WorksheetFunction.Max(CallByName(Chart2.SeriesCollection(1), StringTable.ia(-635234979), CallType.Get))
+                            MaxVolumeC = .Application.WorksheetFunction.Max(CallByName(Chart2.SeriesCollection(1), StringTable.GetString(-635234979), CallType.Get))
                             ' Picks a display unit from the largest volume. The values -10, -6, -3
                             ' and -2 match Excel's XlDisplayUnit values for million millions,
                             ' millions, thousands and hundreds, and -4142 is xlNone. The tests are
@@ -642,28 +642,28 @@ Partial Public Class DownloaderForm
                             End If
 
                             xAxis = Chart2.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary)
-                            CallByName(CallByName(xAxis, StringTable.ia(-635234411), CallType.Get), StringTable.ia(-635234396), CallType.Let, False)
-                            CallByName(xAxis, StringTable.ia(-635234916), CallType.Let, True)
-                            CallByName(xAxis, StringTable.ia(-635234906), CallType.Let, True)
-                            CallByName(xAxis, StringTable.ia(-635234896), CallType.Let, Excel.Constants.xlAutomatic)
-                            CallByName(xAxis, StringTable.ia(-635234878), CallType.Let, False)
-                            CallByName(xAxis, StringTable.ia(-635234384), CallType.Let, Excel.XlTrendlineType.xlLinear)
-                            CallByName(xAxis, StringTable.ia(-635234837), CallType.Let, PeriodY)
+                            CallByName(CallByName(xAxis, StringTable.GetString(-635234411), CallType.Get), StringTable.GetString(-635234396), CallType.Let, False)
+                            CallByName(xAxis, StringTable.GetString(-635234916), CallType.Let, True)
+                            CallByName(xAxis, StringTable.GetString(-635234906), CallType.Let, True)
+                            CallByName(xAxis, StringTable.GetString(-635234896), CallType.Let, Excel.Constants.xlAutomatic)
+                            CallByName(xAxis, StringTable.GetString(-635234878), CallType.Let, False)
+                            CallByName(xAxis, StringTable.GetString(-635234384), CallType.Let, Excel.XlTrendlineType.xlLinear)
+                            CallByName(xAxis, StringTable.GetString(-635234837), CallType.Let, PeriodY)
                             ' The label is moved only when a unit was chosen, since -4142 leaves
                             ' no unit label. PosLabel is half of the axis value read with the
                             ' property name that takes HeightChart on the price chart, so 180
                             ' gives 90.
                             If PeriodY <> -4142 Then
-                                PosLabel = CallByName(xAxis, StringTable.ia(-635234551), CallType.Get) / 2
-                                displayLabelC = CallByName(xAxis, StringTable.ia(-635234368), CallType.Get)
-                                CallByName(displayLabelC, StringTable.ia(-635235094), CallType.Let, PosLabel)
+                                PosLabel = CallByName(xAxis, StringTable.GetString(-635234551), CallType.Get) / 2
+                                displayLabelC = CallByName(xAxis, StringTable.GetString(-635234368), CallType.Get)
+                                CallByName(displayLabelC, StringTable.GetString(-635235094), CallType.Let, PosLabel)
                                 displayLabelC = Nothing
                             End If
-                            CallByName(xAxis, StringTable.ia(-635234823), CallType.Let, True)
-                            CallByName(xAxis, StringTable.ia(-635235327), CallType.Let, False)
-                            axisBorderC = CallByName(CallByName(xAxis, StringTable.ia(-635235287), CallType.Get), StringTable.ia(-635235276), CallType.Get)
-                            CallByName(axisBorderC, StringTable.ia(-635234146), CallType.Let, Excel.XlBorderWeight.xlHairline)
-                            CallByName(axisBorderC, StringTable.ia(-635234162), CallType.Let, Excel.XlLineStyle.xlContinuous)
+                            CallByName(xAxis, StringTable.GetString(-635234823), CallType.Let, True)
+                            CallByName(xAxis, StringTable.GetString(-635235327), CallType.Let, False)
+                            axisBorderC = CallByName(CallByName(xAxis, StringTable.GetString(-635235287), CallType.Get), StringTable.GetString(-635235276), CallType.Get)
+                            CallByName(axisBorderC, StringTable.GetString(-635234146), CallType.Let, Excel.XlBorderWeight.xlHairline)
+                            CallByName(axisBorderC, StringTable.GetString(-635234162), CallType.Let, Excel.XlLineStyle.xlContinuous)
                             axisBorderC = Nothing
                             xAxis = Nothing
 
@@ -683,11 +683,11 @@ Partial Public Class DownloaderForm
                             End If
 
                             chartParentC = Chart2.Parent
-                            CallByName(chartParentC, StringTable.ia(-635235094), CallType.Let, Z)
-                            CallByName(chartParentC, StringTable.ia(-635235104), CallType.Let, RiquadroPos)
-                            CallByName(chartParentC, StringTable.ia(-635235083), CallType.Let, RiquadroX)
-                            CallByName(chartParentC, StringTable.ia(-635234551), CallType.Let, RiquadroY)
-                            CallByName(chartParentC, StringTable.ia(-635234532), CallType.Let, Excel.XlPlacement.xlMove)
+                            CallByName(chartParentC, StringTable.GetString(-635235094), CallType.Let, Z)
+                            CallByName(chartParentC, StringTable.GetString(-635235104), CallType.Let, RiquadroPos)
+                            CallByName(chartParentC, StringTable.GetString(-635235083), CallType.Let, RiquadroX)
+                            CallByName(chartParentC, StringTable.GetString(-635234551), CallType.Let, RiquadroY)
+                            CallByName(chartParentC, StringTable.GetString(-635234532), CallType.Let, Excel.XlPlacement.xlMove)
                             chartParentC = Nothing
 
                             With Chart2
@@ -698,7 +698,7 @@ Partial Public Class DownloaderForm
                             ' StartPeriodX now holds the volume series start row without the
                             ' one-row step back, so this cell can lie one row away from the one
                             ' used after the price chart.
-                            CallByName(wksAppend.Cells(StartPeriodX, MaxLen), StringTable.ia(-635234516), CallType.Method)
+                            CallByName(wksAppend.Cells(StartPeriodX, MaxLen), StringTable.GetString(-635234516), CallType.Method)
 
                         End If
                     End If
@@ -708,7 +708,7 @@ Partial Public Class DownloaderForm
         Catch ex As Exception
             ' Any failure while building either chart shows this message and ends the method.
             ' Charts and shapes created before the failure stay on the sheet.
-            MsgBox(ex.Message, MsgBoxStyle.OkOnly, StringTable.ia(-635233236))
+            MsgBox(ex.Message, MsgBoxStyle.OkOnly, StringTable.GetString(-635233236))
         End Try
 
     End Sub

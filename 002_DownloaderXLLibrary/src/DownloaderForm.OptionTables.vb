@@ -89,43 +89,43 @@ Partial Public Class DownloaderForm
             rowCount = UBound(rows) + 1
             Dim table(rowCount, columnCount - 1) As Object
             ' Adds _decimalPlaces zeros as a suffix: 2 appends "00" and 0 appends nothing.
-            Dim numberFormat As String = StringTable.ia(-635232364) + New String("0"c, _decimalPlaces)
+            Dim numberFormat As String = StringTable.GetString(-635232364) + New String("0"c, _decimalPlaces)
             _columnHeaders.Clear()
-            table(rowIndex, 0) = StringTable.ia(-635232664)
-            _columnHeaders.Add(StringTable.ia(-635232644))
-            table(rowIndex, 1) = StringTable.ia(-635232626)
+            table(rowIndex, 0) = StringTable.GetString(-635232664)
+            _columnHeaders.Add(StringTable.GetString(-635232644))
+            table(rowIndex, 1) = StringTable.GetString(-635232626)
             _columnHeaders.Add(numberFormat)
-            table(rowIndex, 2) = StringTable.ia(-635232636)
+            table(rowIndex, 2) = StringTable.GetString(-635232636)
             _columnHeaders.Add(numberFormat)
-            table(rowIndex, 3) = StringTable.ia(-635232614)
+            table(rowIndex, 3) = StringTable.GetString(-635232614)
             _columnHeaders.Add(numberFormat)
-            table(rowIndex, 4) = StringTable.ia(-635232593)
+            table(rowIndex, 4) = StringTable.GetString(-635232593)
             ' This two-section format is built from numberFormat twice. Column 12 gets the same
             ' format.
-            _columnHeaders.Add(StringTable.ia(-635232603) + numberFormat + StringTable.ia(-635232580) + numberFormat)
-            table(rowIndex, 5) = StringTable.ia(-635232263)
-            _columnHeaders.Add(StringTable.ia(-635232756))
+            _columnHeaders.Add(StringTable.GetString(-635232603) + numberFormat + StringTable.GetString(-635232580) + numberFormat)
+            table(rowIndex, 5) = StringTable.GetString(-635232263)
+            _columnHeaders.Add(StringTable.GetString(-635232756))
 
-            table(rowIndex, 6) = StringTable.ia(-635232590)
-            _columnHeaders.Add(StringTable.ia(-635232756))
-            table(rowIndex, 7) = StringTable.ia(-635232573)
-            _columnHeaders.Add(StringTable.ia(-635232644))
-            table(rowIndex, 8) = StringTable.ia(-635232554)
-            _columnHeaders.Add(StringTable.ia(-635232644))
+            table(rowIndex, 6) = StringTable.GetString(-635232590)
+            _columnHeaders.Add(StringTable.GetString(-635232756))
+            table(rowIndex, 7) = StringTable.GetString(-635232573)
+            _columnHeaders.Add(StringTable.GetString(-635232644))
+            table(rowIndex, 8) = StringTable.GetString(-635232554)
+            _columnHeaders.Add(StringTable.GetString(-635232644))
 
-            table(rowIndex, 9) = StringTable.ia(-635232626)
+            table(rowIndex, 9) = StringTable.GetString(-635232626)
             _columnHeaders.Add(numberFormat)
-            table(rowIndex, 10) = StringTable.ia(-635232636)
+            table(rowIndex, 10) = StringTable.GetString(-635232636)
             _columnHeaders.Add(numberFormat)
-            table(rowIndex, 11) = StringTable.ia(-635232614)
+            table(rowIndex, 11) = StringTable.GetString(-635232614)
             _columnHeaders.Add(numberFormat)
-            table(rowIndex, 12) = StringTable.ia(-635232593)
-            _columnHeaders.Add(StringTable.ia(-635232603) + numberFormat + StringTable.ia(-635232580) + numberFormat)
-            table(rowIndex, 13) = StringTable.ia(-635232263)
-            _columnHeaders.Add(StringTable.ia(-635232756))
+            table(rowIndex, 12) = StringTable.GetString(-635232593)
+            _columnHeaders.Add(StringTable.GetString(-635232603) + numberFormat + StringTable.GetString(-635232580) + numberFormat)
+            table(rowIndex, 13) = StringTable.GetString(-635232263)
+            _columnHeaders.Add(StringTable.GetString(-635232756))
 
-            table(rowIndex, 14) = StringTable.ia(-635232590)
-            _columnHeaders.Add(StringTable.ia(-635232756))
+            table(rowIndex, 14) = StringTable.GetString(-635232590)
+            _columnHeaders.Add(StringTable.GetString(-635232756))
             For Each row As ColumnDefinition In rows
                 rowIndex += 1
                 table(rowIndex, 0) = row.Symbol
@@ -139,7 +139,7 @@ Partial Public Class DownloaderForm
                 table(rowIndex, 5) = IIf(row.Change = 0, Nothing, row.Change)
                 table(rowIndex, 6) = IIf(row.OpenInterest = 0, Nothing, row.OpenInterest)
                 ' Header rows from BuildGroupedRows carry Strike -1 and get a text label here.
-                table(rowIndex, 7) = IIf(row.Strike < 0, StringTable.ia(-635232533), row.Strike)
+                table(rowIndex, 7) = IIf(row.Strike < 0, StringTable.GetString(-635232533), row.Strike)
                 table(rowIndex, 8) = row.Expiry
                 table(rowIndex, 9) = IIf(row.Delta = 0, Nothing, row.Delta)
                 table(rowIndex, 10) = IIf(row.ImpliedVolatility = 0, Nothing, row.ImpliedVolatility)
@@ -163,35 +163,35 @@ Partial Public Class DownloaderForm
             Dim columnCount As Integer = 7
             Dim rowIndex As Integer = 0
             Dim table(1, columnCount - 1) As Object
-            Dim numberFormat As String = StringTable.ia(-635232364) + New String("0"c, _decimalPlaces)
+            Dim numberFormat As String = StringTable.GetString(-635232364) + New String("0"c, _decimalPlaces)
             _columnHeaders.Clear()
-            table(rowIndex, 0) = StringTable.ia(-635232541)
+            table(rowIndex, 0) = StringTable.GetString(-635232541)
             _columnHeaders.Add(numberFormat)
             table(rowIndex + 1, 0) = stock.Price
 
 
-            table(rowIndex, 1) = StringTable.ia(-635232593)
-            _columnHeaders.Add(StringTable.ia(-635232603) + numberFormat + StringTable.ia(-635232580) + numberFormat)
+            table(rowIndex, 1) = StringTable.GetString(-635232593)
+            _columnHeaders.Add(StringTable.GetString(-635232603) + numberFormat + StringTable.GetString(-635232580) + numberFormat)
             table(rowIndex + 1, 1) = stock.Net
 
-            table(rowIndex, 2) = StringTable.ia(-635232341)
-            _columnHeaders.Add(StringTable.ia(-635232352))
+            table(rowIndex, 2) = StringTable.GetString(-635232341)
+            _columnHeaders.Add(StringTable.GetString(-635232352))
             table(rowIndex + 1, 2) = stock.StockDate
 
-            table(rowIndex, 3) = StringTable.ia(-635232626)
+            table(rowIndex, 3) = StringTable.GetString(-635232626)
             _columnHeaders.Add(numberFormat)
             table(rowIndex + 1, 3) = stock.Bid
-            table(rowIndex, 4) = StringTable.ia(-635232636)
+            table(rowIndex, 4) = StringTable.GetString(-635232636)
             _columnHeaders.Add(numberFormat)
             table(rowIndex + 1, 4) = stock.Ask
 
 
-            table(rowIndex, 5) = StringTable.ia(-635232521)
-            _columnHeaders.Add(StringTable.ia(-635232644))
+            table(rowIndex, 5) = StringTable.GetString(-635232521)
+            _columnHeaders.Add(StringTable.GetString(-635232644))
             table(rowIndex + 1, 5) = stock.Size
 
-            table(rowIndex, 6) = StringTable.ia(-635232263)
-            _columnHeaders.Add(StringTable.ia(-635232756))
+            table(rowIndex, 6) = StringTable.GetString(-635232263)
+            _columnHeaders.Add(StringTable.GetString(-635232756))
             table(rowIndex + 1, 6) = stock.Volume
 
 
@@ -246,48 +246,48 @@ Partial Public Class DownloaderForm
                 ReDim table(matchCount, columnCount - 1)
             End If
 
-            Dim numberFormat As String = StringTable.ia(-635232364) + New String("0"c, _decimalPlaces)
+            Dim numberFormat As String = StringTable.GetString(-635232364) + New String("0"c, _decimalPlaces)
             rowIndex = 0
             _columnHeaders.Clear()
-            table(rowIndex, 0) = StringTable.ia(-635232664)
-            _columnHeaders.Add(StringTable.ia(-635232644))
-            table(rowIndex, 1) = StringTable.ia(-635234036)
-            _columnHeaders.Add(StringTable.ia(-635232352))
-            table(rowIndex, 2) = StringTable.ia(-635232573)
-            _columnHeaders.Add(StringTable.ia(-635234021))
+            table(rowIndex, 0) = StringTable.GetString(-635232664)
+            _columnHeaders.Add(StringTable.GetString(-635232644))
+            table(rowIndex, 1) = StringTable.GetString(-635234036)
+            _columnHeaders.Add(StringTable.GetString(-635232352))
+            table(rowIndex, 2) = StringTable.GetString(-635232573)
+            _columnHeaders.Add(StringTable.GetString(-635234021))
 
-            table(rowIndex, 3) = StringTable.ia(-635232614)
+            table(rowIndex, 3) = StringTable.GetString(-635232614)
             _columnHeaders.Add(numberFormat)
-            table(rowIndex, 4) = StringTable.ia(-635232593)
-            _columnHeaders.Add(StringTable.ia(-635232603) + numberFormat + StringTable.ia(-635232580) + numberFormat)
-            table(rowIndex, 5) = StringTable.ia(-635232626)
+            table(rowIndex, 4) = StringTable.GetString(-635232593)
+            _columnHeaders.Add(StringTable.GetString(-635232603) + numberFormat + StringTable.GetString(-635232580) + numberFormat)
+            table(rowIndex, 5) = StringTable.GetString(-635232626)
             _columnHeaders.Add(numberFormat)
-            table(rowIndex, 6) = StringTable.ia(-635232636)
+            table(rowIndex, 6) = StringTable.GetString(-635232636)
             _columnHeaders.Add(numberFormat)
-            table(rowIndex, 7) = StringTable.ia(-635232263)
-            _columnHeaders.Add(StringTable.ia(-635232756))
-            table(rowIndex, 8) = StringTable.ia(-635232590)
-            _columnHeaders.Add(StringTable.ia(-635232756))
-            table(rowIndex, 9) = StringTable.ia(-635232554)
-            _columnHeaders.Add(StringTable.ia(-635232644))
+            table(rowIndex, 7) = StringTable.GetString(-635232263)
+            _columnHeaders.Add(StringTable.GetString(-635232756))
+            table(rowIndex, 8) = StringTable.GetString(-635232590)
+            _columnHeaders.Add(StringTable.GetString(-635232756))
+            table(rowIndex, 9) = StringTable.GetString(-635232554)
+            _columnHeaders.Add(StringTable.GetString(-635232644))
 
 
-            table(rowIndex, 10) = StringTable.ia(-635234036)
-            _columnHeaders.Add(StringTable.ia(-635232352))
-            table(rowIndex, 11) = StringTable.ia(-635232573)
-            _columnHeaders.Add(StringTable.ia(-635234021))
-            table(rowIndex, 12) = StringTable.ia(-635232614)
+            table(rowIndex, 10) = StringTable.GetString(-635234036)
+            _columnHeaders.Add(StringTable.GetString(-635232352))
+            table(rowIndex, 11) = StringTable.GetString(-635232573)
+            _columnHeaders.Add(StringTable.GetString(-635234021))
+            table(rowIndex, 12) = StringTable.GetString(-635232614)
             _columnHeaders.Add(numberFormat)
-            table(rowIndex, 13) = StringTable.ia(-635232593)
-            _columnHeaders.Add(StringTable.ia(-635232603) + numberFormat + StringTable.ia(-635232580) + numberFormat)
-            table(rowIndex, 14) = StringTable.ia(-635232626)
+            table(rowIndex, 13) = StringTable.GetString(-635232593)
+            _columnHeaders.Add(StringTable.GetString(-635232603) + numberFormat + StringTable.GetString(-635232580) + numberFormat)
+            table(rowIndex, 14) = StringTable.GetString(-635232626)
             _columnHeaders.Add(numberFormat)
-            table(rowIndex, 15) = StringTable.ia(-635232636)
+            table(rowIndex, 15) = StringTable.GetString(-635232636)
             _columnHeaders.Add(numberFormat)
-            table(rowIndex, 16) = StringTable.ia(-635232263)
-            _columnHeaders.Add(StringTable.ia(-635232756))
-            table(rowIndex, 17) = StringTable.ia(-635232590)
-            _columnHeaders.Add(StringTable.ia(-635232756))
+            table(rowIndex, 16) = StringTable.GetString(-635232263)
+            _columnHeaders.Add(StringTable.GetString(-635232756))
+            table(rowIndex, 17) = StringTable.GetString(-635232590)
+            _columnHeaders.Add(StringTable.GetString(-635232756))
             For Each callOption As CBOEOption In stock.CallOptions
                 If symbolFilter Is Nothing Then
                     rowIndex += 1
@@ -352,21 +352,21 @@ Partial Public Class DownloaderForm
     Private Shared Function GetExchangeName(ByRef exchange As StockExchange) As String
         Select Case exchange
             Case StockExchange.Amex
-                GetExchangeName = StringTable.ia(-635234031)
+                GetExchangeName = StringTable.GetString(-635234031)
             Case StockExchange.Ise
-                GetExchangeName = StringTable.ia(-635234010)
+                GetExchangeName = StringTable.GetString(-635234010)
             Case StockExchange.Composite
-                GetExchangeName = StringTable.ia(-635233988)
+                GetExchangeName = StringTable.GetString(-635233988)
             Case StockExchange.Pacific
-                GetExchangeName = StringTable.ia(-635233999)
+                GetExchangeName = StringTable.GetString(-635233999)
             Case StockExchange.Philadelphia
-                GetExchangeName = StringTable.ia(-635233977)
+                GetExchangeName = StringTable.GetString(-635233977)
             Case StockExchange.CBOE
-                GetExchangeName = StringTable.ia(-635233958)
+                GetExchangeName = StringTable.GetString(-635233958)
             Case StockExchange.Nyse
-                GetExchangeName = StringTable.ia(-635233968)
+                GetExchangeName = StringTable.GetString(-635233968)
             Case StockExchange.CisadlimIndex
-                GetExchangeName = StringTable.ia(-635233947)
+                GetExchangeName = StringTable.GetString(-635233947)
             Case Else
                 GetExchangeName = CStr(exchange)
         End Select
@@ -383,7 +383,7 @@ Partial Public Class DownloaderForm
             ' Both lists must be empty to count as no data, so a chain with only calls or only
             ' puts is still written.
             If data.PutOptions.Count = 0 And data.CallOptions.Count = 0 Then
-                message = DownloaderXLManager.textNoDataTicker & _baseSymbol & TextBuilder.GetText(154, StringTable.ia(-635232497)) & NameDataCource
+                message = DownloaderXLManager.textNoDataTicker & _baseSymbol & TextBuilder.GetText(154, StringTable.GetString(-635232497)) & NameDataCource
                 WriteOutput(message)
             Else
                 If _expirySuffix Is Nothing Then
@@ -392,11 +392,11 @@ Partial Public Class DownloaderForm
                     ' This changes the field itself, so the sheet name and message below include
                     ' the expiry. The field must be reset before another response is handled, or
                     ' the suffix is appended again.
-                    _baseSymbol &= AppConfig.hf().SeparatorForOption & _expirySuffix
+                    _baseSymbol &= AppConfig.MySettingsXLFactory.SeparatorForOption & _expirySuffix
                 End If
 
                 Dim sheetName As String = ResolveSheetName(_baseSymbol)
-                message = TextBuilder.GetText(86, StringTable.ia(-635233081)) & _baseSymbol & TextBuilder.GetText(154, StringTable.ia(-635232497)) & NameDataCource
+                message = TextBuilder.GetText(86, StringTable.GetString(-635233081)) & _baseSymbol & TextBuilder.GetText(154, StringTable.GetString(-635232497)) & NameDataCource
                 Dim optionRows() As OptionRow = ConvertOptionChain(data)
 
                 Dim keyColumns As New List(Of Integer)
@@ -460,7 +460,7 @@ Partial Public Class DownloaderForm
             indexTicker += 1
             ProcessNextTicker()
         Catch ex As Exception
-            MsgBox(ex.Message, , StringTable.ia(-635233236))
+            MsgBox(ex.Message, , StringTable.GetString(-635233236))
             indexTicker += 1
             ProcessNextTicker()
         End Try
@@ -471,7 +471,7 @@ Partial Public Class DownloaderForm
     ''' to the next ticker the same way.
     ''' </summary>
     Private Sub ReportNoData()
-        Dim message As String = DownloaderXLManager.textNoDataTicker & _baseSymbol & TextBuilder.GetText(154, StringTable.ia(-635232497)) & NameDataCource
+        Dim message As String = DownloaderXLManager.textNoDataTicker & _baseSymbol & TextBuilder.GetText(154, StringTable.GetString(-635232497)) & NameDataCource
         WriteOutput(message)
         Application.DoEvents()
         indexTicker += 1

@@ -68,14 +68,14 @@ Partial Class DownloaderForm
             If rows > 1 And DrawChart Then
                 Dim screen As Boolean = MyExcelProperties.MyExcel.ScreenUpdating
                 MyExcelProperties.MyExcel.ScreenUpdating = False
-                Dim chartType As String = StringTable.ia(-635233746)
+                Dim chartType As String = StringTable.GetString(-635233746)
                 Select Case DrawChartType
                     Case DownloaderXLManager.TypeChartLine.BarChart
-                        chartType = StringTable.ia(-635233757)
+                        chartType = StringTable.GetString(-635233757)
                     Case DownloaderXLManager.TypeChartLine.LineChartOfClosePrices
-                        chartType = StringTable.ia(-635233578)
+                        chartType = StringTable.GetString(-635233578)
                     Case DownloaderXLManager.TypeChartLine.LineChartOfDividendPrices
-                        chartType = StringTable.ia(-635233545)
+                        chartType = StringTable.GetString(-635233545)
                 End Select
                 ApplyChartAxisStyle(_baseSymbol, top.Address(False, False), cols, chartType, 0, 0, Nothing)
                 MyExcelProperties.MyExcel.ScreenUpdating = screen
@@ -83,7 +83,7 @@ Partial Class DownloaderForm
             If autoFit Then block.EntireColumn.AutoFit()
             Return True
         Catch ex As Exception
-            MsgBox(ex.Message, MsgBoxStyle.OkOnly, StringTable.ia(-635233236))
+            MsgBox(ex.Message, MsgBoxStyle.OkOnly, StringTable.GetString(-635233236))
         End Try
         Return False
     End Function
@@ -188,7 +188,7 @@ Partial Class DownloaderForm
             ws.Range(address).ColumnWidth = ws.Range(address).Cells(1, 9).ColumnWidth
             Return True
         Catch ex As Exception
-            MsgBox(ex.Message, MsgBoxStyle.OkOnly, StringTable.ia(-635233236))
+            MsgBox(ex.Message, MsgBoxStyle.OkOnly, StringTable.GetString(-635233236))
         End Try
         Return False
     End Function

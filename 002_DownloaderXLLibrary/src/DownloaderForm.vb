@@ -144,29 +144,29 @@ Partial Public Class DownloaderForm
         '
         'LabelMessage
         '
-        resources.ApplyResources(Me.LabelMessage, StringTable.ia(-635233165))
-        Me.LabelMessage.Name = StringTable.ia(-635233165)
+        resources.ApplyResources(Me.LabelMessage, StringTable.GetString(-635233165))
+        Me.LabelMessage.Name = StringTable.GetString(-635233165)
         '
         'ProgressBarProcess
         '
-        resources.ApplyResources(Me.ProgressBarProcess, StringTable.ia(-635232945))
-        Me.ProgressBarProcess.Name = StringTable.ia(-635232945)
+        resources.ApplyResources(Me.ProgressBarProcess, StringTable.GetString(-635232945))
+        Me.ProgressBarProcess.Name = StringTable.GetString(-635232945)
         '
         'LabelQuery
         '
-        resources.ApplyResources(Me.LabelQuery, StringTable.ia(-635233152))
-        Me.LabelQuery.Name = StringTable.ia(-635233152)
+        resources.ApplyResources(Me.LabelQuery, StringTable.GetString(-635233152))
+        Me.LabelQuery.Name = StringTable.GetString(-635233152)
         '
         'ButtonCancel
         '
-        resources.ApplyResources(Me.ButtonCancel, StringTable.ia(-635233105))
+        resources.ApplyResources(Me.ButtonCancel, StringTable.GetString(-635233105))
         Me.ButtonCancel.DialogResult = System.Windows.Forms.DialogResult.Cancel
-        Me.ButtonCancel.Name = StringTable.ia(-635233105)
+        Me.ButtonCancel.Name = StringTable.GetString(-635233105)
         Me.ButtonCancel.UseVisualStyleBackColor = True
         '
         'DownloaderForm
         '
-        resources.ApplyResources(Me, StringTable.ia(-635232840))
+        resources.ApplyResources(Me, StringTable.GetString(-635232840))
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.Controls.Add(Me.ButtonCancel)
         Me.Controls.Add(Me.LabelQuery)
@@ -175,7 +175,7 @@ Partial Public Class DownloaderForm
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedToolWindow
         Me.MaximizeBox = False
         Me.MinimizeBox = False
-        Me.Name = StringTable.ia(-635233092)
+        Me.Name = StringTable.GetString(-635233092)
         Me.ResumeLayout(False)
         Me.PerformLayout()
 
@@ -537,7 +537,7 @@ Partial Public Class DownloaderForm
                         ' InStr finds only the first separator. Say it sits at position 4 of an
                         ' 8-character entry: characters 1-3 become _baseSymbol and 5-8 become
                         ' _expirySuffix. An entry with no separator is used whole.
-                        NumCountIfInterims = InStr(_baseSymbol, AppConfig.hf().SeparatorForOption, CompareMethod.Text)
+                        NumCountIfInterims = InStr(_baseSymbol, AppConfig.MySettingsXLFactory.SeparatorForOption, CompareMethod.Text)
                         If NumCountIfInterims > 0 Then
                             _expirySuffix = Mid(_baseSymbol, NumCountIfInterims + 1)
                             _baseSymbol = Mid(_baseSymbol, 1, NumCountIfInterims - 1)
@@ -546,7 +546,7 @@ Partial Public Class DownloaderForm
                         ' shortened value for later messages and sheet names.
                         _mainLoader.StartLoadCBOEOptionsData(_baseSymbol)
                     Case (DownloaderXLManager.TypeWebRequest.WebYahooServerOptions)
-                        NumCountIfPeriod = InStr(_baseSymbol, AppConfig.hf().SeparatorForOption, CompareMethod.Text)
+                        NumCountIfPeriod = InStr(_baseSymbol, AppConfig.MySettingsXLFactory.SeparatorForOption, CompareMethod.Text)
                         If NumCountIfPeriod > 0 Then
                             _expirySuffix = Mid(_baseSymbol, NumCountIfPeriod + 1)
                             _baseSymbol = Mid(_baseSymbol, 1, NumCountIfPeriod - 1)
@@ -568,7 +568,7 @@ Partial Public Class DownloaderForm
             End If
 
         Catch ex As Exception
-            MsgBox(ex.Message, , StringTable.ia(-635233236))
+            MsgBox(ex.Message, , StringTable.GetString(-635233236))
         End Try
 
     End Sub
@@ -593,7 +593,7 @@ Partial Public Class DownloaderForm
         Try
             indexofTickers = indexofTickers + 1
 
-            LabelMessage.Text = TextBuilder.GetText(86, StringTable.ia(-635233081)) & textLabel
+            LabelMessage.Text = TextBuilder.GetText(86, StringTable.GetString(-635233081)) & textLabel
 
             ' The bar and counter label are updated only while the count is within twice the
             ' total. The message label is always updated.
@@ -601,12 +601,12 @@ Partial Public Class DownloaderForm
 
                 ProgressBarProcess.Value = CType(indexofTickers, Integer)
 
-                LabelQuery.Text = TextBuilder.GetText(85, StringTable.ia(-635233064)) & CStr(indexofTickers) & TextBuilder.GetText(152, StringTable.ia(-635233257)) & CStr(totalTickers)
+                LabelQuery.Text = TextBuilder.GetText(85, StringTable.GetString(-635233064)) & CStr(indexofTickers) & TextBuilder.GetText(152, StringTable.GetString(-635233257)) & CStr(totalTickers)
 
             End If
 
         Catch ex As Exception
-            MsgBox(ex.Message, , StringTable.ia(-635233236))
+            MsgBox(ex.Message, , StringTable.GetString(-635233236))
         End Try
     End Sub
 
@@ -628,7 +628,7 @@ Partial Public Class DownloaderForm
         ElseIf CreateNewSheet = DownloaderXLManager.CreateSheet.ActiveSheet Then
             ' The active sheet's name is read through a late-bound property get on the Excel
             ' object.
-            sheetName = CStr(CallByName(MyExcelProperties.MyExcel.ActiveSheet, StringTable.ia(-635233046), CallType.Get))
+            sheetName = CStr(CallByName(MyExcelProperties.MyExcel.ActiveSheet, StringTable.GetString(-635233046), CallType.Get))
         ElseIf CreateNewSheet = DownloaderXLManager.CreateSheet.NewSheet Then
             sheetName = CreateUniqueSheet(PrefixSheetName & tickerName)
         ElseIf CreateNewSheet = DownloaderXLManager.CreateSheet.TickerSheet Then
@@ -646,7 +646,7 @@ Partial Public Class DownloaderForm
             Dim sheetName As String = ResolveSheetName(_baseSymbol)
             TrySetCellValue(sheetName, addressOutput, text)
         Catch ex As Exception
-            MsgBox(ex.Message, , StringTable.ia(-635233236))
+            MsgBox(ex.Message, , StringTable.GetString(-635233236))
         End Try
     End Sub
 
@@ -709,7 +709,7 @@ Partial Public Class DownloaderForm
     ''' </summary>
     Private Sub SetWebExceptionMessage(ByVal exceprion As WebException, ByVal request As AxdlRequest)
 
-        _errorMessage = exceprion.Message.ToString() & TextBuilder.GetText(153, StringTable.ia(-635233025)) & _baseSymbol & TextBuilder.GetText(154, StringTable.ia(-635232497)) & NameDataCource
+        _errorMessage = exceprion.Message.ToString() & TextBuilder.GetText(153, StringTable.GetString(-635233025)) & _baseSymbol & TextBuilder.GetText(154, StringTable.GetString(-635232497)) & NameDataCource
 
     End Sub
 
@@ -718,7 +718,7 @@ Partial Public Class DownloaderForm
     ''' </summary>
     Private Sub SetRequestErrorMessage(ByVal request As AxdlRequest)
 
-        _errorMessage = request.GetRequestUrl().ToString() & TextBuilder.GetText(155, StringTable.ia(-635232487)) & _baseSymbol & TextBuilder.GetText(154, StringTable.ia(-635232497)) & NameDataCource
+        _errorMessage = request.GetRequestUrl().ToString() & TextBuilder.GetText(155, StringTable.GetString(-635232487)) & _baseSymbol & TextBuilder.GetText(154, StringTable.GetString(-635232497)) & NameDataCource
 
     End Sub
 
@@ -855,7 +855,7 @@ Partial Public Class DownloaderForm
             End If
 
         Catch exception As Exception
-            MsgBox(exception.Message, , StringTable.ia(-635233236))
+            MsgBox(exception.Message, , StringTable.GetString(-635233236))
         End Try
 
     End Sub
@@ -887,13 +887,13 @@ Partial Public Class DownloaderForm
             ' A missing data object and an empty parameter list produce the same message, which
             ' names the ticker, the source and the date range.
             If inputData Is Nothing = True Then
-                outputFirstRowToExcel = DownloaderXLManager.textHistoricalQuoteDataUnavailable & TextBuilder.GetText(153, StringTable.ia(-635233025)) & _baseSymbol & TextBuilder.GetText(154, StringTable.ia(-635232497)) & NameDataCource & TextBuilder.GetText(156, StringTable.ia(-635232450)) & CStr(startDate) & TextBuilder.GetText(157, StringTable.ia(-635232439)) & CStr(endDate)
+                outputFirstRowToExcel = DownloaderXLManager.textHistoricalQuoteDataUnavailable & TextBuilder.GetText(153, StringTable.GetString(-635233025)) & _baseSymbol & TextBuilder.GetText(154, StringTable.GetString(-635232497)) & NameDataCource & TextBuilder.GetText(156, StringTable.GetString(-635232450)) & CStr(startDate) & TextBuilder.GetText(157, StringTable.GetString(-635232439)) & CStr(endDate)
 
                 WriteOutput(outputFirstRowToExcel)
 
             ElseIf inputData.ParameterList.Count = 0 Then
 
-                outputFirstRowToExcel = DownloaderXLManager.textHistoricalQuoteDataUnavailable & TextBuilder.GetText(153, StringTable.ia(-635233025)) & _baseSymbol & TextBuilder.GetText(154, StringTable.ia(-635232497)) & NameDataCource & TextBuilder.GetText(156, StringTable.ia(-635232450)) & CStr(startDate) & TextBuilder.GetText(157, StringTable.ia(-635232439)) & CStr(endDate)
+                outputFirstRowToExcel = DownloaderXLManager.textHistoricalQuoteDataUnavailable & TextBuilder.GetText(153, StringTable.GetString(-635233025)) & _baseSymbol & TextBuilder.GetText(154, StringTable.GetString(-635232497)) & NameDataCource & TextBuilder.GetText(156, StringTable.GetString(-635232450)) & CStr(startDate) & TextBuilder.GetText(157, StringTable.GetString(-635232439)) & CStr(endDate)
                 WriteOutput(outputFirstRowToExcel)
 
             Else
@@ -910,7 +910,7 @@ Partial Public Class DownloaderForm
 
                 ' The header line joins a prefix, the ticker, TitleTicker and the current date and
                 ' time.
-                outputFirstRowToExcel = TextBuilder.GetText(86, StringTable.ia(-635233081)) & inputData.TickerName & StringTable.ia(-635232426) & TitleTicker & FormatDateTime(Now, DateFormat.GeneralDate)
+                outputFirstRowToExcel = TextBuilder.GetText(86, StringTable.GetString(-635233081)) & inputData.TickerName & StringTable.GetString(-635232426) & TitleTicker & FormatDateTime(Now, DateFormat.GeneralDate)
 
                 WriteDataToSheet(ActiveExcelSheet, valuesToExcel, addressOutput, outputFirstRowToExcel, Nothing, Nothing, Nothing, False)
 
@@ -925,7 +925,7 @@ Partial Public Class DownloaderForm
             ProcessNextTicker()
 
         Catch exception As Exception
-            MsgBox(exception.Message, , StringTable.ia(-635233236))
+            MsgBox(exception.Message, , StringTable.GetString(-635233236))
             indexTicker = indexTicker + 1
             ProcessNextTicker()
         End Try

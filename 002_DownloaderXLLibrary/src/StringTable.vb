@@ -7,9 +7,5 @@ Namespace DownloaderXLLibrary
         Public Shared Function GetString(ByVal id As Integer) As String
             Return String.Empty
         End Function
-
-        Public Shared Function ia(ByVal id As Integer) As String
-            Return GetString(id)
-        End Function
     End Class
 End Namespace
