@@ -392,7 +392,7 @@ Partial Public Class DownloaderForm
                     ' This changes the field itself, so the sheet name and message below include
                     ' the expiry. The field must be reset before another response is handled, or
                     ' the suffix is appended again.
-                    _baseSymbol &= AppConfig.MySettingsXLFactory.SeparatorForOption & _expirySuffix
+                    _baseSymbol &= My.Settings.SeparatorForOption & _expirySuffix
                 End If
 
                 Dim sheetName As String = ResolveSheetName(_baseSymbol)

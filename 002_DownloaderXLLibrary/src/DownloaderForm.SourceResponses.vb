@@ -547,7 +547,7 @@ Partial Public Class DownloaderForm
                 ' suffixed symbol.
                 If _expirySuffix Is Nothing Then
                 Else
-                    _baseSymbol = _baseSymbol & AppConfig.MySettingsXLFactory.SeparatorForOption & _expirySuffix
+                    _baseSymbol = _baseSymbol & My.Settings.SeparatorForOption & _expirySuffix
                 End If
                 Dim buf = ResolveSheetName(_baseSymbol)
                 Dim nameSheet =

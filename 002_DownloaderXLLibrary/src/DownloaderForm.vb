@@ -537,7 +537,7 @@ Partial Public Class DownloaderForm
                         ' InStr finds only the first separator. Say it sits at position 4 of an
                         ' 8-character entry: characters 1-3 become _baseSymbol and 5-8 become
                         ' _expirySuffix. An entry with no separator is used whole.
-                        NumCountIfInterims = InStr(_baseSymbol, AppConfig.MySettingsXLFactory.SeparatorForOption, CompareMethod.Text)
+                        NumCountIfInterims = InStr(_baseSymbol, My.Settings.SeparatorForOption, CompareMethod.Text)
                         If NumCountIfInterims > 0 Then
                             _expirySuffix = Mid(_baseSymbol, NumCountIfInterims + 1)
                             _baseSymbol = Mid(_baseSymbol, 1, NumCountIfInterims - 1)
@@ -546,7 +546,7 @@ Partial Public Class DownloaderForm
                         ' shortened value for later messages and sheet names.
                         _mainLoader.StartLoadCBOEOptionsData(_baseSymbol)
                     Case (DownloaderXLManager.TypeWebRequest.WebYahooServerOptions)
-                        NumCountIfPeriod = InStr(_baseSymbol, AppConfig.MySettingsXLFactory.SeparatorForOption, CompareMethod.Text)
+                        NumCountIfPeriod = InStr(_baseSymbol, My.Settings.SeparatorForOption, CompareMethod.Text)
                         If NumCountIfPeriod > 0 Then
                             _expirySuffix = Mid(_baseSymbol, NumCountIfPeriod + 1)
                             _baseSymbol = Mid(_baseSymbol, 1, NumCountIfPeriod - 1)

@@ -195,7 +195,7 @@ Partial Public Class DownloaderXLForm
         '
         dlgf.TitleTicker = str
         ' The dialog splits option tickers at the separator it reads from the settings.
-        AppConfig.MySettingsXLFactory.SeparatorForOption = TickerTextBox.Text
+        My.Settings.SeparatorForOption = TickerTextBox.Text
         dlgf.ShowDialog()
         dlgf.Dispose()
         dlgf = Nothing

@@ -17,7 +17,7 @@ Partial Public Class DownloaderXLForm
 
         ApplyTooltips()
 
-        Dim mMySettingsXL As My.MySettings = AppConfig.MySettingsXLFactory
+        Dim mMySettingsXL As My.MySettings = My.Settings
 
         Me.ShowProgressCheck.Checked = mMySettingsXL.SaveSettings
         ' NumericUpDown throws if Value falls outside Minimum to Maximum, so the stored number
@@ -167,7 +167,7 @@ Partial Public Class DownloaderXLForm
 
     Private Sub SaveSettings()
 
-        Dim mMySettingsXL As My.MySettings = AppConfig.MySettingsXLFactory
+        Dim mMySettingsXL As My.MySettings = My.Settings
         mMySettingsXL.SaveSettings = Me.ShowProgressCheck.Checked
 
         ' When the box is unchecked, only the opt-out flag is stored. Every other setting keeps
@@ -250,7 +250,7 @@ Partial Public Class DownloaderXLForm
 
         ' Nothing here calls Save. The values written below reach storage only through the Save
         ' call made by the caller.
-        Dim mMySettingsXL As My.MySettings = AppConfig.MySettingsXLFactory
+        Dim mMySettingsXL As My.MySettings = My.Settings
 
         ' В The DatePicker отсутствует функция написания даты начала
         ' периода InitialDate, поэтому приходиться
@@ -317,7 +317,7 @@ Partial Public Class DownloaderXLForm
 
             ' After the reset, the defaults are reloaded and then LoadSettings copies them back
             ' into the controls, so the form shows the reset values straight away.
-            AppConfig.MySettingsXLFactory.Reset()
+            My.Settings.Reset()
 
             DownloaderXLManager.LoadFieldsOneStartSearchXL()
             LoadSettings()
@@ -343,7 +343,7 @@ Partial Public Class DownloaderXLForm
         Dim mCurrentCultureMatch As EnumCultureMatch = EnumCultureMatch.None
 
         Dim mCurrentCulture As CultureInfo = _
-            AppConfig.MySettingsXLFactory.Language
+            My.Settings.Language
 
         ' Ищем все папки с названием языков
         mArrayCulture.AddRange _
