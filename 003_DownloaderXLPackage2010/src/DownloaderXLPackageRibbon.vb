@@ -40,18 +40,18 @@ Public Class DownloaderXLPackageRibbon
 
     Private Sub Registration_Click(ByVal sender As System.Object, ByVal e As Microsoft.Office.Tools.Ribbon.RibbonControlEventArgs) Handles Registration.Click
         ' Registration uses its own new manager rather than the shared one.
-        Dim mGroupProduct As New DownloaderXLLibrary.DownloaderXLManager
-        mGroupProduct.GroupNameProduct = GroupNameProduct
-        mGroupProduct.GroupProduct = GroupProduct
+        Dim registrationManager As New DownloaderXLLibrary.DownloaderXLManager
+        registrationManager.GroupNameProduct = GroupNameProduct
+        registrationManager.GroupProduct = GroupProduct
 
-        mGroupProduct.RunRegistration()
+        registrationManager.RunRegistration()
     End Sub
 
     Private Sub btnAbout_Click(ByVal sender As System.Object, ByVal e As Microsoft.Office.Tools.Ribbon.RibbonControlEventArgs) Handles btnAbout.Click
-        Dim mAboiutForm As New AboutLibrary.AboutForm With {
+        Dim aboutForm As New AboutLibrary.AboutForm With {
             .AssemblyInfoProgect = New Microsoft.VisualBasic.ApplicationServices.AssemblyInfo(GetType(DownloaderXLPackageRibbon).Assembly)
             }
-        mAboiutForm.ShowDialog()
+        aboutForm.ShowDialog()
     End Sub
 
     Private _dManager As DownloaderXLLibrary.DownloaderXLManager
@@ -93,7 +93,7 @@ Public Class DownloaderXLPackageRibbon
     End Sub
 
     Private Sub LoadLanguages()
-        Dim cul As EnumCultureMatch = EnumCultureMatch.None
+        Dim bestMatch As EnumCultureMatch = EnumCultureMatch.None
 
         ' CodeBase is a file URI; its local path gives the add-in's folder.
         Dim aPath As String = IO.Path.GetDirectoryName(New Uri(System.Reflection.Assembly.GetExecutingAssembly.CodeBase).LocalPath)
@@ -108,13 +108,13 @@ Public Class DownloaderXLPackageRibbon
         Dim paired As Integer = 0
         Dim i As Integer = 0
 
-        For Each register As String In aListDirectoriesCultureName
+        For Each cultureFolder As String In aListDirectoriesCultureName
 
             Try
-                Dim len = IO.Path.GetFileName(register)
+                Dim cultureName = IO.Path.GetFileName(cultureFolder)
                 ' A folder name that is not a culture throws here; i is not advanced, so the
                 ' next valid folder takes that slot.
-                Dim c As New CultureInfo(len)
+                Dim c As New CultureInfo(cultureName)
                 ' Each valid culture folder fills the next item by position; past the two items
                 ' made in the designer, a new one is added for it.
                 If i >= cboxLanguage.Items.Count Then cboxLanguage.Items.Add(Globals.Factory.GetRibbonFactory().CreateRibbonDropDownItem)
@@ -125,8 +125,8 @@ Public Class DownloaderXLPackageRibbon
                     found = EnumCultureMatch.Region
                 ElseIf c.TwoLetterISOLanguageName = current.TwoLetterISOLanguageName Then
                     found = If(c.IsNeutralCulture, EnumCultureMatch.Neutral, EnumCultureMatch.Language)
-                    If found > cul Then
-                        cul = found
+                    If found > bestMatch Then
+                        bestMatch = found
                     End If
                     paired += 1
                 End If
@@ -161,8 +161,8 @@ Public Class DownloaderXLPackageRibbon
 
     Private Sub btnHelp_Click(ByVal sender As System.Object, ByVal e As Microsoft.Office.Tools.Ribbon.RibbonControlEventArgs) Handles btnHelp.Click
 
-        Dim printHelpXls As String = IO.Path.Combine(IO.Path.GetDirectoryName(New Uri(System.Reflection.Assembly.GetExecutingAssembly.GetName().CodeBase).LocalPath), "DownloaderXL.chm")
-        System.Windows.Forms.Help.ShowHelp(Nothing, printHelpXls, System.Windows.Forms.HelpNavigator.TableOfContents)
+        Dim helpFile As String = IO.Path.Combine(IO.Path.GetDirectoryName(New Uri(System.Reflection.Assembly.GetExecutingAssembly.GetName().CodeBase).LocalPath), "DownloaderXL.chm")
+        System.Windows.Forms.Help.ShowHelp(Nothing, helpFile, System.Windows.Forms.HelpNavigator.TableOfContents)
     End Sub
 
     Public Property FreeProgram As Boolean
