@@ -16,39 +16,39 @@ Public Class AutoUpdate
     ''' always means the installed version is unknown.
     ''' </summary>
     Private Function ReadCurrentVersion() As String
-        Dim objReturns As String = Nothing
+        Dim installedVersion As String = Nothing
         Try
-            Dim LicenseKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(Me.RegistryKeyPath)
-            Dim ReadTirm As String = LicenseKey.GetValue(Me.KeyReestr)
-            LicenseKey.Close()
-            If Not String.IsNullOrEmpty(ReadTirm) Then
-                objReturns = ReadTirm
+            Dim versionKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(Me.RegistryKeyPath)
+            Dim versionValue As String = versionKey.GetValue(Me.KeyReestr)
+            versionKey.Close()
+            If Not String.IsNullOrEmpty(versionValue) Then
+                installedVersion = versionValue
             End If
         Catch ex As Exception
         End Try
-        Return objReturns
+        Return installedVersion
     End Function
     ''' <summary>
     ''' Returns the whole response body, or Nothing when the download reported any error.
     ''' </summary>
     Private Function ReadNewVersion() As String
-        Dim objReturns As String = Nothing
+        Dim latestVersion As String = Nothing
         Try
-            Dim VersionUrl As New DownloadVersion
-            Dim exstring As String = Nothing
-            With VersionUrl
+            Dim download As New DownloadVersion
+            Dim errorMessage As String = Nothing
+            With download
                 .URL = Me.URLHomeVersion
                 .Extended()
-                exstring = .ErMessage
-                objReturns = .strReply
+                errorMessage = .ErMessage
+                latestVersion = .strReply
             End With
             ' A recorded error discards the reply even if some text was read.
-            If Not (String.IsNullOrEmpty(exstring)) Then
-                objReturns = Nothing
+            If Not (String.IsNullOrEmpty(errorMessage)) Then
+                latestVersion = Nothing
             End If
         Catch ex As Exception
         End Try
-        Return objReturns
+        Return latestVersion
     End Function
     ''' <summary>
     ''' CheckBoxAutomatically is ByRef so the caller gets back the user's choice from the dialog.
@@ -113,7 +113,7 @@ Public Class AutoUpdate
     ''' throws and gives False.
     ''' </summary>
     Private Function IsNewversion() As Boolean
-        Dim blrReturns As Boolean = False
+        Dim isNewer As Boolean = False
         Try
             Dim CurrentV1 As Integer = 0
             Dim CurrentV2 As Integer = 0
@@ -136,21 +136,21 @@ Public Class AutoUpdate
                 NewV3 = CLng(strVersion(2))
             End If
             If NewV1 > CurrentV1 Then
-                blrReturns = True
-                Return blrReturns
+                isNewer = True
+                Return isNewer
             End If
             If NewV1 = CurrentV1 Then
                 If NewV2 > CurrentV2 Then
-                    blrReturns = True
+                    isNewer = True
                 ElseIf NewV2 = CurrentV2 Then
                     If NewV3 > CurrentV3 Then
-                        blrReturns = True
+                        isNewer = True
                     End If
                 End If
             End If
         Catch ex As Exception
         End Try
-        Return blrReturns
+        Return isNewer
     End Function
     ''' <summary>
     ''' Performs a single GET. On failure ErMessage holds the exception message and strReply is
