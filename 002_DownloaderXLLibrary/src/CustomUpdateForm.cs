@@ -45,35 +45,34 @@ namespace DownloaderXLLibrary
 			dataGridViewMacros.Rows.Clear();
 			if (list != null)
 			{
-				foreach (string text in list)
+				foreach (string entry in list)
 				{
-					string[] array = text.Split(new char[]
+					string[] parts = entry.Split(new char[]
 					{
 						';'
 					});
-					int num = 0;
+					int partIndex = 0;
 					// Only entries that split into exactly two parts become rows; anything else is
 					// skipped, and a null list leaves the grid empty.
-					if (array.Length == 2)
+					if (parts.Length == 2)
 					{
 						dataGridViewMacros.Rows.Add();
 						int index = dataGridViewMacros.Rows.Count - 1;
 						// Rows start unchecked so the Run button and count begin disabled and at
 						// zero.
 						dataGridViewMacros["Column1", index].Value = false;
-						string[] array2 = array;
-						for (int i = 0; i < array2.Length; i = checked(i + 1))
+						for (int i = 0; i < parts.Length; i = checked(i + 1))
 						{
-							string text2 = array2[i];
-							if (num == 0)
+							string part = parts[i];
+							if (partIndex == 0)
 							{
-								dataGridViewMacros["Column2", index].Value = text2;
+								dataGridViewMacros["Column2", index].Value = part;
 							}
 							else
 							{
-								dataGridViewMacros["Column3", index].Value = text2;
+								dataGridViewMacros["Column3", index].Value = part;
 							}
-							num++;
+							partIndex++;
 						}
 					}
 				}
@@ -148,8 +147,8 @@ namespace DownloaderXLLibrary
 		private void CheckUncheckAll(ref bool myCheck)
 		{
 			DataGridView dataGridViewMacros = this.DataGridViewMacros;
-			int num = checked(dataGridViewMacros.Rows.Count - 1);
-			for (int i = 0; i <= num; i = checked(i + 1))
+			int lastRow = checked(dataGridViewMacros.Rows.Count - 1);
+			for (int i = 0; i <= lastRow; i = checked(i + 1))
 			{
 				dataGridViewMacros["Column1", i].Value = myCheck;
 			}
@@ -159,20 +158,20 @@ namespace DownloaderXLLibrary
 		private void EnableRun()
 		{
 			bool enabled = false;
-			int num2 = 0;
+			int checkedCount = 0;
 			DataGridView dataGridViewMacros = this.DataGridViewMacros;
-			int num3 = checked(dataGridViewMacros.Rows.Count - 1);
-			for (int i = 0; i <= num3; i = checked(i + 1))
+			int lastRow = checked(dataGridViewMacros.Rows.Count - 1);
+			for (int i = 0; i <= lastRow; i = checked(i + 1))
 			{
 				if (Operators.ConditionalCompareObjectEqual(dataGridViewMacros["Column1", i].Value, true, false))
 				{
 					enabled = true;
-					num2 = checked(num2 + 1);
+					checkedCount = checked(checkedCount + 1);
 				}
 			}
 			// Builds text such as "Quantity: 2 of 5" from the checked count and the total row
 			// count.
-			this.LabelCountOf.Text = MLString.ml_string(160, "Quantity: ") + Conversions.ToString(num2) + MLString.ml_string(152, " of ") + Conversions.ToString(dataGridViewMacros.Rows.Count);
+			this.LabelCountOf.Text = MLString.ml_string(160, "Quantity: ") + Conversions.ToString(checkedCount) + MLString.ml_string(152, " of ") + Conversions.ToString(dataGridViewMacros.Rows.Count);
 			this.ButtonRun.Enabled = enabled;
 		}
 		

@@ -17,13 +17,12 @@ namespace DownloaderXLLibrary
             // Grows the array to iCallsCount + 1 slots while keeping the existing records, so slot
             // iCallsCount is the new free slot that the shift below fills.
             mArray = (TypeYahooOptions[])Utils.CopyArray((Array)mArray, (Array)new TypeYahooOptions[iCallsCount + 1]);
-            int num1 = iCallsCount;
-            int num2 = iCall + 1;
-            int index = num1;
+            int lowestIndex = iCall + 1;
+            int index = iCallsCount;
             // Shifts records from iCall upward by one, walking from the top down so no record is
             // overwritten before it has been copied; after the loop slots iCall and iCall + 1 hold
             // the same data.
-            while (index >= num2)
+            while (index >= lowestIndex)
             {
                 mArray[index].AskCall = mArray[index - 1].AskCall;
                 mArray[index].BidCall = mArray[index - 1].BidCall;
@@ -62,8 +61,8 @@ namespace DownloaderXLLibrary
             int index = iCall;
             // UBound gives the last index, so the scan covers iCall through the end of the array
             // inclusive.
-            int num = Information.UBound((Array)mArray, 1);
-            while (index <= num)
+            int lastIndex = Information.UBound(mArray, 1);
+            while (index <= lastIndex)
             {
                 if (DateTime.Compare(mArray[index].ExpirationDate, ExpirationDate) == 0)
                 {
@@ -90,7 +89,7 @@ namespace DownloaderXLLibrary
                 // slot after the last record.
                 ++index;
             }
-            if (index > num)
+            if (index > lastIndex)
                 iCall = index;
             return flag;
         }
@@ -168,7 +167,7 @@ namespace DownloaderXLLibrary
         /// </summary>
         private object CreateMasBtcEData(ref AxdlLibrary.Api.Data.BtcE[] mArray)
         {
-            object CreateMasBtcEData;
+            object result;
             try
             {
                 int num1 = 7;
@@ -205,16 +204,16 @@ namespace DownloaderXLLibrary
                     objArray[num2, 5] = RuntimeHelpers.GetObjectValue(Interaction.IIf(Decimal.Compare(btcE.VolFrom, new Decimal()) == 0, (object)0, (object)btcE.VolFrom));
                     objArray[num2, 6] = RuntimeHelpers.GetObjectValue(Interaction.IIf(Decimal.Compare(btcE.VolTo, new Decimal()) == 0, (object)0, (object)btcE.VolTo));
                 }
-                CreateMasBtcEData = (object)objArray;
+                result = objArray;
             }
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
                 Exception exception = ex;
-                CreateMasBtcEData = (object)null;
+                result = null;
                 ProjectData.ClearProjectError();
             }
-            return CreateMasBtcEData;
+            return result;
         }
 
         /// <summary>
@@ -276,7 +275,7 @@ namespace DownloaderXLLibrary
             {
                 bool flag = false;
                 string text = null;
-                int num1 = 1;
+                int suffixNumber = 1;
                 if (Strings.Len(SheetName) > 0)
                 {
                     Microsoft.Office.Interop.Excel.Workbook activeWorkbook = MyExcelProperties.MyExcel.ActiveWorkbook;
@@ -303,8 +302,8 @@ namespace DownloaderXLLibrary
                         {
                             // The counter is appended to the base name rather than to the last
                             // candidate, so suffixes never stack, as in "BTC(1)(2)".
-                            text = SheetName + "(" + Conversions.ToString(num1) + ")";
-                            checked { ++num1; }
+                            text = SheetName + "(" + Conversions.ToString(suffixNumber) + ")";
+                            checked { ++suffixNumber; }
                         }
                         else
                             break;

@@ -20,21 +20,21 @@ namespace DownloaderXLLibrary
 		// this function for Transposed Excel Chart
 		private object ActiveChart_LegendDelete(ref Excel.Chart AChart, int CountDeleteLineLegend)
 		{
-			object ActiveChart_LegendDeleteRet = default;
+			object result = default;
 			try
 			{
 
-				Excel.Legend myLegent = AChart.Legend;
+				Excel.Legend myLegend = AChart.Legend;
 
 				if (CountDeleteLineLegend > 0)
 				{
-					if (Operators.ConditionalCompareObjectGreater(NewLateBinding.LateGet(myLegent.LegendEntries(), null, "Count", new object[] { }, null, null, null), CountDeleteLineLegend, false))
+					if (Operators.ConditionalCompareObjectGreater(NewLateBinding.LateGet(myLegend.LegendEntries(), null, "Count", new object[] { }, null, null, null), CountDeleteLineLegend, false))
 					{
-						for (int i = Conversions.ToInteger(Operators.SubtractObject(NewLateBinding.LateGet(myLegent.LegendEntries(), null, "Count", new object[] { }, null, null, null), 1)); i >= 1; i += -1)
-							NewLateBinding.LateCall(myLegent.LegendEntries(i), null, "Delete", new object[] { }, null, null, null, true);
+						for (int i = Conversions.ToInteger(Operators.SubtractObject(NewLateBinding.LateGet(myLegend.LegendEntries(), null, "Count", new object[] { }, null, null, null), 1)); i >= 1; i += -1)
+							NewLateBinding.LateCall(myLegend.LegendEntries(i), null, "Delete", new object[] { }, null, null, null, true);
 					}
 				}
-				myLegent = null;
+				myLegend = null;
 			}
 			catch (Exception e)
 			{
@@ -44,14 +44,14 @@ namespace DownloaderXLLibrary
 				ProjectData.ClearProjectError();
 			}
 
-			return ActiveChart_LegendDeleteRet;
+			return result;
 		}
 
 
 		// this function for Transposed Excel Chart
 		private object ActiveChart_Legend(ref Excel.Chart AChart)
 		{
-			object ActiveChart_LegendRet = default;
+			object result = default;
 			try
 			{
 
@@ -88,13 +88,13 @@ namespace DownloaderXLLibrary
 				ProjectData.ClearProjectError();
 			}
 
-			return ActiveChart_LegendRet;
+			return result;
 		}
 
 		// this function for Transposed Excel Chart
 		private object ActiveChart_Axes(ref Excel.Chart AChart, bool MyFlag)
 		{
-			object ActiveChart_AxesRet = default;
+			object result = default;
 			try
 			{
 
@@ -142,13 +142,13 @@ namespace DownloaderXLLibrary
 				ProjectData.ClearProjectError();
 			}
 
-			return ActiveChart_AxesRet;
+			return result;
 		}
 
 		// this function for Transposed Excel Chart
 		private object ActiveChart_PlotArea(ref Excel.Chart AChart, [Optional, DefaultParameterValue(0)] ref int DopTop, [Optional, DefaultParameterValue(0)] ref int DopHeight)
 		{
-			object ActiveChart_PlotAreaRet = default;
+			object result = default;
 			int ipHeight = 15;
 			int ipWidth = 18;
 			int ipRightMargin = 8;
@@ -177,13 +177,13 @@ namespace DownloaderXLLibrary
 				ProjectData.ClearProjectError();
 			}
 
-			return ActiveChart_PlotAreaRet;
+			return result;
 		}
 
 		// returns the part of the chart name after the first space
 		private string ShapeName(string myActiveChartName)
 		{
-			string ShapeNameRet = default;
+			string result = default;
 			try
 			{
 
@@ -191,11 +191,11 @@ namespace DownloaderXLLibrary
 
 				if (posi != 0)
 				{
-					ShapeNameRet = Strings.Mid(myActiveChartName, checked(posi + 1));
+					result = Strings.Mid(myActiveChartName, checked(posi + 1));
 				}
 				else
 				{
-					ShapeNameRet = myActiveChartName;
+					result = myActiveChartName;
 				}
 
 
@@ -208,7 +208,7 @@ namespace DownloaderXLLibrary
 				ProjectData.ClearProjectError();
 			}
 
-			return ShapeNameRet;
+			return result;
 		}
 
 		// write macros

@@ -10,34 +10,34 @@ namespace DownloaderXLLibrary
         private void ChartTrendLine(ref Microsoft.Office.Interop.Excel.Chart AChart, ref int CountDeleteLineLegend, ref double myMinScale, ref double myMaxScale)
         {
             var ActiveChart = AChart;
-            Microsoft.Office.Interop.Excel.Trendline RetTrendline;
+            Microsoft.Office.Interop.Excel.Trendline newTrendline;
             if (Operators.ConditionalCompareObjectGreaterEqual(NewLateBinding.LateGet(ActiveChart.SeriesCollection(RuntimeHelpers.GetObjectValue(System.Reflection.Missing.Value)), null, "Count", new object[] { }, null, null, null), 4, false))
             {
                 if (ActiveChart.SeriesCollection(4) != null)
                 {
-                    RetTrendline = (Microsoft.Office.Interop.Excel.Trendline)NewLateBinding.LateGet(NewLateBinding.LateGet(ActiveChart.SeriesCollection(4), null, "Trendlines", new object[] { }, null, null, null), null, "Add", new object[] { }, null, null, null);
+                    newTrendline = (Microsoft.Office.Interop.Excel.Trendline)NewLateBinding.LateGet(NewLateBinding.LateGet(ActiveChart.SeriesCollection(4), null, "Trendlines", new object[] { }, null, null, null), null, "Add", new object[] { }, null, null, null);
                 }
                 else
                 {
-                    RetTrendline = (Microsoft.Office.Interop.Excel.Trendline)NewLateBinding.LateGet(NewLateBinding.LateGet(ActiveChart.SeriesCollection(1), null, "Trendlines", new object[] { }, null, null, null), null, "Add", new object[] { }, null, null, null);
+                    newTrendline = (Microsoft.Office.Interop.Excel.Trendline)NewLateBinding.LateGet(NewLateBinding.LateGet(ActiveChart.SeriesCollection(1), null, "Trendlines", new object[] { }, null, null, null), null, "Add", new object[] { }, null, null, null);
                 }
             }
             else if (Operators.ConditionalCompareObjectGreaterEqual(NewLateBinding.LateGet(ActiveChart.SeriesCollection(RuntimeHelpers.GetObjectValue(System.Reflection.Missing.Value)), null, "Count", new object[] { }, null, null, null), 3, false))
             {
                 if (ActiveChart.SeriesCollection(3) != null)
                 {
-                    RetTrendline = (Microsoft.Office.Interop.Excel.Trendline)NewLateBinding.LateGet(NewLateBinding.LateGet(ActiveChart.SeriesCollection(3), null, "Trendlines", new object[] { }, null, null, null), null, "Add", new object[] { }, null, null, null);
+                    newTrendline = (Microsoft.Office.Interop.Excel.Trendline)NewLateBinding.LateGet(NewLateBinding.LateGet(ActiveChart.SeriesCollection(3), null, "Trendlines", new object[] { }, null, null, null), null, "Add", new object[] { }, null, null, null);
                 }
                 else
                 {
-                    RetTrendline = (Microsoft.Office.Interop.Excel.Trendline)NewLateBinding.LateGet(NewLateBinding.LateGet(ActiveChart.SeriesCollection(1), null, "Trendlines", new object[] { }, null, null, null), null, "Add", new object[] { }, null, null, null);
+                    newTrendline = (Microsoft.Office.Interop.Excel.Trendline)NewLateBinding.LateGet(NewLateBinding.LateGet(ActiveChart.SeriesCollection(1), null, "Trendlines", new object[] { }, null, null, null), null, "Add", new object[] { }, null, null, null);
                 }
             }
             else
             {
-                RetTrendline = (Microsoft.Office.Interop.Excel.Trendline)NewLateBinding.LateGet(NewLateBinding.LateGet(ActiveChart.SeriesCollection(1), null, "Trendlines", new object[] { }, null, null, null), null, "Add", new object[] { }, null, null, null);
+                newTrendline = (Microsoft.Office.Interop.Excel.Trendline)NewLateBinding.LateGet(NewLateBinding.LateGet(ActiveChart.SeriesCollection(1), null, "Trendlines", new object[] { }, null, null, null), null, "Add", new object[] { }, null, null, null);
             }
-            var trendLine = RetTrendline;
+            var trendLine = newTrendline;
             trendLine.Type = (Microsoft.Office.Interop.Excel.XlTrendlineType)_typeTrendLyne;
             if (_Forward > 0)
             {
@@ -167,10 +167,10 @@ namespace DownloaderXLLibrary
                     }
                 }
 
-                object argobjObject = ((Microsoft.Office.Interop.Excel._Chart)AChart).Axes(Microsoft.Office.Interop.Excel.XlAxisType.xlValue, Microsoft.Office.Interop.Excel.XlAxisGroup.xlPrimary);
-                NewLateBinding.LateSetComplex(argobjObject, null, "MinimumScale", new object[] { myMinScale }, null, null, false, true);
-                NewLateBinding.LateSetComplex(argobjObject, null, "MaximumScale", new object[] { myMaxScale }, null, null, false, true);
-                argobjObject = null;
+                object valueAxis = ((Microsoft.Office.Interop.Excel._Chart)AChart).Axes(Microsoft.Office.Interop.Excel.XlAxisType.xlValue, Microsoft.Office.Interop.Excel.XlAxisGroup.xlPrimary);
+                NewLateBinding.LateSetComplex(valueAxis, null, "MinimumScale", new object[] { myMinScale }, null, null, false, true);
+                NewLateBinding.LateSetComplex(valueAxis, null, "MaximumScale", new object[] { myMaxScale }, null, null, false, true);
+                valueAxis = null;
             }
         }
 
@@ -244,7 +244,7 @@ namespace DownloaderXLLibrary
                 int[] LowRange = new int[3];
                 int[] CloseRange = new int[3];
                 int[] VolumeRange = new int[3];
-                int[] AdjustOpenRange = new int[3];
+                int[] AdjCloseRange = new int[3];
                 int[] DividendRange = new int[3];
                 MyActiveSheet = (Microsoft.Office.Interop.Excel.Worksheet)MyExcelProperties.MyExcel.ActiveWorkbook.ActiveSheet;
                 ((Microsoft.Office.Interop.Excel._Worksheet)MyActiveSheet).Activate();
@@ -310,7 +310,7 @@ namespace DownloaderXLLibrary
 
                         if (Operators.CompareString(myLabel, "Adj.Close", false) == 0)
                         {
-                            AdjustOpenRange = new[] { myFirstRow, myLastRow, myCurrentColumn };
+                            AdjCloseRange = new[] { myFirstRow, myLastRow, myCurrentColumn };
                         }
 
                         if (Operators.CompareString(myLabel, "Dividends", false) == 0)
@@ -320,7 +320,7 @@ namespace DownloaderXLLibrary
                     }
                 }
                 MyActiveSheet = null;
-                retVal = new object[] { MyTicker, DateRange, OpenRange, HighRange, LowRange, CloseRange, VolumeRange, TimeRange, AdjustOpenRange, DividendRange };
+                retVal = new object[] { MyTicker, DateRange, OpenRange, HighRange, LowRange, CloseRange, VolumeRange, TimeRange, AdjCloseRange, DividendRange };
             }
             catch (Exception ex)
             {

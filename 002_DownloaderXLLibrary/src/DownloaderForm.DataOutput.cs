@@ -25,7 +25,7 @@ namespace DownloaderXLLibrary
             int rowsCount;
             string strRange;
             string formatrange;
-            string sub_tile;
+            string clearRange;
             int tmpPosition;
             int styleColor;
             string tmpFormat;
@@ -83,7 +83,7 @@ namespace DownloaderXLLibrary
                 TableLineStyle = xlContinuous;
                 TableLineWeight = xlThin;
                 TableLineColorIndex = -4105;
-                sub_tile = null;
+                clearRange = null;
                 formatrange = null;
                 MyExcel = MyExcelProperties.MyExcel;
                 // Номер первой строки для таблицы экспорта
@@ -92,13 +92,13 @@ namespace DownloaderXLLibrary
                 searchRange2 =
                     Microsoft.VisualBasic.CompilerServices.Conversions.ToString(Microsoft.VisualBasic.CompilerServices.Operators.ConcatenateObject(searchRange4 + ":",
                     NewLateBinding.LateGet(MyExcel.get_Range(searchRange4, System.Reflection.Missing.Value).Cells[Lign, (object)Col], null, "Address", new object[] { false, false }, null, null, null)));
-                sub_tile = Microsoft.VisualBasic.CompilerServices.Conversions.ToString(Microsoft.VisualBasic.CompilerServices.Operators.ConcatenateObject(searchRange4 + ":",
+                clearRange = Microsoft.VisualBasic.CompilerServices.Conversions.ToString(Microsoft.VisualBasic.CompilerServices.Operators.ConcatenateObject(searchRange4 + ":",
                     NewLateBinding.LateGet(MyExcel.get_Range(searchRange4, System.Reflection.Missing.Value).Cells[Lign + 4, (object)Col], null, "Address", new object[] { false, false }, null, null, null)));
                 // Адрес диапазона для заголовка
                 strRange = Microsoft.VisualBasic.CompilerServices.Conversions.ToString(Microsoft.VisualBasic.CompilerServices.Operators.ConcatenateObject(searchRange4 + ":",
                     NewLateBinding.LateGet(MyExcel.get_Range(searchRange4, System.Reflection.Missing.Value).Cells[1, (object)Col], null, "Address", new object[] { false, false }, null, null, null)));
                 // Очистили диапазон или весь лист 
-                ClearRangeValue(ref SheetName, ref sub_tile);
+                ClearRangeValue(ref SheetName, ref clearRange);
                 // Если есть "Закрытие" то найдем адрес колонки для выполнения условного форматирования (выделения цветом дня в ктором был максимум или минимум цены за период)
                 // Определил в какой колонке находится "Закрытие"
                 tmpPosition = ReturnIndexColumnClose(MasData);

@@ -4,7 +4,6 @@ using System.Reflection;
 using System.Runtime.CompilerServices;
 using System.Windows.Forms;
 using Microsoft.Office.Interop.Excel;
-using Microsoft.Office.Interop.Excel;
 using Microsoft.VisualBasic;
 using Microsoft.VisualBasic.CompilerServices;
 using DownloaderXLLibrary;
@@ -27,23 +26,23 @@ namespace DownloaderXLLibrary
         {
             // Excel's xlNone value, used both to remove border lines and to set an empty fill
             // pattern.
-            int Dark = -4142;
+            int xlNone = (int)Microsoft.Office.Interop.Excel.Constants.xlNone;
             {
                 var withBlock = ((Microsoft.Office.Interop.Excel._Application)MyExcelProperties.MyExcel).Range[AddresClearValue, Missing.Value];
                 // Clear removes values and formats first; the explicit resets below then pin each
                 // property to a known default state.
                 withBlock.Clear();
-                withBlock.Borders[XlBordersIndex.xlDiagonalDown].LineStyle = Dark;
-                withBlock.Borders[XlBordersIndex.xlDiagonalUp].LineStyle = Dark;
-                withBlock.Borders[XlBordersIndex.xlEdgeLeft].LineStyle = Dark;
-                withBlock.Borders[XlBordersIndex.xlEdgeTop].LineStyle = Dark;
-                withBlock.Borders[XlBordersIndex.xlEdgeBottom].LineStyle = Dark;
-                withBlock.Borders[XlBordersIndex.xlEdgeRight].LineStyle = Dark;
-                withBlock.Borders[XlBordersIndex.xlInsideVertical].LineStyle = Dark;
-                withBlock.Borders[XlBordersIndex.xlInsideHorizontal].LineStyle = Dark;
+                withBlock.Borders[XlBordersIndex.xlDiagonalDown].LineStyle = xlNone;
+                withBlock.Borders[XlBordersIndex.xlDiagonalUp].LineStyle = xlNone;
+                withBlock.Borders[XlBordersIndex.xlEdgeLeft].LineStyle = xlNone;
+                withBlock.Borders[XlBordersIndex.xlEdgeTop].LineStyle = xlNone;
+                withBlock.Borders[XlBordersIndex.xlEdgeBottom].LineStyle = xlNone;
+                withBlock.Borders[XlBordersIndex.xlEdgeRight].LineStyle = xlNone;
+                withBlock.Borders[XlBordersIndex.xlInsideVertical].LineStyle = xlNone;
+                withBlock.Borders[XlBordersIndex.xlInsideHorizontal].LineStyle = xlNone;
                 {
                     var withBlock1 = withBlock.Interior;
-                    withBlock1.Pattern = Dark;
+                    withBlock1.Pattern = xlNone;
                     withBlock1.TintAndShade = 0;
                     withBlock1.PatternTintAndShade = 0;
                 }

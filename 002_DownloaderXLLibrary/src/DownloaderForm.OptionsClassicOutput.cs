@@ -15,11 +15,11 @@ namespace DownloaderXLLibrary
         {
             var functionReturnValue = false;
             int rows, columns;
-            string scell1, cell2, rangeWrite;
+            string rangeFirstRow, rangeFilter, rangeWrite;
             int nbrow, nbcol, j;
-            string NF, NumFormat, rangeW, scell0;
+            string numberFormat, formatAddress, rangeW, rangeStrikeColumn;
             string rangeClear, rangeHeader, rangeRow, rangeFirstColumn, rangeNinthColumn, rangeDate, rangeConditions;
-            long xlThin = 1L, xlMedium = -4138L, xlCenter = -4108L, xlBottom = -4107L, xlAutomatic = -4105L, xlEdgeLeft = 7L, xlEdgeTop = 8L, xlEdgeBottom = 9L, xlEdgeRight = 10L, xlInsideVertical = 11L;
+            long xlContinuous = 1L, xlMedium = -4138L, xlCenter = -4108L, xlBottom = -4107L, xlAutomatic = -4105L, xlEdgeLeft = 7L, xlEdgeTop = 8L, xlEdgeBottom = 9L, xlEdgeRight = 10L, xlInsideVertical = 11L;
             object WSheet = null;
 
             try
@@ -34,17 +34,17 @@ namespace DownloaderXLLibrary
                 nbrow = 1;
                 j = 0;
                 nbcol = 1;
-                NF = null;
-                NumFormat = null;
+                numberFormat = null;
+                formatAddress = null;
                 rangeHeader = null;
                 rangeRow = null;
                 var MyExcel = MyExcelProperties.MyExcel;
                 rangeW = CellAddress(MyExcel.Range[addressOutput], 2, 1);
                 rangeWrite = rangeW + ":" + CellAddress(MyExcel.Range[rangeW], rows, columns);
                 rangeClear = rangeW + ":" + CellAddress(MyExcel.Range[rangeW], checked(rows + 4), columns);
-                scell1 = rangeW + ":" + CellAddress(MyExcel.Range[rangeW], 1, columns);
-                scell0 = CellAddress(MyExcel.Range[rangeW], 2, 8) + ":" + CellAddress(MyExcel.Range[rangeW], rows, 8);
-                cell2 = CellAddress(MyExcel.Range[rangeW], 1, 8) + ":" + CellAddress(MyExcel.Range[rangeW], rows, 8);
+                rangeFirstRow = rangeW + ":" + CellAddress(MyExcel.Range[rangeW], 1, columns);
+                rangeStrikeColumn = CellAddress(MyExcel.Range[rangeW], 2, 8) + ":" + CellAddress(MyExcel.Range[rangeW], rows, 8);
+                rangeFilter = CellAddress(MyExcel.Range[rangeW], 1, 8) + ":" + CellAddress(MyExcel.Range[rangeW], rows, 8);
                 rangeFirstColumn = CellAddress(MyExcel.Range[rangeW], 2, 1) + ":" + CellAddress(MyExcel.Range[rangeW], rows, 1);
                 rangeNinthColumn = CellAddress(MyExcel.Range[rangeW], 2, 9) + ":" + CellAddress(MyExcel.Range[rangeW], rows, 9);
 
@@ -59,7 +59,7 @@ namespace DownloaderXLLibrary
 
                 SetProperty(SheetRange(rangeWrite), "Value", MasData);
 
-                var WRangeW = SheetRange(scell1);
+                var WRangeW = SheetRange(rangeFirstRow);
                 SetProperty(Member(WRangeW, "Font"), "Bold", true);
                 SetProperty(WRangeW, "HorizontalAlignment", xlCenter);
                 SetProperty(WRangeW, "VerticalAlignment", xlCenter);
@@ -68,13 +68,13 @@ namespace DownloaderXLLibrary
                 nbrow = Conversions.ToInteger(Member(Member(SheetRange(rangeWrite), "Rows"), "Count"));
                 nbcol = Conversions.ToInteger(Member(Member(SheetRange(rangeWrite), "Columns"), "Count"));
 
-                foreach (object NF_loopForm in ListNumberFormats)
+                foreach (object format in ListNumberFormats)
                 {
-                    NF = Conversions.ToString(NF_loopForm);
+                    numberFormat = Conversions.ToString(format);
                     j = checked(j + 1);
                     var WcellsResize = Member(Member(SheetRange(rangeWrite), "Cells", j), "Resize", nbrow);
-                    NumFormat = Address(WcellsResize);
-                    SetProperty(SheetRange(NumFormat), "NumberFormat", NF);
+                    formatAddress = Address(WcellsResize);
+                    SetProperty(SheetRange(formatAddress), "NumberFormat", numberFormat);
                     WcellsResize = null;
                 }
 
@@ -125,7 +125,7 @@ namespace DownloaderXLLibrary
                     foreach (long border in new long[] { xlEdgeLeft, xlEdgeTop, xlEdgeBottom, xlEdgeRight, xlInsideVertical })
                     {
                         var WBorder = Member(WrangeWR, "Borders", border);
-                        SetProperty(WBorder, "LineStyle", xlThin);
+                        SetProperty(WBorder, "LineStyle", xlContinuous);
                         SetProperty(WBorder, "Weight", xlMedium);
                         SetProperty(WBorder, "ColorIndex", xlAutomatic);
                         WBorder = null;
@@ -142,9 +142,9 @@ namespace DownloaderXLLibrary
 
                     if (ListColumnFormatChange != null)
                     {
-                        foreach (int f1 in ListColumnFormatChange)
+                        foreach (int changeColumn in ListColumnFormatChange)
                         {
-                            var rangeChange = CellAddress(SheetRange(rangeW), 2, checked(f1 + 1)) + ":" + CellAddress(SheetRange(rangeW), rows, checked(f1 + 1));
+                            var rangeChange = CellAddress(SheetRange(rangeW), 2, checked(changeColumn + 1)) + ":" + CellAddress(SheetRange(rangeW), rows, checked(changeColumn + 1));
                             var WrangeChange = SheetRange(rangeChange);
                             SetProperty(WrangeChange, "HorizontalAlignment", Excel.Constants.xlRight);
                             NewLateBinding.LateCall(Member(WrangeChange, "FormatConditions"), null, "Delete", new object[0], null, null, null, true);
@@ -156,7 +156,7 @@ namespace DownloaderXLLibrary
                         }
                     }
 
-                    var WrangeWR1 = SheetRange(scell0);
+                    var WrangeWR1 = SheetRange(rangeStrikeColumn);
                     SetProperty(WrangeWR1, "HorizontalAlignment", xlCenter);
                     SetProperty(WrangeWR1, "VerticalAlignment", xlBottom);
                     SetProperty(WrangeWR1, "WrapText", false);
@@ -180,15 +180,15 @@ namespace DownloaderXLLibrary
                     int CountColumnDate = 0;
                     if (ListColumnFormatDate != null)
                     {
-                        foreach (int det in ListColumnFormatDate)
+                        foreach (int dateRow in ListColumnFormatDate)
                         {
-                            rangeDate = CellAddress(SheetRange(rangeW), checked(det + 1), 1) + ":" + CellAddress(SheetRange(rangeW), checked(det + 1), columns);
+                            rangeDate = CellAddress(SheetRange(rangeW), checked(dateRow + 1), 1) + ":" + CellAddress(SheetRange(rangeW), checked(dateRow + 1), columns);
                             var WrangeDate = SheetRange(rangeDate);
                             SetProperty(Member(WrangeDate, "Interior"), "ColorIndex", dateInterior);
                             SetProperty(Member(WrangeDate, "Font"), "ColorIndex", dateFont);
                             WrangeDate = null;
 
-                            rangeDate = CellAddress(SheetRange(rangeW), checked(det + 1), 1) + ":" + CellAddress(SheetRange(rangeW), checked(det + 1), 7);
+                            rangeDate = CellAddress(SheetRange(rangeW), checked(dateRow + 1), 1) + ":" + CellAddress(SheetRange(rangeW), checked(dateRow + 1), 7);
                             var WrangeWR1_1 = SheetRange(rangeDate);
                             SetProperty(WrangeWR1_1, "HorizontalAlignment", xlCenter);
                             SetProperty(WrangeWR1_1, "VerticalAlignment", xlBottom);
@@ -201,11 +201,11 @@ namespace DownloaderXLLibrary
                             // nombre d'enregistrement determine par les colonnes de ListNextColumnFormatConditions ou bien le total de liste de ListColumnFormatDate
                             if (ListNextColumnFormatConditions != null && CountColumnDate < ListNextColumnFormatConditions.Count)
                             {
-                                rangeConditions = CellAddress(SheetRange(rangeW), checked(det + 2), 4) + ":" + CellAddress(SheetRange(rangeW), checked(ListNextColumnFormatConditions[CountColumnDate] + 1), 4);
+                                rangeConditions = CellAddress(SheetRange(rangeW), checked(dateRow + 2), 4) + ":" + CellAddress(SheetRange(rangeW), checked(ListNextColumnFormatConditions[CountColumnDate] + 1), 4);
                                 FormatConditionsColorRangeOptions(ref SheetName, ref rangeConditions);
                             }
 
-                            rangeDate = CellAddress(SheetRange(rangeW), checked(det + 1), 9) + ":" + CellAddress(SheetRange(rangeW), checked(det + 1), columns);
+                            rangeDate = CellAddress(SheetRange(rangeW), checked(dateRow + 1), 9) + ":" + CellAddress(SheetRange(rangeW), checked(dateRow + 1), columns);
                             var WrangeWR1_2 = SheetRange(rangeDate);
                             SetProperty(WrangeWR1_2, "HorizontalAlignment", xlCenter);
                             SetProperty(WrangeWR1_2, "VerticalAlignment", xlBottom);
@@ -218,7 +218,7 @@ namespace DownloaderXLLibrary
                             // nombre d'enregistrement determine par les colonnes de ListNextColumnFormatConditions ou bien le total de liste de ListColumnFormatDate
                             if (ListNextColumnFormatConditions != null && CountColumnDate < ListNextColumnFormatConditions.Count)
                             {
-                                rangeConditions = CellAddress(SheetRange(rangeW), checked(det + 2), 12) + ":" + CellAddress(SheetRange(rangeW), checked(ListNextColumnFormatConditions[CountColumnDate] + 1), 12);
+                                rangeConditions = CellAddress(SheetRange(rangeW), checked(dateRow + 2), 12) + ":" + CellAddress(SheetRange(rangeW), checked(ListNextColumnFormatConditions[CountColumnDate] + 1), 12);
                                 FormatConditionsColorRangeOptions(ref SheetName, ref rangeConditions);
                             }
 
@@ -227,7 +227,7 @@ namespace DownloaderXLLibrary
                     }
                 }
 
-                NewLateBinding.LateCall(SheetRange(cell2), null, "AutoFilter", new object[0], null, null, null, true);
+                NewLateBinding.LateCall(SheetRange(rangeFilter), null, "AutoFilter", new object[0], null, null, null, true);
                 NewLateBinding.LateCall(Member(SheetRange(rangeWrite), "EntireColumn"), null, "AutoFit", new object[0], null, null, null, true);
 
                 double columnWidth = Conversions.ToDouble(Member(Member(SheetRange(SheetRangeExist), "Cells", 1, 9), "ColumnWidth"));

@@ -110,7 +110,7 @@ namespace DownloaderXLLibrary
                 // starts at 0 and steps up, so the first item lands in row 1. Row 0 is never
                 // reached by either path, which keeps the headers intact.
                 direct = DirectionOfData;
-                if (direct == 0)
+                if (direct == DownloaderXLManager.TypeDirectionOfData.FTB)
                 {
                     s = -1;
                     i = checked(data.ParameterList.Count + 1L);
@@ -210,12 +210,12 @@ namespace DownloaderXLLibrary
 
             // The output address is passed by reference because the write may change it. The
             // updated value is stored back so that the next ticker starts from the new position.
-            string empty = addressOutput;
+            string outputAddress = addressOutput;
             List<int> LL1 = null;
             List<int> LL2 = null;
             List<int> LL3 = null;
-            ViewDataToSheetExcel(ref name, ref MasData, ref empty, ref text, ref LL1, ref LL2, ref LL3, false);
-            addressOutput = empty;
+            ViewDataToSheetExcel(ref name, ref MasData, ref outputAddress, ref text, ref LL1, ref LL2, ref LL3, false);
+            addressOutput = outputAddress;
 
             // Lets the form repaint and handle input between tickers.
             Application.DoEvents();
@@ -309,7 +309,7 @@ namespace DownloaderXLLibrary
                 }
 
                 direct = DirectionOfData;
-                if (direct == 0)
+                if (direct == DownloaderXLManager.TypeDirectionOfData.FTB)
                 {
                     s = -1;
                     i = checked(data.ParameterList.Count + 1L);
@@ -510,7 +510,7 @@ namespace DownloaderXLLibrary
                     ListNumberFormats.Add(decSeparat);
                 }
                 direct = DirectionOfData;
-                if (direct == 0)
+                if (direct == DownloaderXLManager.TypeDirectionOfData.FTB)
                 {
                     s = -1;
                     i = checked(data.ParameterList.Count() + 1L);
@@ -683,7 +683,7 @@ namespace DownloaderXLLibrary
                 }
 
                 direct = DirectionOfData;
-                if (direct == 0)
+                if (direct == DownloaderXLManager.TypeDirectionOfData.FTB)
                 {
                     s = -1;
                     i = checked(data.Dividends.Count + 1L);
@@ -745,9 +745,9 @@ namespace DownloaderXLLibrary
                 string name;
                 string address;
                 string title;
-                List<int> LL1;
-                List<int> LL2;
-                List<int> LL3;
+                List<int> columnsVertical;
+                List<int> colorsVertical;
+                List<int> columnsFormatChange;
 
                 MasData = (dynamic[,])CreateMasCboeOptionsDataTitle(ref optionsData); // Create array of Options data
 
@@ -759,14 +759,14 @@ namespace DownloaderXLLibrary
                 name = ReturnOutputSheetName(ref currentTicker); // return name output page.
 
                 title = string.Concat(MLString.ml_string(86, "Ticker: "), optionsData.Name, MLString.ml_string(154, "  Data Source: "), NameDataCource); // Title for cell A1
-                // This LL3 holds the single value 1 and is used only for the title write below. It
+                // Here columnsFormatChange holds the single value 1 and is used only for the title write below. It
                 // is refilled before each later write.
-                LL1 = new List<int>(); LL2 = new List<int>(); LL3 = new List<int>(); LL3.Clear(); LL3.Add(1);
+                columnsVertical = new List<int>(); colorsVertical = new List<int>(); columnsFormatChange = new List<int>(); columnsFormatChange.Clear(); columnsFormatChange.Add(1);
 
                 string dopAddress = addressOutput;
                 List<int> noList1 = null;
                 List<int> noList2 = null;
-                ViewDataToSheetExcel(ref name, ref MasData, ref dopAddress, ref title, ref noList1, ref noList2, ref LL3, false);
+                ViewDataToSheetExcel(ref name, ref MasData, ref dopAddress, ref title, ref noList1, ref noList2, ref columnsFormatChange, false);
                 addressOutput = dopAddress;
                 // This array replaces the title block and is the one laid out in the branches
                 // below.
@@ -787,32 +787,32 @@ namespace DownloaderXLLibrary
                 {
                     if (_typeViewOptions == DownloaderXLManager.TypeViewOptions.VerticalClassic)
                     {
-                        List<int> LL4 = new List<int>(); List<int> LL5 = new List<int>();
-                        // LL4 and LL5 are filled by MasCBOEOptionsDataClassic and then passed on
+                        List<int> columnsFormatDate = new List<int>(); List<int> nextColumnFormatConditions = new List<int>();
+                        // columnsFormatDate and nextColumnFormatConditions are filled by MasCBOEOptionsDataClassic and then passed on
                         // to the classic sheet writer.
-                        TypeOptionsClassic[] dataArr = (TypeOptionsClassic[])MasCBOEOptionsDataClassic(ref MasData, ref LL4, ref LL5);
+                        TypeOptionsClassic[] dataArr = (TypeOptionsClassic[])MasCBOEOptionsDataClassic(ref MasData, ref columnsFormatDate, ref nextColumnFormatConditions);
                         MasData = (dynamic[,])CreateMasCBOEOptionsDataClassic(ref dataArr);
-                        LL3.Clear(); LL3.Add(4); LL3.Add(12);
-                        ViewOptionClassicToSheetExcel(ref name, ref MasData, ref address, ref title, ref LL1, ref LL3, ref LL4, ref LL5);
+                        columnsFormatChange.Clear(); columnsFormatChange.Add(4); columnsFormatChange.Add(12);
+                        ViewOptionClassicToSheetExcel(ref name, ref MasData, ref address, ref title, ref columnsVertical, ref columnsFormatChange, ref columnsFormatDate, ref nextColumnFormatConditions);
                     }
                     else
                     {
-                        LL1.Clear(); LL1.Add(0); LL1.Add(9);
-                        LL2.Clear(); LL2.Add(32); LL2.Add(34); LL2.Add(3); LL2.Add(34);
-                        LL3.Clear(); LL3.Add(4); LL3.Add(13);
+                        columnsVertical.Clear(); columnsVertical.Add(0); columnsVertical.Add(9);
+                        colorsVertical.Clear(); colorsVertical.Add(32); colorsVertical.Add(34); colorsVertical.Add(3); colorsVertical.Add(34);
+                        columnsFormatChange.Clear(); columnsFormatChange.Add(4); columnsFormatChange.Add(13);
                         string noTitle = null;
                         // The title is null and the final argument is true, so this write adds the
                         // option rows without a new title.
-                        ViewDataToSheetExcel(ref name, ref MasData, ref address, ref noTitle, ref LL1, ref LL2, ref LL3, true);
+                        ViewDataToSheetExcel(ref name, ref MasData, ref address, ref noTitle, ref columnsVertical, ref colorsVertical, ref columnsFormatChange, true);
                     }
                 }
                 else
                 {
-                    LL1.Clear(); LL1.Add(0); LL1.Add(9);
-                    LL2.Clear(); LL2.Add(32); LL2.Add(34); LL2.Add(3); LL2.Add(34);
-                    LL3.Clear(); LL3.Add(4); LL3.Add(13);
+                    columnsVertical.Clear(); columnsVertical.Add(0); columnsVertical.Add(9);
+                    colorsVertical.Clear(); colorsVertical.Add(32); colorsVertical.Add(34); colorsVertical.Add(3); colorsVertical.Add(34);
+                    columnsFormatChange.Clear(); columnsFormatChange.Add(4); columnsFormatChange.Add(13);
                     string noTitle = null;
-                    ViewDataToSheetExcel(ref name, ref MasData, ref address, ref noTitle, ref LL1, ref LL2, ref LL3, true);
+                    ViewDataToSheetExcel(ref name, ref MasData, ref address, ref noTitle, ref columnsVertical, ref colorsVertical, ref columnsFormatChange, true);
                 }
 
                 Application.DoEvents();

@@ -24,8 +24,8 @@ namespace DownloaderXLLibrary
         {
             try
             {
-                Excel.Chart argwsho = null;
-                Excel.Chart argwsho1 = null;
+                Excel.Chart priceChart = null;
+                Excel.Chart volumeChart = null;
                 double[] dblColorChart = null;
                 double maXvalue = 0;
                 double miNvalue = 0;
@@ -104,13 +104,13 @@ namespace DownloaderXLLibrary
                     string argselNAME = withBlock.Name;
                     // AddNewChart takes the sheet name by ref and may change it, so the possibly
                     // updated name is written back to the worksheet.
-                    AddNewChart(ref argselNAME, ref argwsho, 4L);
+                    AddNewChart(ref argselNAME, ref priceChart, 4L);
                     withBlock.Name = argselNAME;
                 }
 
                 Excel.Application appExcel = MyExcelProperties.MyExcel;
                 double left = 0, top = 0;
-                double width = 0, newHeight = 0, newLeft = 0, newWidth = 0, newTop = 0;
+                double width = 0, volumeTop = 0, newLeft = 0, newWidth = 0, volumeHeight = 0;
                 int idColumn = 0;
                 int rowBeginAddress, rowEndAddress, idMonthOut;
                 string seriesName;
@@ -124,16 +124,16 @@ namespace DownloaderXLLibrary
                     // the loop adds each series only when the collection holds fewer than i2.
                     if (Conversion.Val(dblExcelVersion) >= 12d)
                     {
-                        DeleteActiveChartSeriesCollection(ref argwsho);
+                        DeleteActiveChartSeriesCollection(ref priceChart);
                     }
 
                     int i2 = 1;
                     do
                     {
                         // Check if we need another series and create it if we do.
-                        if (Operators.ConditionalCompareObjectLess(NewLateBinding.LateGet(argwsho.SeriesCollection(RuntimeHelpers.GetObjectValue(Missing.Value)), null, "Count", new object[] { }, null, null, null), i2, false))
+                        if (Operators.ConditionalCompareObjectLess(NewLateBinding.LateGet(priceChart.SeriesCollection(RuntimeHelpers.GetObjectValue(Missing.Value)), null, "Count", new object[] { }, null, null, null), i2, false))
                         {
-                            NewLateBinding.LateCall(argwsho.SeriesCollection(RuntimeHelpers.GetObjectValue(Missing.Value)), null, "NewSeries", new object[] { }, null, null, null, true);
+                            NewLateBinding.LateCall(priceChart.SeriesCollection(RuntimeHelpers.GetObjectValue(Missing.Value)), null, "NewSeries", new object[] { }, null, null, null, true);
                         }
 
                         // The value range for series i2 starts at the row in slot [i2+2][0] and
@@ -156,7 +156,7 @@ namespace DownloaderXLLibrary
                         // any header skip.
                         seriesName = Conversions.ToString(NewLateBinding.LateGet(myWorksheet.Cells[RuntimeHelpers.GetObjectValue(NewLateBinding.LateIndexGet(NewLateBinding.LateIndexGet(vntDataRanges, new object[] { Operators.AddObject(i2, 2) }, null), new object[] { 0 }, null)), RuntimeHelpers.GetObjectValue(NewLateBinding.LateIndexGet(NewLateBinding.LateIndexGet(vntDataRanges, new object[] { Operators.AddObject(i2, 2) }, null), new object[] { 2 }, null))], null, "Value", new object[] { }, null, null, null));
                         {
-                            var argobj = argwsho.SeriesCollection(i2);
+                            var argobj = priceChart.SeriesCollection(i2);
                             // The range is built as an R1C1 formula, for example
                             // ='Sheet'!R6C1:R40C1. The sheet name is quoted so that names with
                             // spaces still resolve.
@@ -171,7 +171,7 @@ namespace DownloaderXLLibrary
                     }
                     while (i2 <= 3);
                     // Format the chart.
-                    argwsho.ChartType = Excel.XlChartType.xlStockHLC;
+                    priceChart.ChartType = Excel.XlChartType.xlStockHLC;
                     // The gap width depends on how many rows of dates there are, measured as slot
                     // 1's last row minus its first row. Under 10 rows gives 400, under 100 gives
                     // 100, and anything more gives 0. For example, 250 rows gives 0.
@@ -188,7 +188,7 @@ namespace DownloaderXLLibrary
                         myGapWidth = 0;
                     }
 
-                    ActiveChart_ChartGroups(ref argwsho, 0, false);
+                    ActiveChart_ChartGroups(ref priceChart, 0, false);
                     // maxSeries and minSeries pick which series the value-axis bounds are taken
                     // from. In HLC, series 1 is high and series 2 is low.
                     maxSeries = 1;
@@ -201,7 +201,7 @@ namespace DownloaderXLLibrary
                     myTitleChart = Conversions.ToString(Operators.ConcatenateObject(Operators.ConcatenateObject(MyTicker, " ("), "OHLC)"));
                     if (Conversion.Val(dblExcelVersion) >= 12d)
                     {
-                        DeleteActiveChartSeriesCollection(ref argwsho);
+                        DeleteActiveChartSeriesCollection(ref priceChart);
                     }
 
                     int i2;
@@ -209,9 +209,9 @@ namespace DownloaderXLLibrary
                     do
                     {
                         // Check if we need another series and create it if we do.
-                        if (Operators.ConditionalCompareObjectLess(NewLateBinding.LateGet(argwsho.SeriesCollection(RuntimeHelpers.GetObjectValue(Missing.Value)), null, "Count", new object[] { }, null, null, null), i2, false))
+                        if (Operators.ConditionalCompareObjectLess(NewLateBinding.LateGet(priceChart.SeriesCollection(RuntimeHelpers.GetObjectValue(Missing.Value)), null, "Count", new object[] { }, null, null, null), i2, false))
                         {
-                            NewLateBinding.LateCall(argwsho.SeriesCollection(RuntimeHelpers.GetObjectValue(Missing.Value)), null, "NewSeries", new object[] { }, null, null, null, true);
+                            NewLateBinding.LateCall(priceChart.SeriesCollection(RuntimeHelpers.GetObjectValue(Missing.Value)), null, "NewSeries", new object[] { }, null, null, null, true);
                         }
 
                         rowEndAddress = Conversions.ToInteger(NewLateBinding.LateIndexGet(NewLateBinding.LateIndexGet(vntDataRanges, new object[] { Conversions.ToInteger(Operators.AddObject(i2, 1)) }, null), new object[] { 0 }, null));
@@ -225,7 +225,7 @@ namespace DownloaderXLLibrary
                             rowEndAddress = Conversions.ToInteger(Operators.AddObject(rowEndAddress, 1));
                         seriesName = Conversions.ToString(NewLateBinding.LateGet(myWorksheet.Cells[RuntimeHelpers.GetObjectValue(NewLateBinding.LateIndexGet(NewLateBinding.LateIndexGet(vntDataRanges, new object[] { Operators.AddObject(i2, 1) }, null), new object[] { 0 }, null)), RuntimeHelpers.GetObjectValue(NewLateBinding.LateIndexGet(NewLateBinding.LateIndexGet(vntDataRanges, new object[] { Operators.AddObject(i2, 1) }, null), new object[] { 2 }, null))], null, "Value", new object[] { }, null, null, null));
                         {
-                            var argobj = argwsho.SeriesCollection(i2);
+                            var argobj = priceChart.SeriesCollection(i2);
                             NewLateBinding.LateSetComplex(argobj, null, "XValues", new object[] { Operators.ConcatenateObject(Operators.ConcatenateObject(Operators.ConcatenateObject(Operators.ConcatenateObject(Operators.ConcatenateObject(string.Concat("='", myWorksheet.Name, "'!R", Conversions.ToString(rowBeginAddress), "C"), NewLateBinding.LateIndexGet(NewLateBinding.LateIndexGet(vntDataRanges, new object[] { 1 }, null), new object[] { 2 }, null)), ":R"), NewLateBinding.LateIndexGet(NewLateBinding.LateIndexGet(vntDataRanges, new object[] { 1 }, null), new object[] { 1 }, null)), "C"), NewLateBinding.LateIndexGet(NewLateBinding.LateIndexGet(vntDataRanges, new object[] { 1 }, null), new object[] { 2 }, null)) }, null, null, false, true);
                             NewLateBinding.LateSetComplex(argobj, null, "Values", new object[] { checked(Operators.ConcatenateObject(Operators.ConcatenateObject(Operators.ConcatenateObject(Operators.ConcatenateObject(Operators.ConcatenateObject(string.Concat("='", myWorksheet.Name, "'!R", Conversions.ToString(rowEndAddress), "C"), NewLateBinding.LateIndexGet(NewLateBinding.LateIndexGet(vntDataRanges, new object[] { i2 + 1 }, null), new object[] { 2 }, null)), ":R"), NewLateBinding.LateIndexGet(NewLateBinding.LateIndexGet(vntDataRanges, new object[] { i2 + 1 }, null), new object[] { 1 }, null)), "C"), NewLateBinding.LateIndexGet(NewLateBinding.LateIndexGet(vntDataRanges, new object[] { i2 + 1 }, null), new object[] { 2 }, null))) }, null, null, false, true);
                             NewLateBinding.LateSetComplex(argobj, null, "Name", new object[] { seriesName }, null, null, false, true);
@@ -235,7 +235,7 @@ namespace DownloaderXLLibrary
                         i2 = checked(i2 + 1);
                     }
                     while (i2 <= 4);
-                    argwsho.ChartType = Excel.XlChartType.xlStockOHLC;
+                    priceChart.ChartType = Excel.XlChartType.xlStockOHLC;
                     if (Operators.ConditionalCompareObjectLess(Operators.SubtractObject(NewLateBinding.LateIndexGet(NewLateBinding.LateIndexGet(vntDataRanges, new object[] { 1 }, null), new object[] { 1 }, null), NewLateBinding.LateIndexGet(NewLateBinding.LateIndexGet(vntDataRanges, new object[] { 1 }, null), new object[] { 0 }, null)), 10, false))
                     {
                         myGapWidth = 400;
@@ -251,7 +251,7 @@ namespace DownloaderXLLibrary
 
                     // Here the gap width computed above is passed on. Series 2 holds the highs and
                     // series 3 the lows, and these drive the axis bounds.
-                    ActiveChart_ChartGroups(ref argwsho, myGapWidth, true);
+                    ActiveChart_ChartGroups(ref priceChart, myGapWidth, true);
                     maxSeries = 2;
                     minSeries = 3;
                 }
@@ -313,24 +313,24 @@ namespace DownloaderXLLibrary
                     seriesName = Conversions.ToString(NewLateBinding.LateGet(myWorksheet.Cells[RuntimeHelpers.GetObjectValue(NewLateBinding.LateIndexGet(NewLateBinding.LateIndexGet(vntDataRanges, new object[] { idColumn }, null), new object[] { 0 }, null)), RuntimeHelpers.GetObjectValue(NewLateBinding.LateIndexGet(NewLateBinding.LateIndexGet(vntDataRanges, new object[] { idColumn }, null), new object[] { 2 }, null))], null, "Value", new object[] { }, null, null, null));
                     if (Conversion.Val(dblExcelVersion) >= 12d)
                     {
-                        DeleteActiveChartSeriesCollection(ref argwsho);
+                        DeleteActiveChartSeriesCollection(ref priceChart);
                     }
 
                     // At least one series must exist before SeriesCollection(1) is used, because
                     // on older versions the clear step above does not run.
-                    if (Operators.ConditionalCompareObjectLess(NewLateBinding.LateGet(argwsho.SeriesCollection(RuntimeHelpers.GetObjectValue(Missing.Value)), null, "Count", new object[] { }, null, null, null), 1, false))
+                    if (Operators.ConditionalCompareObjectLess(NewLateBinding.LateGet(priceChart.SeriesCollection(RuntimeHelpers.GetObjectValue(Missing.Value)), null, "Count", new object[] { }, null, null, null), 1, false))
                     {
-                        NewLateBinding.LateCall(argwsho.SeriesCollection(RuntimeHelpers.GetObjectValue(Missing.Value)), null, "NewSeries", new object[] { }, null, null, null, true);
+                        NewLateBinding.LateCall(priceChart.SeriesCollection(RuntimeHelpers.GetObjectValue(Missing.Value)), null, "NewSeries", new object[] { }, null, null, null, true);
                     }
 
-                    object argobj1 = argwsho.SeriesCollection(1);
+                    object argobj1 = priceChart.SeriesCollection(1);
                     NewLateBinding.LateSetComplex(argobj1, null, "XValues", new object[] { Operators.ConcatenateObject(Operators.ConcatenateObject(Operators.ConcatenateObject(Operators.ConcatenateObject(Operators.ConcatenateObject(string.Concat("='", myWorksheet.Name, "'!R", Conversions.ToString(rowBeginAddress), "C"), NewLateBinding.LateIndexGet(NewLateBinding.LateIndexGet(vntDataRanges, new object[] { 1 }, null), new object[] { 2 }, null)), ":R"), NewLateBinding.LateIndexGet(NewLateBinding.LateIndexGet(vntDataRanges, new object[] { 1 }, null), new object[] { 1 }, null)), "C"), NewLateBinding.LateIndexGet(NewLateBinding.LateIndexGet(vntDataRanges, new object[] { 1 }, null), new object[] { 2 }, null)) }, null, null, false, true);
                     NewLateBinding.LateSetComplex(argobj1, null, "Values", new object[] { Operators.ConcatenateObject(Operators.ConcatenateObject(Operators.ConcatenateObject(Operators.ConcatenateObject(Operators.ConcatenateObject(string.Concat("='", myWorksheet.Name, "'!R", Conversions.ToString(rowEndAddress), "C"), NewLateBinding.LateIndexGet(NewLateBinding.LateIndexGet(vntDataRanges, new object[] { idColumn }, null), new object[] { 2 }, null)), ":R"), NewLateBinding.LateIndexGet(NewLateBinding.LateIndexGet(vntDataRanges, new object[] { idColumn }, null), new object[] { 1 }, null)), "C"), NewLateBinding.LateIndexGet(NewLateBinding.LateIndexGet(vntDataRanges, new object[] { idColumn }, null), new object[] { 2 }, null)) }, null, null, false, true);
                     NewLateBinding.LateSetComplex(argobj1, null, "Name", new object[] { seriesName }, null, null, false, true);
                     argobj1 = null;
 
                     // Format the chart.
-                    argwsho.ChartType = Excel.XlChartType.xlLine;
+                    priceChart.ChartType = Excel.XlChartType.xlLine;
                     if (Operators.ConditionalCompareObjectLess(Operators.SubtractObject(NewLateBinding.LateIndexGet(NewLateBinding.LateIndexGet(vntDataRanges, new object[] { 1 }, null), new object[] { 1 }, null), NewLateBinding.LateIndexGet(NewLateBinding.LateIndexGet(vntDataRanges, new object[] { 1 }, null), new object[] { 0 }, null)), 10, false))
                     {
                         myGapWidth = 400;
@@ -350,7 +350,7 @@ namespace DownloaderXLLibrary
                 }
 
                 {
-                    var withBlock = argwsho;
+                    var withBlock = priceChart;
                     withBlock.HasTitle = true;
                     withBlock.ChartTitle.Text = myTitleChart;
                     withBlock.HasLegend = true;
@@ -385,8 +385,8 @@ namespace DownloaderXLLibrary
 
                 // pointsCount counts only the numeric values in the low series. It is later
                 // compared with the moving-average period.
-                pointsCount = checked((int)Math.Round(appExcel.Application.WorksheetFunction.Count(RuntimeHelpers.GetObjectValue(NewLateBinding.LateGet(argwsho.SeriesCollection(minSeries), null, "Values", new object[] { }, null, null, null)))));
-                miNvalue = appExcel.Application.WorksheetFunction.Min(RuntimeHelpers.GetObjectValue(NewLateBinding.LateGet(argwsho.SeriesCollection(minSeries), null, "Values", new object[] { }, null, null, null)));
+                pointsCount = checked((int)Math.Round(appExcel.Application.WorksheetFunction.Count(RuntimeHelpers.GetObjectValue(NewLateBinding.LateGet(priceChart.SeriesCollection(minSeries), null, "Values", new object[] { }, null, null, null)))));
+                miNvalue = appExcel.Application.WorksheetFunction.Min(RuntimeHelpers.GetObjectValue(NewLateBinding.LateGet(priceChart.SeriesCollection(minSeries), null, "Values", new object[] { }, null, null, null)));
                 // Pads the axis by 5 percent away from the data. A minimum of 40 becomes 38 and
                 // -40 becomes -42. A maximum of 50 becomes 52.5 and -50 becomes -47.5. A value of
                 // zero stays zero.
@@ -394,7 +394,7 @@ namespace DownloaderXLLibrary
                     miNvalue *= 0.95;
                 else
                     miNvalue *= 1.05;
-                maXvalue = appExcel.Application.WorksheetFunction.Max(RuntimeHelpers.GetObjectValue(NewLateBinding.LateGet(argwsho.SeriesCollection(maxSeries), null, "Values", new object[] { }, null, null, null)));
+                maXvalue = appExcel.Application.WorksheetFunction.Max(RuntimeHelpers.GetObjectValue(NewLateBinding.LateGet(priceChart.SeriesCollection(maxSeries), null, "Values", new object[] { }, null, null, null)));
                 if (maXvalue > 0d)
                     maXvalue *= 1.05;
                 else
@@ -403,7 +403,7 @@ namespace DownloaderXLLibrary
                 {
                     // Fixed bounds replace automatic scaling, so stock prices are not drawn from a
                     // zero baseline.
-                    var withBlock = argwsho.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary);
+                    var withBlock = priceChart.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary);
                     NewLateBinding.LateSetComplex(withBlock, null, "MinimumScale", new object[] { miNvalue }, null, null, false, true);
                     NewLateBinding.LateSetComplex(withBlock, null, "MaximumScale", new object[] { maXvalue }, null, null, false, true);
                     NewLateBinding.LateSetComplex(withBlock, null, "MinorUnitIsAuto", new object[] { true }, null, null, false, true);
@@ -420,13 +420,13 @@ namespace DownloaderXLLibrary
                     }
                 }
 
-                ActiveChart_Axes(ref argwsho, true);
-                ActiveChart_Axes_TickLabels_Font(ref argwsho, 8);
+                ActiveChart_Axes(ref priceChart, true);
+                ActiveChart_Axes_TickLabels_Font(ref priceChart, 8);
                 // Format the legend.
-                argwsho.Legend.Position = Excel.XlLegendPosition.xlLegendPositionTop;
+                priceChart.Legend.Position = Excel.XlLegendPosition.xlLegendPositionTop;
                 colorChartareaChart = 0;
                 colorPlotareaChart = 0;
-                ActiveChart_PlotArea(ref argwsho, ref colorChartareaChart, ref colorPlotareaChart);
+                ActiveChart_PlotArea(ref priceChart, ref colorChartareaChart, ref colorPlotareaChart);
                 // Only the single-price line types get the themed line and the shadow. The stock
                 // chart types keep their default series formatting.
                 if (Operators.CompareString(myChartType, "LINEOPEN", false) == 0 | Operators.CompareString(myChartType, "O", false) == 0
@@ -436,7 +436,7 @@ namespace DownloaderXLLibrary
                     | Operators.CompareString(myChartType, "LINEDIVIDEND", false) == 0 | Operators.CompareString(myChartType, "P", false) == 0)
                 {
                     // Format the line color, pattern, and weight.
-                    object argobj = argwsho.SeriesCollection(1);
+                    object argobj = priceChart.SeriesCollection(1);
                     {
                         var withBlock = NewLateBinding.LateGet(NewLateBinding.LateGet(argobj, null, "Format", new object[] { }, null, null, null), null, "Line", new object[] { }, null, null, null);
                         {
@@ -460,35 +460,35 @@ namespace DownloaderXLLibrary
                     argobj = null;
                 }
 
-                ActiveChart_ChartTitle_Font(ref argwsho, TitleChartSize);
+                ActiveChart_ChartTitle_Font(ref priceChart, TitleChartSize);
                 {
-                    var withBlock = argwsho.ChartTitle;
+                    var withBlock = priceChart.ChartTitle;
                     withBlock.Left = 18.0d;
                     withBlock.Top = 0.0d;
                     withBlock.AutoScaleFont = true;
                 }
 
-                ActiveChart_Legend(ref argwsho);
+                ActiveChart_Legend(ref priceChart);
 
                 // The volume slot may be absent. When it exists, its column still counts toward j
                 // so that the final selection lands past it.
                 if (NewLateBinding.LateIndexGet(vntDataRanges, new object[] { 6 }, null) != null)
                 {
-                    int rowEndMonth = Conversions.ToInteger(NewLateBinding.LateIndexGet(NewLateBinding.LateIndexGet(vntDataRanges, new object[] { 6 }, null), new object[] { 2 }, null));
-                    if (rowEndMonth > j)
-                        j = rowEndMonth;
+                    int volumeColumn = Conversions.ToInteger(NewLateBinding.LateIndexGet(NewLateBinding.LateIndexGet(vntDataRanges, new object[] { 6 }, null), new object[] { 2 }, null));
+                    if (volumeColumn > j)
+                        j = volumeColumn;
                 }
 
-                ShapeName(argwsho.Name);
+                ShapeName(priceChart.Name);
                 // The result is discarded. The late-bound read of index only runs the property
                 // get.
-                Conversions.ToInteger(NewLateBinding.LateGet(argwsho.Parent, null, "index", new object[] { }, null, null, null));
+                Conversions.ToInteger(NewLateBinding.LateGet(priceChart.Parent, null, "index", new object[] { }, null, null, null));
                 // Moves up one row so the chart's top lines up with the row above the recorded
                 // start row, unless that row is already 1.
                 if (rowEndAddress > 1)
                     rowEndAddress = checked(rowEndAddress - 1);
                 top = 0d;
-                newHeight = 0d;
+                volumeTop = 0d;
                 int myColmn = 1;
                 {
                     var withBlock = myWorksheet;
@@ -506,21 +506,21 @@ namespace DownloaderXLLibrary
                 if (_ChartStyle == DownloaderXLManager.IndexChartStill.IndexStyleChartWhite)
                 {
                     colorPlotareaChart = Information.RGB(255, 255, 255);
-                    ColorAllStringToChart(ref argwsho, ref colorPlotareaChart);
+                    ColorAllStringToChart(ref priceChart, ref colorPlotareaChart);
                 }
 
                 {
-                    var argobj = argwsho.Parent;
+                    var argobj = priceChart.Parent;
                     NewLateBinding.LateSetComplex(argobj, null, "Top", new object[] { top + DopTop }, null, null, false, true);
                     NewLateBinding.LateSetComplex(argobj, null, "Left", new object[] { left + width + DopLeft }, null, null, false, true);
                     NewLateBinding.LateSetComplex(argobj, null, "Width", new object[] { WithChart }, null, null, false, true);
                     NewLateBinding.LateSetComplex(argobj, null, "Height", new object[] { HeightChart }, null, null, false, true);
                     // Records the bottom edge, left edge and width of the price chart so the
                     // volume chart can sit directly beneath it at the same width.
-                    newHeight = Conversions.ToDouble(Operators.AddObject(NewLateBinding.LateGet(argobj, null, "Top", new object[] { }, null, null, null), NewLateBinding.LateGet(argobj, null, "Height", new object[] { }, null, null, null)));
+                    volumeTop = Conversions.ToDouble(Operators.AddObject(NewLateBinding.LateGet(argobj, null, "Top", new object[] { }, null, null, null), NewLateBinding.LateGet(argobj, null, "Height", new object[] { }, null, null, null)));
                     // The volume chart's height is Int(price height * 2 / 3.5). For example, a
                     // height of 350 gives 200.
-                    newTop = Conversions.ToDouble(Conversion.Int(Operators.DivideObject(Operators.MultiplyObject(NewLateBinding.LateGet(argobj, null, "Height", new object[] { }, null, null, null), 2), 3.5d)));
+                    volumeHeight = Conversions.ToDouble(Conversion.Int(Operators.DivideObject(Operators.MultiplyObject(NewLateBinding.LateGet(argobj, null, "Height", new object[] { }, null, null, null), 2), 3.5d)));
                     newLeft = Conversions.ToDouble(NewLateBinding.LateGet(argobj, null, "Left", new object[] { }, null, null, null));
                     newWidth = Conversions.ToDouble(NewLateBinding.LateGet(argobj, null, "Width", new object[] { }, null, null, null));
                     // xlMove makes the chart move with its cells without being resized by them.
@@ -532,7 +532,7 @@ namespace DownloaderXLLibrary
                 {
                     // The padded bounds are applied again after the chart is sized, styled and
                     // placed, so the final axis uses the values worked out above.
-                    var withBlock = argwsho.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary);
+                    var withBlock = priceChart.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary);
                     NewLateBinding.LateSetComplex(withBlock, null, "MinimumScale", new object[] { miNvalue }, null, null, false, true);
                     NewLateBinding.LateSetComplex(withBlock, null, "MaximumScale", new object[] { maXvalue }, null, null, false, true);
                 }
@@ -546,13 +546,13 @@ namespace DownloaderXLLibrary
                     if (_PeriodMovAvg > 0)
                     {
                         if (_PeriodMovAvg < pointsCount)
-                            ChartTrendLine(ref argwsho, ref myTrendlineType, ref miNvalue, ref maXvalue);
+                            ChartTrendLine(ref priceChart, ref myTrendlineType, ref miNvalue, ref maXvalue);
                     }
                     else
-                        ChartTrendLine(ref argwsho, ref myTrendlineType, ref miNvalue, ref maXvalue);
+                        ChartTrendLine(ref priceChart, ref myTrendlineType, ref miNvalue, ref maXvalue);
                 }
                 {
-                    var withBlock = argwsho;
+                    var withBlock = priceChart;
                     withBlock.Refresh();
                     withBlock.Deselect();
                 }
@@ -572,18 +572,18 @@ namespace DownloaderXLLibrary
                         {
                             var withBlock = myWorksheet;
                             string argselNAME1 = withBlock.Name;
-                            AddNewChart(ref argselNAME1, ref argwsho1, 51L);
+                            AddNewChart(ref argselNAME1, ref volumeChart, 51L);
                             withBlock.Name = argselNAME1;
                         }
 
                         if (Conversion.Val(dblExcelVersion) >= 12d)
                         {
-                            DeleteActiveChartSeriesCollection(ref argwsho1);
+                            DeleteActiveChartSeriesCollection(ref volumeChart);
                         }
 
-                        if (Operators.ConditionalCompareObjectLess(NewLateBinding.LateGet(argwsho1.SeriesCollection(RuntimeHelpers.GetObjectValue(Missing.Value)), null, "Count", new object[] { }, null, null, null), 1, false))
+                        if (Operators.ConditionalCompareObjectLess(NewLateBinding.LateGet(volumeChart.SeriesCollection(RuntimeHelpers.GetObjectValue(Missing.Value)), null, "Count", new object[] { }, null, null, null), 1, false))
                         {
-                            NewLateBinding.LateCall(argwsho1.SeriesCollection(RuntimeHelpers.GetObjectValue(Missing.Value)), null, "NewSeries", new object[] { }, null, null, null, true);
+                            NewLateBinding.LateCall(volumeChart.SeriesCollection(RuntimeHelpers.GetObjectValue(Missing.Value)), null, "NewSeries", new object[] { }, null, null, null, true);
                         }
 
                         // Volume uses slot 6 for its values and slot 1 for its categories, with
@@ -599,14 +599,14 @@ namespace DownloaderXLLibrary
                             rowEndAddress = checked(rowEndAddress + 1);
                         seriesName = Conversions.ToString(NewLateBinding.LateGet(myWorksheet.Cells[RuntimeHelpers.GetObjectValue(NewLateBinding.LateIndexGet(NewLateBinding.LateIndexGet(vntDataRanges, new object[] { idColumn }, null), new object[] { 0 }, null)), RuntimeHelpers.GetObjectValue(NewLateBinding.LateIndexGet(NewLateBinding.LateIndexGet(vntDataRanges, new object[] { idColumn }, null), new object[] { 2 }, null))], null, "Value", new object[] { }, null, null, null));
 
-                        object volumeSeries = argwsho1.SeriesCollection(1);
+                        object volumeSeries = volumeChart.SeriesCollection(1);
                         NewLateBinding.LateSetComplex(volumeSeries, null, "XValues", new object[] { Operators.ConcatenateObject(Operators.ConcatenateObject(Operators.ConcatenateObject(Operators.ConcatenateObject(Operators.ConcatenateObject(string.Concat("='", myWorksheet.Name, "'!R", Conversions.ToString(rowBeginAddress), "C"), NewLateBinding.LateIndexGet(NewLateBinding.LateIndexGet(vntDataRanges, new object[] { 1 }, null), new object[] { 2 }, null)), ":R"), NewLateBinding.LateIndexGet(NewLateBinding.LateIndexGet(vntDataRanges, new object[] { 1 }, null), new object[] { 1 }, null)), "C"), NewLateBinding.LateIndexGet(NewLateBinding.LateIndexGet(vntDataRanges, new object[] { 1 }, null), new object[] { 2 }, null)) }, null, null, false, true);
                         NewLateBinding.LateSetComplex(volumeSeries, null, "Values", new object[] { Operators.ConcatenateObject(Operators.ConcatenateObject(Operators.ConcatenateObject(Operators.ConcatenateObject(Operators.ConcatenateObject(string.Concat("='", myWorksheet.Name, "'!R", Conversions.ToString(rowEndAddress), "C"), NewLateBinding.LateIndexGet(NewLateBinding.LateIndexGet(vntDataRanges, new object[] { idColumn }, null), new object[] { 2 }, null)), ":R"), NewLateBinding.LateIndexGet(NewLateBinding.LateIndexGet(vntDataRanges, new object[] { idColumn }, null), new object[] { 1 }, null)), "C"), NewLateBinding.LateIndexGet(NewLateBinding.LateIndexGet(vntDataRanges, new object[] { idColumn }, null), new object[] { 2 }, null)) }, null, null, false, true);
                         NewLateBinding.LateSetComplex(volumeSeries, null, "Name", new object[] { seriesName }, null, null, false, true);
                         volumeSeries = null;
 
                         {
-                            var withBlock = argwsho1.ChartArea.Format.Fill;
+                            var withBlock = volumeChart.ChartArea.Format.Fill;
                             {
                                 var withBlock1 = withBlock.ForeColor;
                                 withBlock1.ObjectThemeColor = myColorIndexMsoChart;
@@ -619,7 +619,7 @@ namespace DownloaderXLLibrary
                         }
 
                         {
-                            var plotArea = argwsho1.PlotArea;
+                            var plotArea = volumeChart.PlotArea;
                             var withBlock = plotArea.Format.Fill;
                             withBlock.Visible = Office.MsoTriState.msoTrue;
                             withBlock.ForeColor.ObjectThemeColor = myColorIndexMsoChart;
@@ -639,7 +639,7 @@ namespace DownloaderXLLibrary
                         }
 
                         {
-                            var withBlock = NewLateBinding.LateGet(argwsho1.SeriesCollection(1), null, "Format", new object[] { }, null, null, null);
+                            var withBlock = NewLateBinding.LateGet(volumeChart.SeriesCollection(1), null, "Format", new object[] { }, null, null, null);
                             {
                                 var withBlock1 = NewLateBinding.LateGet(withBlock, null, "Fill", new object[] { }, null, null, null);
                                 NewLateBinding.LateSetComplex(withBlock1, null, "Visible", new object[] { true }, null, null, false, true);
@@ -668,15 +668,15 @@ namespace DownloaderXLLibrary
                             NewLateBinding.LateSetComplex(withBlock3, null, "Size", new object[] { 100 }, null, null, false, true);
                         }
 
-                        argwsho1.ChartType = Excel.XlChartType.xlColumnClustered;
-                        ActiveChart_ChartGroups(ref argwsho1, 40, false);
+                        volumeChart.ChartType = Excel.XlChartType.xlColumnClustered;
+                        ActiveChart_ChartGroups(ref volumeChart, 40, false);
                         // These values are not read again by the volume chart; its axis is scaled
                         // automatically.
                         maxSeries = 1;
                         minSeries = 2;
                         // Format the chart.
                         {
-                            var withBlock = argwsho1;
+                            var withBlock = volumeChart;
                             withBlock.HasTitle = true;
                             withBlock.ChartTitle.Text = myTitleChart1;
                             withBlock.HasLegend = false;
@@ -685,7 +685,7 @@ namespace DownloaderXLLibrary
                         // The display unit is picked from the largest volume so the axis labels
                         // stay short. For example, 2,500,000 is over 10^6 and gives -6. Values of
                         // 100 or less give -4142, which means no unit.
-                        maXhistoryPoints = appExcel.Application.WorksheetFunction.Max(RuntimeHelpers.GetObjectValue(NewLateBinding.LateGet(argwsho1.SeriesCollection(1), null, "Values", new object[] { }, null, null, null)));
+                        maXhistoryPoints = appExcel.Application.WorksheetFunction.Max(RuntimeHelpers.GetObjectValue(NewLateBinding.LateGet(volumeChart.SeriesCollection(1), null, "Values", new object[] { }, null, null, null)));
                         if (maXhistoryPoints / Math.Pow(10, 12) > 1d)
                             iDisplayUnit = -10;
                         else if (maXhistoryPoints / Math.Pow(10, 6) > 1d)
@@ -695,10 +695,10 @@ namespace DownloaderXLLibrary
                         else if (maXhistoryPoints / Math.Pow(10, 2) > 1d)
                             iDisplayUnit = -2;
                         else
-                            iDisplayUnit = -4142;
+                            iDisplayUnit = (int)Excel.Constants.xlNone;
                         // Format the axes.
                         {
-                            var withBlock = argwsho1.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary);
+                            var withBlock = volumeChart.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary);
                             NewLateBinding.LateSetComplex(NewLateBinding.LateGet(withBlock, null, "TickLabels", new object[] { }, null, null, null), null, "AutoScaleFont", new object[] { false }, null, null, false, true);
                             NewLateBinding.LateSetComplex(withBlock, null, "MinorUnitIsAuto", new object[] { true }, null, null, false, true);
                             NewLateBinding.LateSetComplex(withBlock, null, "MajorUnitIsAuto", new object[] { true }, null, null, false, true);
@@ -708,7 +708,7 @@ namespace DownloaderXLLibrary
                             NewLateBinding.LateSetComplex(withBlock, null, "DisplayUnit", new object[] { iDisplayUnit }, null, null, false, true);
                             // The unit label exists only when a unit is set, so it is moved only
                             // then, to half of the axis height.
-                            if (iDisplayUnit != -4142)
+                            if (iDisplayUnit != (int)Excel.Constants.xlNone)
                             {
                                 int displayUnitLabelTop = Conversions.ToInteger(Operators.DivideObject(NewLateBinding.LateGet(withBlock, null, "Height", new object[] { }, null, null, null), 2));
                                 object displayUnitLabelObjLate = NewLateBinding.LateGet(withBlock, null, "DisplayUnitLabel", new object[] { }, null, null, null); NewLateBinding.LateSetComplex(displayUnitLabelObjLate, null, "Top", new object[] { displayUnitLabelTop }, null, null, false, true);
@@ -723,44 +723,44 @@ namespace DownloaderXLLibrary
                             }
                         }
 
-                        ActiveChart_Axes(ref argwsho1, false);
-                        ActiveChart_Axes_TickLabels_Font(ref argwsho1, 8);
+                        ActiveChart_Axes(ref volumeChart, false);
+                        ActiveChart_Axes_TickLabels_Font(ref volumeChart, 8);
                         colorPlotareaChart = 10;
                         colorChartareaChart = 10;
                         // The arguments are passed as plot area and then chart area, the reverse
                         // of the order used for the price chart. Both hold 10, so the order has no
                         // effect here.
-                        ActiveChart_PlotArea(ref argwsho1, ref colorPlotareaChart, ref colorChartareaChart);
+                        ActiveChart_PlotArea(ref volumeChart, ref colorPlotareaChart, ref colorChartareaChart);
                         // Format the title.
                         {
-                            var withBlock = argwsho1.ChartTitle;
+                            var withBlock = volumeChart.ChartTitle;
                             withBlock.Left = 28.0d;
                             withBlock.Top = 0.0d;
                             withBlock.AutoScaleFont = false;
                         }
 
-                        ActiveChart_ChartTitle_Font(ref argwsho1, TitleChartSize);
+                        ActiveChart_ChartTitle_Font(ref volumeChart, TitleChartSize);
                         if (_ChartStyle == DownloaderXLManager.IndexChartStill.IndexStyleChartWhite)
                         {
                             colorChartareaChart = Information.RGB(255, 255, 255);
-                            ColorAllStringToChart(ref argwsho1, ref colorChartareaChart);
+                            ColorAllStringToChart(ref volumeChart, ref colorChartareaChart);
                         }
 
                         {
-                            var withBlock = argwsho1.Parent;
+                            var withBlock = volumeChart.Parent;
                             // The volume chart is placed at the bottom edge of the price chart,
                             // with the same left and width, and the reduced height computed
                             // earlier.
-                            NewLateBinding.LateSetComplex(withBlock, null, "Top", new object[] { newHeight }, null, null, false, true);
+                            NewLateBinding.LateSetComplex(withBlock, null, "Top", new object[] { volumeTop }, null, null, false, true);
                             NewLateBinding.LateSetComplex(withBlock, null, "Left", new object[] { newLeft }, null, null, false, true);
                             NewLateBinding.LateSetComplex(withBlock, null, "Width", new object[] { newWidth }, null, null, false, true);
-                            NewLateBinding.LateSetComplex(withBlock, null, "Height", new object[] { newTop }, null, null, false, true);
+                            NewLateBinding.LateSetComplex(withBlock, null, "Height", new object[] { volumeHeight }, null, null, false, true);
                             NewLateBinding.LateSetComplex(withBlock, null, "Placement", new object[] { Excel.XlPlacement.xlMove }, null, null, false, true);
                         }
 
                         // Refresh the chart.
                         {
-                            var withBlock = argwsho1;
+                            var withBlock = volumeChart;
                             withBlock.Refresh();
                             withBlock.Deselect();
                         }

@@ -10,27 +10,23 @@ namespace DownloaderXLLibrary
     {
         private int ReturnIndexColumnClose(object[,] MasData)
         {
-            int ReturnIndexColumnCloseRet = default;
+            int result = default;
             int IndexColumn;
             bool flag = false;
-            int localLBound() { object[,] argArr = MasData; int arg = 2; var ret = global::Microsoft.VisualBasic.Information.LBound((Array)argArr, arg); MasData = argArr; return ret; }
-
-            int localUBound() { object[,] argArr = MasData; int arg = 2; var ret = global::Microsoft.VisualBasic.Information.UBound((Array)argArr, arg); MasData = argArr; return ret; }
-
-            var loopTo = localUBound();
-            for (IndexColumn = localLBound(); IndexColumn <= loopTo; IndexColumn++)
+            var loopTo = Information.UBound(MasData, 2);
+            for (IndexColumn = Information.LBound(MasData, 2); IndexColumn <= loopTo; IndexColumn++)
             {
                 if (Strings.StrComp(MasData[0, IndexColumn].ToString(), "Close", CompareMethod.Text) == 0)
                 {
-                    ReturnIndexColumnCloseRet = IndexColumn;
+                    result = IndexColumn;
                     flag = true;
                     break;
                 }
             }
 
             if (flag == false)
-                ReturnIndexColumnCloseRet = -1;
-            return ReturnIndexColumnCloseRet;
+                result = -1;
+            return result;
         }
 
         protected virtual void ml_UpdateControls()

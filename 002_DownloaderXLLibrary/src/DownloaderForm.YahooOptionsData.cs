@@ -325,12 +325,12 @@ namespace DownloaderXLLibrary
                 // With an empty input array, maxcnt is -1, the array has no slots, the loop never
                 // runs, and an empty array is returned.
                 int maxcnt = checked(mArray.GetUpperBound(0));
-                DateTime startDate = DateTime.MinValue;
+                DateTime groupDate = DateTime.MinValue;
                 TypeOptionsClassic[] TempResultArray = new TypeOptionsClassic[checked(maxcnt + 1)];
                 int countColumns = -1;
                 foreach (var option in mArray)
                 {
-                    if (DateTime.Compare(startDate, option.ExpirationDate) != 0)
+                    if (DateTime.Compare(groupDate, option.ExpirationDate) != 0)
                     {
                         // INSERT LINE divided by expirationDate
                         countColumns = checked(countColumns + 1);
@@ -357,7 +357,7 @@ namespace DownloaderXLLibrary
                         TempResultArray =
                             (TypeOptionsClassic[])Utils.CopyArray((Array)TempResultArray,
                                 new TypeOptionsClassic[checked(maxcnt + 1)]);
-                        startDate = option.ExpirationDate;
+                        groupDate = option.ExpirationDate;
                     }
 
                     countColumns = checked(countColumns + 1);

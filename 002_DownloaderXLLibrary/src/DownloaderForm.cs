@@ -677,31 +677,29 @@ namespace DownloaderXLLibrary
 
         private string ReturnOutputSheetName(ref string sheetName)
         {
-            string ReturnOutputSheetNameRet;
-            string sheetNameENP = null;
+            string outputSheetName = null;
             // A sheet name given for the VBA macro run takes priority over the CreateNewSheet
             // mode. If none of these branches matches, the result is null.
             if (SheetNameRunVBAMacros is object)
             {
-                sheetNameENP = SheetNameRunVBAMacros;
-                CreateSheetName(ref sheetNameENP);
+                outputSheetName = SheetNameRunVBAMacros;
+                CreateSheetName(ref outputSheetName);
             }
             else if (CreateNewSheet == DownloaderXLManager.CreateSheet.ActiveSheet)
             {
-                sheetNameENP = Conversions.ToString(NewLateBinding.LateGet(MyExcelProperties.MyExcel.ActiveSheet, null, "Name", new object[] {}, null, null, null));
+                outputSheetName = Conversions.ToString(NewLateBinding.LateGet(MyExcelProperties.MyExcel.ActiveSheet, null, "Name", new object[] {}, null, null, null));
             }
-            else if ((int)CreateNewSheet == 0)
+            else if (CreateNewSheet == DownloaderXLManager.CreateSheet.NewSheet)
             {
                 string sName = PrefixSheetName + sheetName;
-                sheetNameENP = CreateNewSheetName(ref sName);
+                outputSheetName = CreateNewSheetName(ref sName);
             }
             else if (CreateNewSheet == DownloaderXLManager.CreateSheet.TickerSheet)
             {
                 string sName = PrefixSheetName + sheetName;
-                sheetNameENP = CreateSheetName(ref sName);
+                outputSheetName = CreateSheetName(ref sName);
             }
-            ReturnOutputSheetNameRet = sheetNameENP;
-            return ReturnOutputSheetNameRet;
+            return outputSheetName;
         }
 
         private void OutputErrorMessageToSheetExcel(ref string errorMessage)
@@ -711,11 +709,11 @@ namespace DownloaderXLLibrary
                 // The error goes to the sheet chosen for currentTicker, which is the ticker as it
                 // stands after any option split.
                 string sheetName = ReturnOutputSheetName(ref currentTicker);
-                string addressTableOutputENP = addressOutput;
-                ViewErrorToSheetExcel(ref sheetName, ref addressTableOutputENP, ref errorMessage);
+                string outputAddress = addressOutput;
+                ViewErrorToSheetExcel(ref sheetName, ref outputAddress, ref errorMessage);
                 // The output address is passed by reference and written back, so whatever position
                 // the error writer leaves is where the next output starts.
-                addressOutput = addressTableOutputENP;
+                addressOutput = outputAddress;
             }
             catch (Exception ex)
             {
@@ -821,11 +819,11 @@ namespace DownloaderXLLibrary
 
                     case AxdlLibrary.Api.Requests.LoadYahooDividendsDataRequest _:
                         {
-                            var responseU8 = (AxdlLibrary.Api.Responses.LoadYahooDividendsDataResponse)request.Response;
-                            if (responseU8 is object && InvokeRequired)
+                            var dividendsResponse = (AxdlLibrary.Api.Responses.LoadYahooDividendsDataResponse)request.Response;
+                            if (dividendsResponse is object && InvokeRequired)
                             {
                                 doesConnect = false;
-                                Invoke(new OnYahooDividendsLoad(InvokeDividendsData), responseU8);
+                                Invoke(new OnYahooDividendsLoad(InvokeDividendsData), dividendsResponse);
                             }
 
                             break;
@@ -846,13 +844,13 @@ namespace DownloaderXLLibrary
 
                     case AxdlLibrary.Api.Requests.LoadYahooOptionsDataRequest _:
                         {
-                            var responseU = (AxdlLibrary.Api.Responses.LoadYahooOptionsDataResponse)request.Response;
+                            var optionsResponse = (AxdlLibrary.Api.Responses.LoadYahooOptionsDataResponse)request.Response;
                             // Unlike the other branches, this one hands over the Yahoo options
                             // response even when it is null.
                             if (InvokeRequired)
                             {
                                 doesConnect = false;
-                                Invoke(new OnYahooOptionsDataLoaded(InvokeYahooOptionsData), responseU);
+                                Invoke(new OnYahooOptionsDataLoaded(InvokeYahooOptionsData), optionsResponse);
                             }
 
                             break;
@@ -935,32 +933,32 @@ namespace DownloaderXLLibrary
                 }
                 else
                 {
-                    object[,] AyIssues = (object[,])CreateMasYahooHistoricalData(ref HistoricalData);
+                    object[,] tableData = (object[,])CreateMasYahooHistoricalData(ref HistoricalData);
                     string sheetName;
-                    string sheetNameENP;
-                    sheetNameENP = HistoricalData.TickerName;
+                    string tickerName;
+                    tickerName = HistoricalData.TickerName;
                     // The sheet name is taken from the ticker name in the response, not from
                     // currentTicker.
-                    sheetName = ReturnOutputSheetName(ref sheetNameENP);
+                    sheetName = ReturnOutputSheetName(ref tickerName);
                     // When the add-in is driven from its own form, a macro is also placed on the
                     // target sheet, keyed to the same ticker name.
                     if (_RunFormDownloaderXL)
                     {
-                        sheetNameENP = HistoricalData.TickerName;
-                        CreateMacrosToUserSheet(ref sheetName, ref sheetNameENP);
+                        tickerName = HistoricalData.TickerName;
+                        CreateMacrosToUserSheet(ref sheetName, ref tickerName);
                     }
 
                     ViewMessage = MLString.ml_string(86, "Ticker: ") + HistoricalData.TickerName + " - " + TitleTicker + Strings.FormatDateTime(DateAndTime.Now, DateFormat.GeneralDate);
-                    string addressTableOutputENP = addressOutput;
+                    string outputAddress = addressOutput;
                     var arrayListNumbersFormatsENP = default(List<int>);
                     var arrayIndChartColumnsENP = default(List<int>);
                     var arrayIndChartColumns2ENP = default(List<int>);
                     // The formats and chart-column lists start as null. The final false is passed
                     // on to ViewDataToSheetExcel unchanged.
-                    ViewDataToSheetExcel(ref sheetName, ref AyIssues, ref addressTableOutputENP, ref ViewMessage, ref arrayListNumbersFormatsENP, ref arrayIndChartColumnsENP, ref arrayIndChartColumns2ENP, false);
+                    ViewDataToSheetExcel(ref sheetName, ref tableData, ref outputAddress, ref ViewMessage, ref arrayListNumbersFormatsENP, ref arrayIndChartColumnsENP, ref arrayIndChartColumns2ENP, false);
                     // The address that comes back becomes the start position for the next ticker's
                     // output.
-                    addressOutput = addressTableOutputENP;
+                    addressOutput = outputAddress;
 
                 }
 

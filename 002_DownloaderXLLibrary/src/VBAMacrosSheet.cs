@@ -301,7 +301,7 @@ namespace DownloaderXLLibrary
                 int cnt = 0;
                 int cntEnd = 0;
                 string NewMacrosName = null;
-                int CountRowMacrosNameOnSheet = 0;
+                int namePosition = 0;
                 string Symbols = ";";
                 ListMacrosNameOnBook.Clear();
 
@@ -334,13 +334,13 @@ namespace DownloaderXLLibrary
                             // The match starts at "Sub Refresh_", so the leading space is found at
                             // position 4. Taking from the next character keeps only the name, for
                             // example "Sub Refresh_X_Y" gives "Refresh_X_Y".
-                            CountRowMacrosNameOnSheet = Strings.InStr(1, NewMacrosName, " Refresh_", CompareMethod.Text);
-                            if (CountRowMacrosNameOnSheet > 0)
+                            namePosition = Strings.InStr(1, NewMacrosName, " Refresh_", CompareMethod.Text);
+                            if (namePosition > 0)
                             {
                                 // Each entry is built as SheetName;'Book'!CodeName.Macro. The part
                                 // after the semicolon is the workbook-qualified form used to run
                                 // the macro.
-                                NewMacrosName = "'" + MyWorkbookName + "'!" + CodeName + "." + Strings.Mid(NewMacrosName, (CountRowMacrosNameOnSheet + 1));
+                                NewMacrosName = "'" + MyWorkbookName + "'!" + CodeName + "." + Strings.Mid(NewMacrosName, (namePosition + 1));
                                 mySheetName = FindSheetName(ref CodeName);
                                 ListMacrosNameOnBook.Add(mySheetName + Symbols + NewMacrosName);
                             }
@@ -364,7 +364,6 @@ namespace DownloaderXLLibrary
 
         private string ReplaceBadSymbol(string MacrosName)
         {
-            string NewMacrosName;
             string Temp = MacrosName;
             // Each of these characters is replaced one by one with an underscore, using exact,
             // case-sensitive matching.
@@ -374,8 +373,7 @@ namespace DownloaderXLLibrary
             var loopTo = lenSymbol;
             for (i = 1; i <= loopTo; i++)
                 Temp = Strings.Replace(Temp, Strings.Mid(BadSymbol, i, 1), "_", 1, -1, CompareMethod.Binary);
-            NewMacrosName = Temp;
-            return NewMacrosName;
+            return Temp;
         }
 
 
