@@ -77,27 +77,27 @@ Public Class CustomUpdateForm
         myGrid = Me.DataGridViewMacros
         myGrid.Rows.Clear()
         Dim IndexRow As Integer
-        Dim tempArray() As String
-        Dim CountRowInForeach As Integer
+        Dim parts() As String
+        Dim partIndex As Integer
         If Not (myMacrosListForWB Is Nothing) Then
             For Each item As String In myMacrosListForWB
-                tempArray = item.Split(CChar(";"))
-                CountRowInForeach = 0
+                parts = item.Split(CChar(";"))
+                partIndex = 0
                 ' Only entries that split on ";" into exactly two parts become rows. The first
                 ' part fills Column2, and the second fills Column3, which is the name later passed
                 ' to Application.Run.
-                If tempArray.Length = 2 Then
+                If parts.Length = 2 Then
                     myGrid.Rows.Add()
                     IndexRow = myGrid.Rows.Count - 1
                     myGrid.Item(Column1.Name, IndexRow).Value = False
 
-                    For Each Str As String In tempArray
-                        If CountRowInForeach = 0 Then
-                            myGrid.Item(Column2.Name, IndexRow).Value = Str
+                    For Each part As String In parts
+                        If partIndex = 0 Then
+                            myGrid.Item(Column2.Name, IndexRow).Value = part
                         Else
-                            myGrid.Item(Column3.Name, IndexRow).Value = Str
+                            myGrid.Item(Column3.Name, IndexRow).Value = part
                         End If
-                        CountRowInForeach = CountRowInForeach + 1
+                        partIndex = partIndex + 1
                     Next
                 End If
             Next
@@ -220,39 +220,39 @@ Public Class CustomUpdateForm
             ' The point is this form's top-left corner moved 150 pixels down.
             LocationDownloaderForm = New Point(Me.Location.X, Me.Location.Y + 150)
 
-            Dim sp As Integer = 0
-            Dim sp2 As Integer = 0 ' итерации до maximum
-            Dim scorerCheckedTaskinGrid As Integer = 0
+            Dim progressMaximum As Integer = 0
+            Dim progressStep As Integer = 0 ' итерации до maximum
+            Dim macroCount As Integer = 0
             With DataGridViewMacros
-                For ScorerCount As Integer = 0 To .Rows.Count - 1
-                    If (.Item(Column1.Name, ScorerCount).Value = True) Then
-                        scorerCheckedTaskinGrid = scorerCheckedTaskinGrid + 1
+                For rowIndex As Integer = 0 To .Rows.Count - 1
+                    If (.Item(Column1.Name, rowIndex).Value = True) Then
+                        macroCount = macroCount + 1
                     End If
                 Next
             End With
             ' The bar takes two steps per macro: one before the run and one after. With 3 ticked,
             ' Maximum is 6 and the bar reaches 1, 2 for the first macro and 5, 6 for the last.
-            sp = 2 * scorerCheckedTaskinGrid
+            progressMaximum = 2 * macroCount
 
             With ProgressBarProcess
                 .Minimum = 0
-                .Maximum = sp
+                .Maximum = progressMaximum
             End With
             Dim macroNameForWork As String = Nothing
             With DataGridViewMacros
-                For scorerRow As Integer = 0 To .Rows.Count - 1
+                For rowIndex As Integer = 0 To .Rows.Count - 1
                     scorerRunMacros = 0
-                    If (.Item(Column1.Name, scorerRow).Value = True) Then
-                        macroNameForWork = CStr(.Item(Column3.Name, scorerRow).Value)
-                        sp2 = sp2 + 1
-                        ProgressBarProcess.Value = sp2
+                    If (.Item(Column1.Name, rowIndex).Value = True) Then
+                        macroNameForWork = CStr(.Item(Column3.Name, rowIndex).Value)
+                        progressStep = progressStep + 1
+                        ProgressBarProcess.Value = progressStep
 
                         ' An exception from any macro skips the remaining ones and the completion
                         ' message, and its text goes to the Catch box.
                         MyExcelProperties.MyExcel.Application.Run(macroNameForWork)
 
-                        sp2 = sp2 + 1
-                        ProgressBarProcess.Value = sp2
+                        progressStep = progressStep + 1
+                        ProgressBarProcess.Value = progressStep
                     End If
                     scorerRunMacros = 0
                 Next

@@ -12,8 +12,8 @@ Partial Public Class DownloaderXLForm
     '
     Private Sub DownloadButtonClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles StartButton.Click
         '
-        Dim str As String = Nothing
-        Dim dlgf As DownloaderForm = Nothing
+        Dim titleText As String = Nothing
+        Dim downloadDialog As DownloaderForm = Nothing
         '
         If Not ValidateRefEditNotEmpty(RangeRefEdit) Then Exit Sub
         If Not ValidateRangeAddress(RangeRefEdit) Then Exit Sub
@@ -32,18 +32,18 @@ Partial Public Class DownloaderXLForm
 
         '---------------------------------------
         ' we take date for Window header
-        str = Nothing
+        titleText = Nothing
         '
-        dlgf = New DownloaderForm
-        dlgf.FormLocationValue = New System.Drawing.Point(Me.Location.X, Me.Location.Y + 150)
-        dlgf.TickerArrayList = ReadTickerList(QueueGrid)
+        downloadDialog = New DownloaderForm
+        downloadDialog.FormLocationValue = New System.Drawing.Point(Me.Location.X, Me.Location.Y + 150)
+        downloadDialog.TickerArrayList = ReadTickerList(QueueGrid)
         ' startDate takes the EndDatePicker value and endDate the StartDatePicker value. The title
         ' line below uses the same order.
-        dlgf.startDate = EndDatePicker.Value
-        dlgf.endDate = StartDatePicker.Value
+        downloadDialog.startDate = EndDatePicker.Value
+        downloadDialog.endDate = StartDatePicker.Value
 
 
-        dlgf.SheetNameRunVBAMacros = Nothing
+        downloadDialog.SheetNameRunVBAMacros = Nothing
 
 
         ' Periodicity is set only for indices 0 and 1; the other types keep the dialog's default.
@@ -51,160 +51,160 @@ Partial Public Class DownloaderXLForm
         If ThreadAutoRadio.Checked Then
             Select Case SchedulePresetCombo.SelectedIndex
                 Case 0
-                    dlgf.periodicity = "d"
-                    str = str + Replace(ThreadAutoRadio.Text.ToString, " : ", String.Empty) + vbLf
+                    downloadDialog.periodicity = "d"
+                    titleText = titleText + Replace(ThreadAutoRadio.Text.ToString, " : ", String.Empty) + vbLf
                 Case 1
-                    dlgf.periodicity = "b"
-                    str = str + Replace(ThreadAutoRadio.Text.ToString, " : ", String.Empty) + vbLf
+                    downloadDialog.periodicity = "b"
+                    titleText = titleText + Replace(ThreadAutoRadio.Text.ToString, " : ", String.Empty) + vbLf
                 Case 2
-                    str = str + Replace(ThreadAutoRadio.Text.ToString, " : ", String.Empty) + vbLf
+                    titleText = titleText + Replace(ThreadAutoRadio.Text.ToString, " : ", String.Empty) + vbLf
             End Select
         End If
 
         If ThreadMultiRadio.Checked Then
             Select Case SchedulePresetCombo.SelectedIndex
                 Case 0
-                    dlgf.periodicity = "w"
-                    str = str + Replace(ThreadMultiRadio.Text.ToString, " : ", String.Empty) + vbLf
+                    downloadDialog.periodicity = "w"
+                    titleText = titleText + Replace(ThreadMultiRadio.Text.ToString, " : ", String.Empty) + vbLf
                 Case 1
-                    dlgf.periodicity = "w"
-                    str = str + Replace(ThreadMultiRadio.Text.ToString, " : ", String.Empty) + vbLf
+                    downloadDialog.periodicity = "w"
+                    titleText = titleText + Replace(ThreadMultiRadio.Text.ToString, " : ", String.Empty) + vbLf
                 Case 2
-                    str = str + Replace(ThreadAutoRadio.Text.ToString, " : ", String.Empty) + vbLf
+                    titleText = titleText + Replace(ThreadAutoRadio.Text.ToString, " : ", String.Empty) + vbLf
             End Select
         End If
 
         If ThreadSingleRadio.Checked Then
             Select Case SchedulePresetCombo.SelectedIndex
                 Case 0
-                    dlgf.periodicity = "m"
-                    str = str + Replace(ThreadSingleRadio.Text.ToString, " : ", String.Empty) + vbLf
+                    downloadDialog.periodicity = "m"
+                    titleText = titleText + Replace(ThreadSingleRadio.Text.ToString, " : ", String.Empty) + vbLf
                 Case 1
-                    dlgf.periodicity = "b"
-                    str = str + Replace(ThreadAutoRadio.Text.ToString, " : ", String.Empty) + vbLf
+                    downloadDialog.periodicity = "b"
+                    titleText = titleText + Replace(ThreadAutoRadio.Text.ToString, " : ", String.Empty) + vbLf
                 Case 2
-                    str = str + Replace(ThreadAutoRadio.Text.ToString, " : ", String.Empty) + vbLf
+                    titleText = titleText + Replace(ThreadAutoRadio.Text.ToString, " : ", String.Empty) + vbLf
             End Select
         End If
 
         If SourceRadioTwo.Enabled Then
-            If SourceRadioTwo.Checked = True Then str = str + SourceRadioTwo.Text + vbLf
+            If SourceRadioTwo.Checked = True Then titleText = titleText + SourceRadioTwo.Text + vbLf
         End If
         If SourceRadioOne.Enabled Then
-            If SourceRadioOne.Checked = True Then str = str + SourceRadioOne.Text + vbLf
+            If SourceRadioOne.Checked = True Then titleText = titleText + SourceRadioOne.Text + vbLf
         End If
         '
-        str = str + Format(EndDatePicker.Value, "MM/dd/yyyy") + " to " + Format(StartDatePicker.Value, "MM/dd/yyyy") + vbLf
+        titleText = titleText + Format(EndDatePicker.Value, "MM/dd/yyyy") + " to " + Format(StartDatePicker.Value, "MM/dd/yyyy") + vbLf
         '
         Select Case SchedulePresetCombo.SelectedIndex
             Case 0
-                dlgf.WebRequest = DownloaderXLManager.TypeWebRequest.WebYahooServer
+                downloadDialog.WebRequest = DownloaderXLManager.TypeWebRequest.WebYahooServer
             Case 1
-                dlgf.WebRequest = DownloaderXLManager.TypeWebRequest.WebGoogleServer
+                downloadDialog.WebRequest = DownloaderXLManager.TypeWebRequest.WebGoogleServer
             Case 2
-                dlgf.WebRequest = DownloaderXLManager.TypeWebRequest.WebPiFinServer
+                downloadDialog.WebRequest = DownloaderXLManager.TypeWebRequest.WebPiFinServer
             Case 3
-                dlgf.WebRequest = DownloaderXLManager.TypeWebRequest.WebYahooServerDividends
+                downloadDialog.WebRequest = DownloaderXLManager.TypeWebRequest.WebYahooServerDividends
             Case 4
-                dlgf.WebRequest = DownloaderXLManager.TypeWebRequest.WebCboeServerOptions
+                downloadDialog.WebRequest = DownloaderXLManager.TypeWebRequest.WebCboeServerOptions
             Case 5
-                dlgf.WebRequest = DownloaderXLManager.TypeWebRequest.WebYahooServerOptions
+                downloadDialog.WebRequest = DownloaderXLManager.TypeWebRequest.WebYahooServerOptions
         End Select
         '
-        str = str + SchedulePresetCombo.Text + vbLf
+        titleText = titleText + SchedulePresetCombo.Text + vbLf
 
         '
-        dlgf.FieldsOutputToSheet = BuildSelectedColumns()
+        downloadDialog.FieldsOutputToSheet = BuildSelectedColumns()
         '
-        dlgf.addressOutput = RangeRefEdit.RefEditValue
+        downloadDialog.addressOutput = RangeRefEdit.RefEditValue
         '
         If SelectedRangeRadio.Checked Then
-            dlgf.CreateNewSheet = DownloaderXLManager.CreateSheet.ActiveSheet
+            downloadDialog.CreateNewSheet = DownloaderXLManager.CreateSheet.ActiveSheet
         ElseIf AllSheetsRadio.Checked Then
-            dlgf.CreateNewSheet = DownloaderXLManager.CreateSheet.NewSheet
+            downloadDialog.CreateNewSheet = DownloaderXLManager.CreateSheet.NewSheet
         ElseIf ActiveSheetRadio.Checked Then
-            dlgf.CreateNewSheet = DownloaderXLManager.CreateSheet.TickerSheet
+            downloadDialog.CreateNewSheet = DownloaderXLManager.CreateSheet.TickerSheet
         End If
         '
-        dlgf.PrefixSheetName = UrlTextBox.Text.ToString
+        downloadDialog.PrefixSheetName = UrlTextBox.Text.ToString
         '
-        dlgf.DecimalPlaceFormat = Convert.ToInt32(ConnectionLimitBox.Value)
+        downloadDialog.DecimalPlaceFormat = Convert.ToInt32(ConnectionLimitBox.Value)
         '
-        If ProxyHttpRadio.Checked Then dlgf.DirectionOfData = DownloaderXLManager.TypeDirectionOfData.FTB
-        If ProxyNoneRadio.Checked Then dlgf.DirectionOfData = DownloaderXLManager.TypeDirectionOfData.FBT
+        If ProxyHttpRadio.Checked Then downloadDialog.DirectionOfData = DownloaderXLManager.TypeDirectionOfData.FTB
+        If ProxyNoneRadio.Checked Then downloadDialog.DirectionOfData = DownloaderXLManager.TypeDirectionOfData.FBT
         '
         Select Case FormatComboBox.SelectedIndex
             Case 0
-                dlgf.StyleTableExcel = DownloaderXLManager.IndexTableStil.IndexTableStillBlue
+                downloadDialog.StyleTableExcel = DownloaderXLManager.IndexTableStil.IndexTableStillBlue
             Case 1
-                dlgf.StyleTableExcel = DownloaderXLManager.IndexTableStil.IndexTableStillGreen
+                downloadDialog.StyleTableExcel = DownloaderXLManager.IndexTableStil.IndexTableStillGreen
             Case 2
-                dlgf.StyleTableExcel = DownloaderXLManager.IndexTableStil.IndexTableStillYellow
+                downloadDialog.StyleTableExcel = DownloaderXLManager.IndexTableStil.IndexTableStillYellow
             Case 3
-                dlgf.StyleTableExcel = DownloaderXLManager.IndexTableStil.IndexTableStillNone
+                downloadDialog.StyleTableExcel = DownloaderXLManager.IndexTableStil.IndexTableStillNone
             ' SelectedIndex is -1 when nothing is chosen, which falls here and gives no table
             ' style.
             Case Else
-                dlgf.StyleTableExcel = DownloaderXLManager.IndexTableStil.IndexTableStillNone
+                downloadDialog.StyleTableExcel = DownloaderXLManager.IndexTableStil.IndexTableStillNone
         End Select
 
         ' Chart type is set only for price and dividend downloads; options requests keep the
         ' default.
-        Select Case dlgf.WebRequest
+        Select Case downloadDialog.WebRequest
             Case DownloaderXLManager.TypeWebRequest.WebYahooServerDividends
-                dlgf.DrawChartType = DownloaderXLManager.TypeChartLine.LineChartOfDividendPrices
+                downloadDialog.DrawChartType = DownloaderXLManager.TypeChartLine.LineChartOfDividendPrices
             Case DownloaderXLManager.TypeWebRequest.WebYahooServer, _
                  DownloaderXLManager.TypeWebRequest.WebGoogleServer, _
                  DownloaderXLManager.TypeWebRequest.WebPiFinServer
                 Select Case ThemeComboBox.SelectedIndex
                     Case 0
-                        dlgf.DrawChartType = DownloaderXLManager.TypeChartLine.CandlestickChart
+                        downloadDialog.DrawChartType = DownloaderXLManager.TypeChartLine.CandlestickChart
                     Case 1
-                        dlgf.DrawChartType = DownloaderXLManager.TypeChartLine.BarChart
+                        downloadDialog.DrawChartType = DownloaderXLManager.TypeChartLine.BarChart
                     Case 2
-                        dlgf.DrawChartType = DownloaderXLManager.TypeChartLine.LineChartOfClosePrices
+                        downloadDialog.DrawChartType = DownloaderXLManager.TypeChartLine.LineChartOfClosePrices
                     Case Else
-                        dlgf.DrawChartType = DownloaderXLManager.TypeChartLine.CandlestickChart
+                        downloadDialog.DrawChartType = DownloaderXLManager.TypeChartLine.CandlestickChart
                 End Select
         End Select
         '
         If DateOptionCheckBox.Enabled Then
-            dlgf.DrawChart = DateOptionCheckBox.Checked
+            downloadDialog.DrawChart = DateOptionCheckBox.Checked
         Else
-            dlgf.DrawChart = False
+            downloadDialog.DrawChart = False
         End If
         '
-        dlgf.typeViewOptions = LanguageComboBox.SelectedIndex
+        downloadDialog.typeViewOptions = LanguageComboBox.SelectedIndex
 
-        dlgf.DateRange = SourceRadioTwo.Checked
+        downloadDialog.DateRange = SourceRadioTwo.Checked
         '
-        dlgf.RunFormDownloaderXL = True
+        downloadDialog.RunFormDownloaderXL = True
         '
-        dlgf.WithChart = DownloaderXLManager.LoadWithChart(HistoryComboBox.SelectedIndex)
-        dlgf.HeightChart = DownloaderXLManager.LoadHeightChart(HistoryComboBox.SelectedIndex)
-        dlgf.TitleChartSize = DownloaderXLManager.LoadTitleChartSize(HistoryComboBox.SelectedIndex)
-        dlgf.LegendChartSize = DownloaderXLManager.LoadLegendChartSize(HistoryComboBox.SelectedIndex)
+        downloadDialog.WithChart = DownloaderXLManager.LoadWithChart(HistoryComboBox.SelectedIndex)
+        downloadDialog.HeightChart = DownloaderXLManager.LoadHeightChart(HistoryComboBox.SelectedIndex)
+        downloadDialog.TitleChartSize = DownloaderXLManager.LoadTitleChartSize(HistoryComboBox.SelectedIndex)
+        downloadDialog.LegendChartSize = DownloaderXLManager.LoadLegendChartSize(HistoryComboBox.SelectedIndex)
         '
-        dlgf.ChartStyle = SheetComboBox.SelectedIndex
-
-        '
-        dlgf.ShowVolume = HistoryCheck.Checked
+        downloadDialog.ChartStyle = SheetComboBox.SelectedIndex
 
         '
-        ReadTrendLineOptions(dlgf.typeTrendLyne, dlgf.OrderTrendLine, dlgf.PeriodMovAvg, dlgf.Forward)
+        downloadDialog.ShowVolume = HistoryCheck.Checked
+
         '
-        dlgf.TitleTicker = str
+        ReadTrendLineOptions(downloadDialog.typeTrendLyne, downloadDialog.OrderTrendLine, downloadDialog.PeriodMovAvg, downloadDialog.Forward)
+        '
+        downloadDialog.TitleTicker = titleText
         ' The dialog splits option tickers at the separator it reads from the settings.
         My.Settings.SeparatorForOption = TickerTextBox.Text
-        dlgf.ShowDialog()
-        dlgf.Dispose()
-        dlgf = Nothing
+        downloadDialog.ShowDialog()
+        downloadDialog.Dispose()
+        downloadDialog = Nothing
         '
         Me.Close()
         '
     End Sub
     '
-    Private Sub ReadTrendLineOptions(ByRef typeMovAvg As Integer, ByRef lineOrder As Integer, ByRef PeriodMovAvg As Integer, ByRef Forward As Integer)
+    Private Sub ReadTrendLineOptions(ByRef trendlineType As Integer, ByRef lineOrder As Integer, ByRef PeriodMovAvg As Integer, ByRef Forward As Integer)
         '
         lineOrder = -1
         PeriodMovAvg = -1
@@ -213,23 +213,23 @@ Partial Public Class DownloaderXLForm
         If HeadersCheckBox.Checked = False Then Exit Sub
         '
         If ClosePriceRadio.Checked Then
-            typeMovAvg = Excel.XlTrendlineType.xlExponential
+            trendlineType = Excel.XlTrendlineType.xlExponential
             Forward = Convert.ToInt32(MaxRowsUpDown.Value)
         ElseIf LowPriceRadio.Checked Then
-            typeMovAvg = Excel.XlTrendlineType.xlLinear
+            trendlineType = Excel.XlTrendlineType.xlLinear
             Forward = Convert.ToInt32(MaxRowsUpDown.Value)
         ElseIf OpenPriceRadio.Checked Then
-            typeMovAvg = Excel.XlTrendlineType.xlLogarithmic
+            trendlineType = Excel.XlTrendlineType.xlLogarithmic
             Forward = Convert.ToInt32(MaxRowsUpDown.Value)
         ElseIf AdvancedThreeRadio.Checked Then
-            typeMovAvg = Excel.XlTrendlineType.xlPolynomial
+            trendlineType = Excel.XlTrendlineType.xlPolynomial
             lineOrder = Convert.ToInt32(TickerLimitUpDown.Value)
             Forward = Convert.ToInt32(MaxRowsUpDown.Value)
         ElseIf AdvancedTwoRadio.Checked Then
-            typeMovAvg = Excel.XlTrendlineType.xlPower
+            trendlineType = Excel.XlTrendlineType.xlPower
             Forward = Convert.ToInt32(MaxRowsUpDown.Value)
         ElseIf AdvancedOneRadio.Checked Then
-            typeMovAvg = Excel.XlTrendlineType.xlMovingAvg
+            trendlineType = Excel.XlTrendlineType.xlMovingAvg
             PeriodMovAvg = Convert.ToInt32(PeriodUpDown.Value)
         End If
         '
@@ -238,7 +238,7 @@ Partial Public Class DownloaderXLForm
     Private Function ReadTickerList(ByRef dataGridView As DataGridView) As ArrayList
         '
         Dim i As Integer
-        Dim temp As String
+        Dim ticker As String
         Dim listTickers As ArrayList
         '
         Try
@@ -247,9 +247,9 @@ Partial Public Class DownloaderXLForm
                 ' Only column 0 is read. Null or empty cells, such as the grid's new-row
                 ' placeholder, are skipped.
                 For i = 1 To .Rows.Count
-                    temp = CType(dataGridView(0, i - 1).Value, String)
-                    If Not String.IsNullOrEmpty(temp) Then
-                        listTickers.Add(temp)
+                    ticker = CType(dataGridView(0, i - 1).Value, String)
+                    If Not String.IsNullOrEmpty(ticker) Then
+                        listTickers.Add(ticker)
                     End If
                 Next
             End With
@@ -263,13 +263,13 @@ Partial Public Class DownloaderXLForm
     ''' <summary>
     ''' Both date-mode radios only refresh which date controls are enabled.
     ''' </summary>
-    Private Sub RefreshImportState(ByVal sender As Object, ByVal e As System.EventArgs) Handles SourceRadioTwo.CheckedChanged
+    Private Sub OnSourceRadioTwoCheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles SourceRadioTwo.CheckedChanged
         '
         UpdateDateRangeEnabled()
         '
     End Sub
 
-    Private Sub RefreshImportStateOnEdit(ByVal sender As Object, ByVal e As System.EventArgs) Handles SourceRadioOne.CheckedChanged
+    Private Sub OnSourceRadioOneCheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles SourceRadioOne.CheckedChanged
         '
         UpdateDateRangeEnabled()
         '
@@ -277,23 +277,23 @@ Partial Public Class DownloaderXLForm
 
     Private Function FindWorksheetName(ByRef sheetName As String) As String
         '
-        Dim xlsheet As Excel.Sheets
-        Dim xlWorkShitActive As String = Nothing
+        Dim workbookSheets As Excel.Sheets
+        Dim sheetCodeName As String = Nothing
         Dim xlNamePropertyWorksheet As String
         '
         Try
             '
-            xlsheet = MyExcelProperties.MyExcel.ActiveWorkbook.Worksheets
+            workbookSheets = MyExcelProperties.MyExcel.ActiveWorkbook.Worksheets
             '
-            For i As Integer = 1 To xlsheet.Count
+            For i As Integer = 1 To workbookSheets.Count
                 '
-                xlNamePropertyWorksheet = xlsheet.Item(i).Name
+                xlNamePropertyWorksheet = workbookSheets.Item(i).Name
                 '
                 If StrComp(sheetName, xlNamePropertyWorksheet, CompareMethod.Text) = 0 Then
                     '---------------------------
-                    xlWorkShitActive = xlsheet.Item(i).CodeName
+                    sheetCodeName = workbookSheets.Item(i).CodeName
                     '--------------------------------
-                    If String.IsNullOrEmpty(xlWorkShitActive) Then
+                    If String.IsNullOrEmpty(sheetCodeName) Then
                         ' If the sheet's code name comes back empty, one blank line is inserted
                         ' at the top of the workbook's VBA code module and then deleted, which
                         ' leaves the module text as it was, and the value is read again. This needs
@@ -305,11 +305,11 @@ Partial Public Class DownloaderXLForm
                             '
                         End With
                         '--------------------------------
-                        xlWorkShitActive = xlsheet.Item(i).CodeName
+                        sheetCodeName = workbookSheets.Item(i).CodeName
                         '--------------------------
                     End If
                     '--------------------
-                    Return xlWorkShitActive
+                    Return sheetCodeName
                     '================================
                 End If
             Next
@@ -478,9 +478,9 @@ Partial Public Class DownloaderXLForm
     '
 
     ' we establish compulsory conditions for checkBoxDividend.checked = true
-    Private Sub SetDownloadOptionsState(ByRef valueDivided As Boolean)
+    Private Sub SetDownloadOptionsState(ByRef lockOptions As Boolean)
 
-        If valueDivided Then
+        If lockOptions Then
 
             DateOptionCheckBox.Enabled = False
             '
@@ -578,7 +578,7 @@ Partial Public Class DownloaderXLForm
         '
     End Sub
     '
-    Private Sub RefreshChartOptions(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub OnFormLoad(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         '
         LoadSettings()
         '

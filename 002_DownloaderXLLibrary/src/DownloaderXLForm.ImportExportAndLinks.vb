@@ -20,13 +20,13 @@ Partial Public Class DownloaderXLForm
         Try
             Dim I As Integer = 0
             Dim J As Integer
-            Dim str As String
+            Dim fileText As String
             Dim Line As String
-            Dim S As Object
+            Dim pieces As Object
             Dim fS As System.IO.FileStream = New FileStream(FileNameTickerList, FileMode.Open, FileAccess.Read)
             Using fS
                 Using Reader = New StreamReader(fS)
-                    str = Reader.ReadToEnd
+                    fileText = Reader.ReadToEnd
                     Reader.Close()
                     fS.Close()
                 End Using
@@ -34,9 +34,9 @@ Partial Public Class DownloaderXLForm
             ' The text is split on CR LF only, so a file with bare LF line ends becomes a single
             ' row. Example: "AAPL" CR LF "MSFT" CR LF splits into "AAPL", "MSFT" and "", which
             ' adds 2 rows.
-            S = Split(str, vbNewLine)
-            For J = LBound(S) To UBound(S)
-                Line = CStr(S(J))
+            pieces = Split(fileText, vbNewLine)
+            For J = LBound(pieces) To UBound(pieces)
+                Line = CStr(pieces(J))
                 ' Empty pieces, such as the one after a trailing line end, are skipped. Lines made
                 ' only of spaces are still added.
                 If Len(Line) > 0 Then
@@ -56,7 +56,6 @@ Partial Public Class DownloaderXLForm
             If DownloaderXLManager.FreeProgram Then
                 DownloaderXLManager.ViewFreeForm(DownloaderXLManager.textExportFreeMessage)
             Else
-                Dim Flag As Boolean = False
                 Dim FileName As String
                 Dim Result As DialogResult = SaveListDialog.ShowDialog
                 If Result = Windows.Forms.DialogResult.OK Then
@@ -84,7 +83,6 @@ Partial Public Class DownloaderXLForm
         Try
             Dim StrRes As String = Nothing
             Dim CurrentValue As String = Nothing
-            Dim I As Integer = 0
             ' J runs from 1 to the row count, so the row index is J - 1.
             For J = 1 To QueueGrid.Rows.Count
                 CurrentValue = CStr(QueueGrid.Rows(J - 1).Cells(0).Value)
@@ -137,14 +135,14 @@ Partial Public Class DownloaderXLForm
     Private Sub UpdateDependentControls()
         AdvancedGroup.Enabled = HeadersCheckBox.Checked
         RowsPanel.Enabled = HeadersCheckBox.Checked
-        If HeadersCheckBox.Checked Then UpdateSourceControls()
+        If HeadersCheckBox.Checked Then UpdateTrendlineControls()
     End Sub
 
     ''' <summary>
     ''' Only AdvancedThree enables the order label and box. Only AdvancedOne enables the period and
     ''' disables the forecast panel. If no radio is checked, nothing changes.
     ''' </summary>
-    Private Sub UpdateSourceControls()
+    Private Sub UpdateTrendlineControls()
         If ClosePriceRadio.Checked Then
             PeriodUnitLabel.Enabled = False
             TickerLimitUpDown.Enabled = False
@@ -189,27 +187,27 @@ Partial Public Class DownloaderXLForm
     ''' control changed.
     ''' </summary>
     Private Sub OnSourceOptionChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ClosePriceRadio.CheckedChanged
-        UpdateSourceControls()
+        UpdateTrendlineControls()
     End Sub
 
     Private Sub OnSourceModeChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LowPriceRadio.CheckedChanged
-        UpdateSourceControls()
+        UpdateTrendlineControls()
     End Sub
 
     Private Sub OnSourceRangeChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OpenPriceRadio.CheckedChanged
-        UpdateSourceControls()
+        UpdateTrendlineControls()
     End Sub
 
     Private Sub OnSourceFilterChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AdvancedThreeRadio.CheckedChanged
-        UpdateSourceControls()
+        UpdateTrendlineControls()
     End Sub
 
     Private Sub OnSourceSortChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AdvancedTwoRadio.CheckedChanged
-        UpdateSourceControls()
+        UpdateTrendlineControls()
     End Sub
 
     Private Sub OnSourceLimitChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AdvancedOneRadio.CheckedChanged
-        UpdateSourceControls()
+        UpdateTrendlineControls()
     End Sub
 
     Private Sub OnFormatOptionChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AllSheetsRadio.CheckedChanged
@@ -237,11 +235,11 @@ Partial Public Class DownloaderXLForm
     End Sub
 
     Private Sub OpenSelectedTabLink(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles RangeLinkLabel.LinkClicked
-        Dim itm As Integer = SchedulePresetCombo.SelectedIndex
+        Dim sourceIndex As Integer = SchedulePresetCombo.SelectedIndex
         ' The bounds check skips a selected index of -1 (no selection) and any index past the end
         ' of the link array.
-        If LBound(DownloaderXLManager.ArrayLinkForWebRequest) <= itm And itm <= UBound(DownloaderXLManager.ArrayLinkForWebRequest) Then
-            Dim Link As String = DownloaderXLManager.ArrayLinkForWebRequest(itm)
+        If LBound(DownloaderXLManager.ArrayLinkForWebRequest) <= sourceIndex And sourceIndex <= UBound(DownloaderXLManager.ArrayLinkForWebRequest) Then
+            Dim Link As String = DownloaderXLManager.ArrayLinkForWebRequest(sourceIndex)
             System.Diagnostics.Process.Start(Link)
         End If
     End Sub

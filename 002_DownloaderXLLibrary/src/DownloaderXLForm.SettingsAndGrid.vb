@@ -562,7 +562,7 @@ Partial Public Class DownloaderXLForm
 
     End Sub
 
-    Private Sub OnGridCellRemoved( _
+    Private Sub OnGridCellEndEdit( _
         ByVal sender As System.Object, _
         ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles QueueGrid.CellEndEdit
 
@@ -577,7 +577,7 @@ Partial Public Class DownloaderXLForm
 
     End Sub
 
-    Private Sub OnGridRowChanged( _
+    Private Sub OnGridRowAdded( _
         ByVal sender As System.Object, _
         ByVal e As System.Windows.Forms.DataGridViewRowEventArgs) Handles QueueGrid.UserAddedRow
 
@@ -602,7 +602,7 @@ Partial Public Class DownloaderXLForm
     ''' </summary>
     Private Function BuildSelectedColumns() As String
 
-        Dim mSourceSortSetting1 As String = Nothing
+        Dim selectedColumns As String = Nothing
 
         Try
             Dim mTmpString As String = Nothing
@@ -678,14 +678,14 @@ Partial Public Class DownloaderXLForm
                 End If
             End If
 
-            mSourceSortSetting1 = mTmpString
+            selectedColumns = mTmpString
 
         Catch ex As Exception
 
         End Try
 
         ' Any exception leaves the result as Nothing, the same as no field being selected.
-        Return mSourceSortSetting1
+        Return selectedColumns
 
     End Function
 

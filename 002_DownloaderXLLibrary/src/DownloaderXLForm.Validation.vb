@@ -36,44 +36,44 @@ Namespace DownloaderXLLibrary
             RemoveHandler RangeRefEdit.RefEditGotFocus, AddressOf OnRefEditFocusClearError
         End Sub
 
-        Private Function ValidateRefEditNotEmpty(ByRef ctr1 As Excel2010RefEdit) As Boolean
+        Private Function ValidateRefEditNotEmpty(ByRef refEdit As Excel2010RefEdit) As Boolean
             Dim DefaultValue As Boolean = False
-            Dim curValue As String = ctr1.RefEditValue
+            Dim curValue As String = refEdit.RefEditValue
             If String.IsNullOrEmpty(curValue) Then
                 ' This switches to the tab holding the range control so the user sees the flagged
                 ' field.
                 MainTabControl.SelectedIndex = 3
-                InputErrorProvider.SetError(ctr1, DownloaderXLManager.TextEmptyAddres)
+                InputErrorProvider.SetError(refEdit, DownloaderXLManager.TextEmptyAddres)
             Else
-                InputErrorProvider.SetError(ctr1, String.Empty)
+                InputErrorProvider.SetError(refEdit, String.Empty)
                 DefaultValue = True
             End If
             Return DefaultValue
         End Function
 
-        Private Function ValidateRangeAddress(ByRef ctr1 As Excel2010RefEdit) As Boolean
+        Private Function ValidateRangeAddress(ByRef refEdit As Excel2010RefEdit) As Boolean
             Dim DefaultValue As Boolean = False
-            Dim curValue As String = ctr1.RefEditValue
+            Dim curValue As String = refEdit.RefEditValue
             If Not DownloaderXLManager.CheckRangeAddress(curValue) Then
                 MainTabControl.SelectedIndex = 3
-                InputErrorProvider.SetError(ctr1, DownloaderXLManager.TextErrorAddres)
+                InputErrorProvider.SetError(refEdit, DownloaderXLManager.TextErrorAddres)
             Else
                 ' A valid address clears any earlier error mark on the control.
-                InputErrorProvider.SetError(ctr1, String.Empty)
+                InputErrorProvider.SetError(refEdit, String.Empty)
                 DefaultValue = True
             End If
             Return DefaultValue
         End Function
 
-        Private Function ValidateTickerList(ByRef aGrid As DataGridView) As Boolean
-            Dim dataGridViewRowCount As Integer
+        Private Function ValidateTickerList(ByRef grid As DataGridView) As Boolean
+            Dim rowNumber As Integer
             Dim CurValue As String
             Dim Res As Boolean
             Try
 
                 Res = False
 
-                With aGrid
+                With grid
                     ' RowCount counts every row the grid holds, so five or more rows trip the
                     ' free-edition limit before any cell is read.
                     If .RowCount > 4 AndAlso DownloaderXLManager.FreeProgram Then
@@ -83,8 +83,8 @@ Namespace DownloaderXLLibrary
                         Exit Function
                     End If
                     ' Indices run from 0 to Rows.Count - 2, so the last grid row is never read.
-                    For dataGridViewRowCount = 1 To .Rows.Count - 1
-                        CurValue = CStr(.Item(0, dataGridViewRowCount - 1).Value)
+                    For rowNumber = 1 To .Rows.Count - 1
+                        CurValue = CStr(.Item(0, rowNumber - 1).Value)
                         ' Or evaluates both sides. Trim and Len of Nothing give an empty string
                         ' and 0, so a null cell does not throw.
                         If String.IsNullOrEmpty(CurValue) Or Len(Trim(CurValue)) = 0 Then
@@ -92,7 +92,7 @@ Namespace DownloaderXLLibrary
                             MsgBox(DownloaderXLManager.TextErrorTickerIsEmpty, MsgBoxStyle.Critical, StringTable.GetString(-635233236))
                             Exit Function
                         End If
-                    Next dataGridViewRowCount
+                    Next rowNumber
                 End With
                 Res = True
 
@@ -184,28 +184,28 @@ Namespace DownloaderXLLibrary
         End Function
 
         Private Function ValidateSingleTickerSheet() As Boolean
-            Dim dataGridViewRowCount As Integer
+            Dim rowNumber As Integer
             Dim CurValue As String
-            Dim CountNotEmptiTicker As Integer
+            Dim nonEmptyTickerCount As Integer
             Dim msg As String
             Dim DefaultValue As Boolean = False
             ' The count applies only to the selected-range mode; zero or one non-empty ticker
             ' passes.
             If SelectedRangeRadio.Checked = True Then
-                CountNotEmptiTicker = 0
+                nonEmptyTickerCount = 0
                 With QueueGrid
-                    For dataGridViewRowCount = 1 To .Rows.Count - 1
-                        CurValue = CStr(.Item(0, dataGridViewRowCount - 1).Value)
+                    For rowNumber = 1 To .Rows.Count - 1
+                        CurValue = CStr(.Item(0, rowNumber - 1).Value)
                         If Not (String.IsNullOrEmpty(CurValue) Or Len(Trim(CurValue)) = 0) Then
-                            CountNotEmptiTicker = CountNotEmptiTicker + 1
+                            nonEmptyTickerCount = nonEmptyTickerCount + 1
                         End If
-                    Next dataGridViewRowCount
+                    Next rowNumber
                 End With
-                If CountNotEmptiTicker > 1 Then
+                If nonEmptyTickerCount > 1 Then
                     MainTabControl.SelectedIndex = 3
                     msg = DownloaderXLManager.TextErrorTickerCountAndActiveSheet
                     ' The token is replaced with the number of non-empty tickers found.
-                    msg = Replace(msg, StringTable.GetString(-635238540), CStr(CountNotEmptiTicker))
+                    msg = Replace(msg, StringTable.GetString(-635238540), CStr(nonEmptyTickerCount))
                     MsgBox(msg, MsgBoxStyle.Critical, StringTable.GetString(-635233236))
                     Exit Function
                 End If

@@ -395,19 +395,17 @@ Public Class DownloaderXLManager
     ''' Copies the non-empty strings. A Nothing array throws inside the loop and returns Nothing
     ''' instead of an empty list.
     ''' </summary>
-    Private Shared Function ArrayListWithoutNull(ByRef arraysummProvider As String()) As ArrayList
+    Private Shared Function ArrayListWithoutNull(ByRef values As String()) As ArrayList
         Try
             Dim arrayExport As New ArrayList
-            Dim myArray As ArrayList = Nothing
             Dim ValueString As String
 
-            For Each ValueString In arraysummProvider
+            For Each ValueString In values
                 If Not String.IsNullOrEmpty(ValueString) Then
                     arrayExport.Add(ValueString)
                 End If
             Next
-            myArray = arrayExport
-            Return myArray
+            Return arrayExport
         Catch ex As Exception
             Return Nothing
         End Try
@@ -465,12 +463,12 @@ Public Class DownloaderXLManager
     ''' True when the address resolves in Excel; a malformed address gives False.
     ''' </summary>
     Public Shared Function CheckRangeAddress(ByRef FieldRange As String) As Boolean
-        Dim EnabledCopy = False
+        Dim isValid = False
         If Not GetResultExceptionFromAddressRange(FieldRange) Then
-            EnabledCopy = True
+            isValid = True
         End If
 
-        Return EnabledCopy
+        Return isValid
 
     End Function
 
@@ -531,9 +529,9 @@ Public Class DownloaderXLManager
         With rngReference
             ' Both cell addresses come back relative (no $), whatever form the input used.
             FirstCell = .Cells(1, 1).Address(RowAbsolute:=False, ColumnAbsolute:=False)
-            Dim LastCells As Long = .Rows.Count
-            Dim LastCellc As Long = .Columns.Count
-            LastCell = .Cells(LastCells, LastCellc).Address(RowAbsolute:=False, ColumnAbsolute:=False)
+            Dim rowCount As Long = .Rows.Count
+            Dim columnCount As Long = .Columns.Count
+            LastCell = .Cells(rowCount, columnCount).Address(RowAbsolute:=False, ColumnAbsolute:=False)
         End With
         Return True
     End Function
@@ -657,21 +655,19 @@ L0:
 
     Public Shared Function SaveValueDataGridView(ByRef myDataGridView As DataGridView) As ArrayList
         Try
-            Dim myArraydimmission As New ArrayList
+            Dim tickers As New ArrayList
             Dim value As String = Nothing
-            Dim myArray As ArrayList = Nothing
             With myDataGridView
                 ' Walks every row including the placeholder; empty cells, that row among them, are
                 ' skipped.
                 For s As Integer = 1 To .Rows.Count
                     value = CStr(.Item(0, s - 1).Value)
                     If Not String.IsNullOrEmpty(value) Then
-                        myArraydimmission.Add(value)
+                        tickers.Add(value)
                     End If
                 Next
             End With
-            myArray = myArraydimmission
-            Return myArray
+            Return tickers
         Catch ex As Exception
             ' Returns Nothing, not an empty list, on failure.
             Return Nothing

@@ -116,7 +116,6 @@ Namespace DownloaderXLLibrary
         ''' </summary>
         Public Sub CreateMacrosDividendsToUserSheet(ByRef SheetName As String, ByRef TickerName As String)
             Dim MacrosModuleName As String
-            Dim parm1, parm2 As String
             Try
                 Dim Macros__Dividends As String
                 Macros__Dividends = Nothing
@@ -126,8 +125,6 @@ Namespace DownloaderXLLibrary
                 ' earlier macro instead of adding a second one.
                 MacrosModuleName = Me.ChangeCoding(MacrosModuleNameA1 & " " & TickerName & "" & Format(Now(), "yyyyMMdd"))
 
-                parm1 = Nothing
-                parm2 = Nothing
                 ' Text taken from properties or arguments goes through VbaText so that it stays
                 ' inside a single VBA string literal. Enum values such as DirectionOfData are
                 ' written as their numbers, and Now.Date and TimeOfDay are written in the current
@@ -163,14 +160,11 @@ Namespace DownloaderXLLibrary
         ''' </summary>
         Public Sub CreateMacrosOptionsToUserSheet(ByRef SheetName As String, ByRef TickerName As String)
             Dim MacrosModuleName As String
-            Dim parm1, parm2 As String
             Try
                 Dim Macros__Dividends As String
                 Macros__Dividends = Nothing
                 MacrosModuleName = Me.ChangeCoding(MacrosModuleNameA1 & " " & TickerName & "" & Format(Now(), "yyyyMMdd"))
 
-                parm1 = Nothing
-                parm2 = Nothing
                 Macros__Dividends = "Sub " & MacrosModuleName & "()" & vbCrLf & _
                        "  Dim sStr as String" & vbCrLf & _
                        "  Dim sSheetName as String" & vbCrLf & _
@@ -252,14 +246,14 @@ Namespace DownloaderXLLibrary
                 Dim list As New List(Of String)()
                 Dim text As String = Nothing
                 Dim sModuleName As String = Nothing
-                Dim i_len As Integer
+                Dim lineCount As Integer
                 Dim i As Integer = 1
                 Dim i_pos0 As Integer = 0
                 Dim i_pos1 As Integer = 0
                 Dim sub_name As String = Nothing
-                Dim l As Integer = 0
-                Dim NameofModule As String = Nothing
-                Dim trennzeichen As String = ";"
+                Dim markerPos As Integer = 0
+                Dim sheetTabName As String = Nothing
+                Dim separator As String = ";"
 
                 list.Clear()
 
@@ -269,11 +263,11 @@ Namespace DownloaderXLLibrary
 
 
                 For Each vbcom As VBComponent In (vbproj).VBComponents
-                    i_len = vbcom.CodeModule.CountOfLines
+                    lineCount = vbcom.CodeModule.CountOfLines
                     ' Components with zero or one line are skipped.
-                    If (i_len > 1) Then
+                    If (lineCount > 1) Then
                         sModuleName = vbcom.Name
-                        text = vbcom.CodeModule.Lines(1, i_len)
+                        text = vbcom.CodeModule.Lines(1, lineCount)
                         i = 1
                         Do
                             'Macro finden
@@ -284,14 +278,14 @@ Namespace DownloaderXLLibrary
 
                             ' The taken text still begins with "Sub "; Mid from 5 keeps the name.
                             sub_name = Mid(text, i_pos0, i_pos1 - i_pos0)
-                            l = InStr(1, sub_name, "_A1", CompareMethod.Text)
-                            If l > 0 Then
+                            markerPos = InStr(1, sub_name, "_A1", CompareMethod.Text)
+                            If markerPos > 0 Then
                                 sub_name = "'" & ExcelName & "'!" & sModuleName & "." & Mid(sub_name, 5)
                                 ' Maps the component's code name back to a sheet tab name. The
                                 ' result is Nothing for components that are not worksheets, and
                                 ' the entry then starts with ";".
-                                NameofModule = GetModuleNameA1(sModuleName)
-                                list.Add(NameofModule & trennzeichen & sub_name)
+                                sheetTabName = GetSheetTabName(sModuleName)
+                                list.Add(sheetTabName & separator & sub_name)
                             End If
                             ' The search continues from the "()" just found, so each match moves
                             ' forward and the loop ends when no further "Sub " or "()" is found.
@@ -383,16 +377,16 @@ Namespace DownloaderXLLibrary
         Private Function GetSheetCodeName(ByRef ModuleName As String) As String
             GetSheetCodeName = Nothing
             On Error Resume Next
-            Dim vari As Integer
+            Dim sheetIndex As Integer
             Dim CurSheetName, strSheetName As String
             CurSheetName = Nothing
             strSheetName = Nothing
 
-            Dim shsColl As Sheets = MyExcelProperties.MyExcel.ActiveWorkbook.Worksheets
-            For vari = 1 To shsColl.Count
-                CurSheetName = shsColl(vari).Name
+            Dim workbookSheets As Sheets = MyExcelProperties.MyExcel.ActiveWorkbook.Worksheets
+            For sheetIndex = 1 To workbookSheets.Count
+                CurSheetName = workbookSheets(sheetIndex).Name
                 If StrComp(ModuleName, CurSheetName, CompareMethod.Text) = 0 Then
-                    strSheetName = shsColl.Item(vari).CodeName.ToString
+                    strSheetName = workbookSheets.Item(sheetIndex).CodeName.ToString
                     ' An empty CodeName is refreshed by inserting and then deleting one line in
                     ' the workbook's own module, which leaves its text unchanged, and is then read
                     ' again.
@@ -401,14 +395,14 @@ Namespace DownloaderXLLibrary
                             .InsertLines(1, MacrosModuleNameA1)
                             .DeleteLines(1, 1)
                         End With
-                        strSheetName = shsColl.Item(vari).CodeName.ToString
+                        strSheetName = workbookSheets.Item(sheetIndex).CodeName.ToString
                     End If
                     GetSheetCodeName = strSheetName
                     Exit For
                 End If
             Next
 
-            shsColl = Nothing
+            workbookSheets = Nothing
         End Function
         Private Function GetProcStartLine(ByRef ModuleName As String, ByRef mySub As String) As Integer
             GetProcStartLine = 0
@@ -428,38 +422,38 @@ Namespace DownloaderXLLibrary
         ''' <summary>
         ''' Reverse of GetSheetCodeName: code name in, tab name out, compared case-insensitively.
         ''' </summary>
-        Private Function GetModuleNameA1(ByRef mySub As String) As String
+        Private Function GetSheetTabName(ByRef codeName As String) As String
 
 
-            GetModuleNameA1 = Nothing
+            GetSheetTabName = Nothing
             On Error Resume Next
-            Dim vari As Integer
+            Dim sheetIndex As Integer
             Dim CurSheetName, strSheetName As String
             CurSheetName = Nothing
             strSheetName = Nothing
 
-            Dim shsColl As Sheets = MyExcelProperties.MyExcel.ActiveWorkbook.Worksheets
-            For vari = 1 To shsColl.Count
-                CurSheetName = shsColl(vari).Name
-                strSheetName = shsColl.Item(vari).CodeName.ToString
+            Dim workbookSheets As Sheets = MyExcelProperties.MyExcel.ActiveWorkbook.Worksheets
+            For sheetIndex = 1 To workbookSheets.Count
+                CurSheetName = workbookSheets(sheetIndex).Name
+                strSheetName = workbookSheets.Item(sheetIndex).CodeName.ToString
                 If String.IsNullOrEmpty(strSheetName) Then
                     With MyExcelProperties.MyExcel.ActiveWorkbook.VBProject.VBComponents.Item(MyExcelProperties.MyExcel.ActiveWorkbook.CodeName).CodeModule
                         .InsertLines(1, MacrosModuleNameA1)
                         .DeleteLines(1, 1)
                     End With
-                    strSheetName = shsColl.Item(vari).CodeName.ToString
+                    strSheetName = workbookSheets.Item(sheetIndex).CodeName.ToString
                 End If
                 ' A sheet whose code name stays empty after the refresh ends the search with
                 ' Nothing, even if a later sheet would match.
-                If (String.IsNullOrEmpty(strSheetName)) Then Return GetModuleNameA1
-                If StrComp(mySub, strSheetName, CompareMethod.Text) = 0 Then
-                    GetModuleNameA1 = CurSheetName
+                If (String.IsNullOrEmpty(strSheetName)) Then Return GetSheetTabName
+                If StrComp(codeName, strSheetName, CompareMethod.Text) = 0 Then
+                    GetSheetTabName = CurSheetName
                     Exit For
                 End If
 
             Next
 
-            shsColl = Nothing
+            workbookSheets = Nothing
         End Function
 
 
