@@ -11,7 +11,7 @@ Partial Public Class DownloaderForm
     ''' <summary>
     ''' MaxValue and minValue are ByRef and are changed in place when the axis is rescaled.
     ''' </summary>
-    Private Sub ApplyTrendlineFormat(ByRef ActiveWorkSheetTradeChart As Excel.Chart, ByRef colorID As Integer, ByRef MaxValue As Double, ByRef minValue As Double)
+    Private Sub ApplyTrendlineFormat(ByRef ActiveWorkSheetTradeChart As Excel.Chart, ByRef legendEntryCount As Integer, ByRef MaxValue As Double, ByRef minValue As Double)
         Dim Trendline As Excel.Trendline
 
         With ActiveWorkSheetTradeChart
@@ -64,12 +64,12 @@ Partial Public Class DownloaderForm
                 .Size = 100.0#
             End With
         End With
-        RemoveLegendEntries(ActiveWorkSheetTradeChart, colorID)
+        RemoveLegendEntries(ActiveWorkSheetTradeChart, legendEntryCount)
         With ActiveWorkSheetTradeChart
             ' Rescaling runs only for a polynomial trendline (type 3,
             ' XlTrendlineType.xlPolynomial) drawn forward. Any other type or a zero forward count
             ' leaves the value axis as Excel set it.
-            If Me._forwardPeriods > 0 And Me._trendLineType = 3 Then
+            If Me._forwardPeriods > 0 And Me._trendLineType = Excel.XlTrendlineType.xlPolynomial Then
                 ' Each branch lowers MaxValue and raises minValue whatever their sign, so the axis
                 ' narrows by a larger step for more forward periods. For example, with 6 periods,
                 ' max 100 and min 20 become 60 and 28, and max -10 becomes -14. A zero bound stays
@@ -359,15 +359,15 @@ Partial Public Class DownloaderForm
     End Function
 
     Private Function ConfigureChartGroup(ByRef ActiveWorkSheetTradeChart As Excel.Chart, _
-                                ByVal Var As Integer, ByVal MiOrTr As Boolean) As Object
+                                ByVal seriesLines As Integer, ByVal hiLoLines As Boolean) As Object
         Try
             With ActiveWorkSheetTradeChart.ChartGroups(1)
                 .VaryByCategories = False
                 .HasDropLines = True
-                .HasHiLoLines = MiOrTr
-                ' A nonzero Var turns series lines on. Only the first chart group is changed, and
+                .HasHiLoLines = hiLoLines
+                ' A nonzero seriesLines turns series lines on. Only the first chart group is changed, and
                 ' the function always returns Nothing.
-                .HasSeriesLines = Var
+                .HasSeriesLines = seriesLines
             End With
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.OkOnly, StringTable.GetString(-635233236))
@@ -388,13 +388,13 @@ Partial Public Class DownloaderForm
         End Try
     End Sub
 
-    Private Sub DeleteShapesNamed(ByRef SheetX As Excel.Worksheet, ByRef descr As String)
+    Private Sub DeleteShapesNamed(ByRef SheetX As Excel.Worksheet, ByRef titleText As String)
         Try
             For Each Shape As Object In SheetX.Shapes
                 ' Only chart shapes whose chart has a title are compared, and the ones whose title
-                ' text equals descr are deleted; pictures and buttons are passed over.
+                ' text equals titleText are deleted; pictures and buttons are passed over.
                 If Shape.HasChart AndAlso CallByName(CallByName(CallByName(Shape, StringTable.GetString(-635234638), CallType.Get), StringTable.GetString(-635234622), CallType.Get), StringTable.GetString(-635234603), CallType.Get).HasTitle = True Then
-                    If CallByName(CallByName(CallByName(CallByName(CallByName(Shape, StringTable.GetString(-635234638), CallType.Get), StringTable.GetString(-635234622), CallType.Get), StringTable.GetString(-635234603), CallType.Get), StringTable.GetString(-635234583), CallType.Get), StringTable.GetString(-635234568), CallType.Get) = descr Then
+                    If CallByName(CallByName(CallByName(CallByName(CallByName(Shape, StringTable.GetString(-635234638), CallType.Get), StringTable.GetString(-635234622), CallType.Get), StringTable.GetString(-635234603), CallType.Get), StringTable.GetString(-635234583), CallType.Get), StringTable.GetString(-635234568), CallType.Get) = titleText Then
                         Shape.Delete()
                     End If
                 End If

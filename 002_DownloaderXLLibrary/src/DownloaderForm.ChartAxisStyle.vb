@@ -11,7 +11,7 @@ Partial Public Class DownloaderForm
     ' Graico bandamento
     '
     ' ------------------------------------------------------------------
-    Private Sub ApplyChartAxisStyle(ByVal Still As String, ByVal DataName As String, ByVal Decimal2 As Integer, ByVal IntervalV As String, ByVal LenData2 As Long, ByVal PositionToChart As Long, ByRef wksAppend As Excel.Worksheet)
+    Private Sub ApplyChartAxisStyle(ByVal Still As String, ByVal DataName As String, ByVal columnCount As Integer, ByVal IntervalV As String, ByVal LenData2 As Long, ByVal PositionToChart As Long, ByRef wksAppend As Excel.Worksheet)
         ' Builds the price chart for IntervalV from the header positions found under Still and
         ' DataName. The first interval gives a three-series HLC chart, the second a four-series
         ' OHLC chart, and every other interval a single line series. When ShowVolume is set and a
@@ -27,18 +27,18 @@ Partial Public Class DownloaderForm
         Dim HighCell As String
         Dim NumMaxColumns As Integer
         Dim FirstRowForChart, LastRowForChart, ColChart As Integer
-        Dim MaxLenRow As Double
+        Dim columnWidth As Double
         Dim NumCOlChart As Integer
         Dim seriesC As Object
         Dim xAxis As Object
         Dim axisBorderC As Object
         Dim VersioneExcel As Decimal
         Dim TitoloKey As String
-        Dim PeriodY As Integer
+        Dim displayUnit As Integer
         Dim StartPeriodX As Integer
         Dim EndPeriodX As Integer
-        Dim xxx As Double
-        Dim yyy As Double
+        Dim chartTop As Double
+        Dim columnLeft As Double
         Dim Z, RiquadroX, RiquadroY, RiquadroPos As Double
         Dim whichColumnExist As Integer
         Dim RowName As String
@@ -55,7 +55,7 @@ Partial Public Class DownloaderForm
             Chart1 = Nothing
             Chart2 = Nothing
             ForeBright = Nothing
-            PeriodY = 0
+            displayUnit = 0
             Titoloprov = Nothing
             ' TitoloKey is both the volume chart title and the name passed to DeleteShapesNamed
             ' before the volume chart is rebuilt.
@@ -84,7 +84,7 @@ Partial Public Class DownloaderForm
             ' Every interval comparison below runs on this upper-cased value.
             IntervalV = UCase(IntervalV)
 
-            Dim cellName As Object = ReadHeaderPositions(Still & StringTable.GetString(-635233676) & IntervalV & StringTable.GetString(-635233891), DataName, Decimal2)
+            Dim cellName As Object = ReadHeaderPositions(Still & StringTable.GetString(-635233676) & IntervalV & StringTable.GetString(-635233891), DataName, columnCount)
             ' wksAppend is passed ByRef, so when Nothing it is replaced by the active sheet and
             ' the caller receives that sheet as well.
             If wksAppend Is Nothing Then
@@ -448,25 +448,25 @@ Partial Public Class DownloaderForm
                 If StartPeriodX > 1 Then
                     StartPeriodX = StartPeriodX - 1
                 End If
-                xxx = 0
+                chartTop = 0
                 Z = 0
                 ColChart = 1
                 With wksAppend
                     ColChart = .Range(addressOutput).Column
-                    xxx = CallByName(.Cells(StartPeriodX, 1), StringTable.GetString(-635235094), CallType.Get)
-                    yyy = CallByName(.Cells(1, Decimal2 + ColChart), StringTable.GetString(-635235104), CallType.Get)
-                    MaxLenRow = CallByName(.Cells(1, Decimal2), StringTable.GetString(-635235083), CallType.Get)
+                    chartTop = CallByName(.Cells(StartPeriodX, 1), StringTable.GetString(-635235094), CallType.Get)
+                    columnLeft = CallByName(.Cells(1, columnCount + ColChart), StringTable.GetString(-635235104), CallType.Get)
+                    columnWidth = CallByName(.Cells(1, columnCount), StringTable.GetString(-635235083), CallType.Get)
                 End With
                 If _chartStyleIndex = DownloaderXLManager.IndexChartStill.IndexStyleChartDark Then
                     FormatChartAxes(Chart1, RGB(255, 255, 255))
                 End If
 
                 chartParentC = Chart1.Parent
-                CallByName(chartParentC, StringTable.GetString(-635235094), CallType.Let, xxx)
-                ' The offset adds three parts: the value read from row 1 in column Decimal2 +
-                ' ColChart, the value read from column Decimal2 with the property that later takes
+                CallByName(chartParentC, StringTable.GetString(-635235094), CallType.Let, chartTop)
+                ' The offset adds three parts: the value read from row 1 in column columnCount +
+                ' ColChart, the value read from column columnCount with the property that later takes
                 ' WithChart, and the caller's LenData2.
-                CallByName(chartParentC, StringTable.GetString(-635235104), CallType.Let, yyy + MaxLenRow + LenData2)
+                CallByName(chartParentC, StringTable.GetString(-635235104), CallType.Let, columnLeft + columnWidth + LenData2)
                 CallByName(chartParentC, StringTable.GetString(-635235083), CallType.Let, WithChart)
                 CallByName(chartParentC, StringTable.GetString(-635234551), CallType.Let, HeightChart)
                 ' Z is the price chart's position plus its height, both read back after
@@ -630,15 +630,15 @@ Partial Public Class DownloaderForm
                             ' strict: 2,500,000 gives -6, exactly 1,000,000 gives -3, and 100 or
                             ' less gives -4142.
                             If MaxVolumeC / 1000000000000 > 1 Then
-                                PeriodY = -10
+                                displayUnit = -10
                             ElseIf MaxVolumeC / 1000000 > 1 Then
-                                PeriodY = -6
+                                displayUnit = -6
                             ElseIf MaxVolumeC / 1000 > 1 Then
-                                PeriodY = -3
+                                displayUnit = -3
                             ElseIf MaxVolumeC / 100 > 1 Then
-                                PeriodY = -2
+                                displayUnit = -2
                             Else
-                                PeriodY = -4142
+                                displayUnit = Excel.Constants.xlNone
                             End If
 
                             xAxis = Chart2.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary)
@@ -648,12 +648,12 @@ Partial Public Class DownloaderForm
                             CallByName(xAxis, StringTable.GetString(-635234896), CallType.Let, Excel.Constants.xlAutomatic)
                             CallByName(xAxis, StringTable.GetString(-635234878), CallType.Let, False)
                             CallByName(xAxis, StringTable.GetString(-635234384), CallType.Let, Excel.XlTrendlineType.xlLinear)
-                            CallByName(xAxis, StringTable.GetString(-635234837), CallType.Let, PeriodY)
+                            CallByName(xAxis, StringTable.GetString(-635234837), CallType.Let, displayUnit)
                             ' The label is moved only when a unit was chosen, since -4142 leaves
                             ' no unit label. PosLabel is half of the axis value read with the
                             ' property name that takes HeightChart on the price chart, so 180
                             ' gives 90.
-                            If PeriodY <> -4142 Then
+                            If displayUnit <> Excel.Constants.xlNone Then
                                 PosLabel = CallByName(xAxis, StringTable.GetString(-635234551), CallType.Get) / 2
                                 displayLabelC = CallByName(xAxis, StringTable.GetString(-635234368), CallType.Get)
                                 CallByName(displayLabelC, StringTable.GetString(-635235094), CallType.Let, PosLabel)

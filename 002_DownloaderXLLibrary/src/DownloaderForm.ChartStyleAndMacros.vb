@@ -214,10 +214,10 @@ Partial Public Class DownloaderForm
         Dim TikerForReturn As String
         TikerForReturn = Nothing
         Try
-            Dim TikerName As Integer
-            TikerName = InStr(1, Tiker, ".", CompareMethod.Binary)
-            If TikerName <> 0 Then
-                TikerForReturn = Mid(Tiker, TikerName + 1)
+            Dim dotPosition As Integer
+            dotPosition = InStr(1, Tiker, ".", CompareMethod.Binary)
+            If dotPosition <> 0 Then
+                TikerForReturn = Mid(Tiker, dotPosition + 1)
             Else
                 TikerForReturn = Tiker
             End If
@@ -230,7 +230,7 @@ Partial Public Class DownloaderForm
 
 #End Region
 
-    Private Sub CreateMacrosOptionsSheet(ByRef WorkBook As String, ByRef SheetName As String)
+    Private Sub CreateMacrosOptionsSheet(ByRef sheetName As String, ByRef tickerName As String)
 
         ' All three macro-sheet methods copy the same form settings and differ only in which sheet
         ' they create.
@@ -247,13 +247,13 @@ Partial Public Class DownloaderForm
             .StyleTableExcel = StyleTableExcel
             .typeViewOptions = typeViewOptions
             .WebRequest = WebRequest
-            .CreateMacrosOptionsToUserSheet(WorkBook, SheetName)
+            .CreateMacrosOptionsToUserSheet(sheetName, tickerName)
         End With
         CommonMacro = Nothing
     End Sub
 
 
-    Private Sub CreateMacrosSheet(ByRef WorkBook As String, ByRef SheetName As String)
+    Private Sub CreateMacrosSheet(ByRef sheetName As String, ByRef tickerName As String)
 
         Dim CommonMacro As New VBAMacrosSheet
         With CommonMacro
@@ -268,13 +268,13 @@ Partial Public Class DownloaderForm
             .StyleTableExcel = StyleTableExcel
             .typeViewOptions = typeViewOptions
             .WebRequest = WebRequest
-            .CreateMacrosToUserSheet(WorkBook, SheetName)
+            .CreateMacrosToUserSheet(sheetName, tickerName)
         End With
         CommonMacro = Nothing
     End Sub
 
 
-    Private Sub CreateMacrosDividendsSheet(ByRef WorkBook As String, ByRef SheetName As String)
+    Private Sub CreateMacrosDividendsSheet(ByRef sheetName As String, ByRef tickerName As String)
 
         Dim CommonMacro As New VBAMacrosSheet
         With CommonMacro
@@ -289,7 +289,7 @@ Partial Public Class DownloaderForm
             .StyleTableExcel = StyleTableExcel
             .typeViewOptions = typeViewOptions
             .WebRequest = WebRequest
-            .CreateMacrosDividendsToUserSheet(WorkBook, SheetName)
+            .CreateMacrosDividendsToUserSheet(sheetName, tickerName)
         End With
         CommonMacro = Nothing
     End Sub

@@ -10,7 +10,7 @@ Partial Class DownloaderForm
     ''' </summary>
     Private Sub FormatRange(ByRef sheetName As String, ByRef cellAddress As String)
 
-        Dim no_style As Integer = -4142
+        Dim no_style As Integer = Excel.Constants.xlNone
 
         With MyExcel.Worksheets(sheetName).Range(cellAddress)
             .Clear()
@@ -57,14 +57,12 @@ Partial Class DownloaderForm
     ''' </summary>
     Private Function TrySetCellValue(ByRef sheetName As String, ByRef cellAddress As String, ByRef contents As String) As Boolean
 
-        Dim S As Boolean = False
+        Dim succeeded As Boolean = False
         'Below is the code used to write information back to the cell
-        Dim INPUT As String
         Try
-            INPUT = cellAddress
             With MyExcel
                 With .Worksheets(sheetName)
-                    With .Range(INPUT)
+                    With .Range(cellAddress)
                         ' Text starting with "=" is stored as a formula; other text is stored as a
                         ' plain value.
                         .formula = contents
@@ -72,11 +70,11 @@ Partial Class DownloaderForm
                     End With
                 End With
             End With
-            S = True
+            succeeded = True
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.OkOnly, "Save data error")
         End Try
-        Return S
+        Return succeeded
     End Function
 
 

@@ -9,45 +9,45 @@ Partial Public Class DownloaderForm
 #Region " Declarations "
 #End Region
 
-#Region " Yahoo massage "
+#Region " Option grids "
     ''' <summary>
     ''' Builds a worksheet grid with headers in row 0, calls in columns 0-8 and puts in 9-17. With
-    ''' msBaseTitle Nothing every row is kept. Otherwise only rows whose call or put name equals
-    ''' msBaseTitle, ignoring case, are kept. yod is not read. Any exception returns Nothing, and
+    ''' symbolFilter Nothing every row is kept. Otherwise only rows whose call or put name equals
+    ''' symbolFilter, ignoring case, are kept. optionsData is not read. Any exception returns Nothing, and
     ''' _columnHeaders may then be partly filled.
     ''' </summary>
-    Private Function BuildFilteredGrid(ByRef yod As AxdlLibrary.Api.Data.YahooOptionsData, ByRef yoLC() As OptionRow, ByRef msBaseTitle As String) As Object
+    Private Function BuildFilteredGrid(ByRef optionsData As AxdlLibrary.Api.Data.YahooOptionsData, ByRef yoLC() As OptionRow, ByRef symbolFilter As String) As Object
 
         Try
-            Dim iC As Integer = 18
+            Dim columnCount As Integer = 18
             Dim lastnum As Integer = -1
             Dim cNum As Integer = 0
             ' Array bound mNum gives mNum + 1 rows, one more than the data for the header. For 3
             ' rows the grid has rows 0..3.
             Dim mNum As Integer = UBound(yoLC) + 1
-            Dim cCountMth As Integer
+            Dim matchCount As Integer
             Dim cMAr(,) As Object
             Dim Periods As String
             Dim clc As OptionRow
-            Dim cHaveHistory As Boolean
+            Dim callMatched As Boolean
 
-            If msBaseTitle Is Nothing Then
+            If symbolFilter Is Nothing Then
             Else
-                cCountMth = 0
+                matchCount = 0
                 ' ElseIf counts a row matching on both sides only once. This agrees with the fill
                 ' loop below, which puts both halves of such a row on one grid row.
                 For Each clc In yoLC
-                    If StrComp(msBaseTitle, clc.Symbol, vbTextCompare) = 0 Then
-                        cCountMth = cCountMth + 1
-                    ElseIf StrComp(msBaseTitle, clc.Note, vbTextCompare) = 0 Then
-                        cCountMth = cCountMth + 1
+                    If StrComp(symbolFilter, clc.Symbol, vbTextCompare) = 0 Then
+                        matchCount = matchCount + 1
+                    ElseIf StrComp(symbolFilter, clc.Note, vbTextCompare) = 0 Then
+                        matchCount = matchCount + 1
                     End If
                 Next
                 ' With no match mNum is 0 and the grid holds only the header row.
-                mNum = cCountMth
+                mNum = matchCount
             End If
 
-            ReDim cMAr(mNum, iC - 1)
+            ReDim cMAr(mNum, columnCount - 1)
 
             Periods = StringTable.GetString(-635232364) & New String("0"c, _decimalPlaces)
 
@@ -93,7 +93,7 @@ Partial Public Class DownloaderForm
             cMAr(cNum, 17) = StringTable.GetString(-635232590)
             _columnHeaders.Add(StringTable.GetString(-635232756))
 
-            If msBaseTitle Is Nothing Then
+            If symbolFilter Is Nothing Then
 
                 For Each clc In yoLC
                     cNum = cNum + 1
@@ -123,16 +123,16 @@ Partial Public Class DownloaderForm
 
             Else
 
-                cHaveHistory = False
+                callMatched = False
 
                 For Each clc In yoLC
                     ' Reset for every row, so a put match only reuses the grid row its own call
                     ' just took.
-                    cHaveHistory = False
-                    If StrComp(msBaseTitle, clc.Symbol, vbTextCompare) = 0 Then
+                    callMatched = False
+                    If StrComp(symbolFilter, clc.Symbol, vbTextCompare) = 0 Then
 
                         cNum = cNum + 1
-                        cHaveHistory = True
+                        callMatched = True
                         cMAr(cNum, 0) = clc.Symbol
                         cMAr(cNum, 1) = clc.Date
                         cMAr(cNum, 2) = clc.Open
@@ -144,11 +144,11 @@ Partial Public Class DownloaderForm
                         cMAr(cNum, 8) = IIf(clc.SplitRatio = 0, Nothing, clc.SplitRatio)
 
                     End If
-                    If StrComp(msBaseTitle, clc.Note, vbTextCompare) = 0 Then
+                    If StrComp(symbolFilter, clc.Note, vbTextCompare) = 0 Then
 
                         ' If the call side did not match, the put starts its own grid row. Only
                         ' the put columns are filled there.
-                        If cHaveHistory = False Then
+                        If callMatched = False Then
                             cNum = cNum + 1
                         End If
                         cMAr(cNum, 9) = clc.Note
@@ -179,19 +179,19 @@ Partial Public Class DownloaderForm
     ''' ColumnDefinition fields are used as positional slots, so see GroupOptionRows for what each
     ''' one holds. Any exception returns Nothing.
     ''' </summary>
-    Private Function BuildExportGrid(ByRef yoTicket() As ColumnDefinition) As Object
+    Private Function BuildExportGrid(ByRef rows() As ColumnDefinition) As Object
 
         Try
-            Dim iC As Integer = 15
+            Dim columnCount As Integer = 15
             Dim lastnum As Integer = -1
             Dim cNum As Integer = 0
-            Dim cyoTn As Integer = UBound(yoTicket) + 1
+            Dim rowCount As Integer = UBound(rows) + 1
             Dim cMAr(,) As Object
             Dim Periods As String
-            Dim cyoT As ColumnDefinition
+            Dim row As ColumnDefinition
 
             ' One extra row for the header. For 5 entries the grid has rows 0..5.
-            ReDim cMAr(cyoTn, iC - 1)
+            ReDim cMAr(rowCount, columnCount - 1)
 
             Periods = StringTable.GetString(-635232364) & New String("0"c, _decimalPlaces)
 
@@ -228,26 +228,26 @@ Partial Public Class DownloaderForm
             cMAr(cNum, 14) = StringTable.GetString(-635232590)
             _columnHeaders.Add(StringTable.GetString(-635232756))
 
-            For Each cyoT In yoTicket
+            For Each row In rows
 
                 cNum = cNum + 1
-                cMAr(cNum, 0) = cyoT.Symbol
-                cMAr(cNum, 1) = IIf(cyoT.Ask = 0, Nothing, cyoT.Ask)
-                cMAr(cNum, 2) = IIf(cyoT.Bid = 0, Nothing, cyoT.Bid)
-                cMAr(cNum, 3) = IIf(cyoT.Volume = 0, Nothing, cyoT.Volume)
-                cMAr(cNum, 4) = IIf(cyoT.Last = 0, Nothing, cyoT.Last)
-                cMAr(cNum, 5) = IIf(cyoT.Change = 0, Nothing, cyoT.Change)
-                cMAr(cNum, 6) = IIf(cyoT.OpenInterest = 0, Nothing, cyoT.OpenInterest)
+                cMAr(cNum, 0) = row.Symbol
+                cMAr(cNum, 1) = IIf(row.Ask = 0, Nothing, row.Ask)
+                cMAr(cNum, 2) = IIf(row.Bid = 0, Nothing, row.Bid)
+                cMAr(cNum, 3) = IIf(row.Volume = 0, Nothing, row.Volume)
+                cMAr(cNum, 4) = IIf(row.Last = 0, Nothing, row.Last)
+                cMAr(cNum, 5) = IIf(row.Change = 0, Nothing, row.Change)
+                cMAr(cNum, 6) = IIf(row.OpenInterest = 0, Nothing, row.OpenInterest)
                 ' A negative strike marks a title row from GroupOptionRows, which gets a fixed
                 ' text instead of a number.
-                cMAr(cNum, 7) = IIf((cyoT.Strike < 0), StringTable.GetString(-635232533), cyoT.Strike)
-                cMAr(cNum, 8) = cyoT.Expiry
-                cMAr(cNum, 9) = IIf(cyoT.Delta = 0, Nothing, cyoT.Delta)
-                cMAr(cNum, 10) = IIf(cyoT.ImpliedVolatility = 0, Nothing, cyoT.ImpliedVolatility)
-                cMAr(cNum, 11) = IIf(cyoT.Vega = 0, Nothing, cyoT.Vega)
-                cMAr(cNum, 12) = IIf(cyoT.Gamma = 0, Nothing, cyoT.Gamma)
-                cMAr(cNum, 13) = IIf(cyoT.Theta = 0, Nothing, cyoT.Theta)
-                cMAr(cNum, 14) = IIf(cyoT.Rho = 0, Nothing, cyoT.Rho)
+                cMAr(cNum, 7) = IIf((row.Strike < 0), StringTable.GetString(-635232533), row.Strike)
+                cMAr(cNum, 8) = row.Expiry
+                cMAr(cNum, 9) = IIf(row.Delta = 0, Nothing, row.Delta)
+                cMAr(cNum, 10) = IIf(row.ImpliedVolatility = 0, Nothing, row.ImpliedVolatility)
+                cMAr(cNum, 11) = IIf(row.Vega = 0, Nothing, row.Vega)
+                cMAr(cNum, 12) = IIf(row.Gamma = 0, Nothing, row.Gamma)
+                cMAr(cNum, 13) = IIf(row.Theta = 0, Nothing, row.Theta)
+                cMAr(cNum, 14) = IIf(row.Rho = 0, Nothing, row.Rho)
 
             Next
 
@@ -261,84 +261,84 @@ Partial Public Class DownloaderForm
 
     ''' <summary>
     ''' Puts a title row before each run of equal dates and returns the rows as ColumnDefinition.
-    ''' yoA must have equal dates next to each other, because a date that comes back later starts a
-    ''' new group. yoL gets the grid row of each title and yoLSep the grid row of each group's last
+    ''' optionRows must have equal dates next to each other, because a date that comes back later starts a
+    ''' new group. groupStarts gets the grid row of each title and groupEnds the grid row of each group's last
     ''' data row, counted as in BuildExportGrid with the header at 0. Example: two dates with two
-    ''' rows each give entries [T1, a, a, T2, b, b], yoL = [1, 4] and yoLSep = [3, 6].
+    ''' rows each give entries [T1, a, a, T2, b, b], groupStarts = [1, 4] and groupEnds = [3, 6].
     ''' </summary>
-    Private Function GroupOptionRows(ByRef yoA() As OptionRow, ByRef yoL As List(Of Integer), ByRef yoLSep As List(Of Integer)) As Object
+    Private Function GroupOptionRows(ByRef optionRows() As OptionRow, ByRef groupStarts As List(Of Integer), ByRef groupEnds As List(Of Integer)) As Object
 
         Try
             Dim i As Integer, yoLa As Integer
-            Dim cyoA() As ColumnDefinition
-            Dim cyoAnum As Integer
-            Dim ct As System.DateTime
+            Dim groupedRows() As ColumnDefinition
+            Dim upper As Integer
+            Dim currentDate As System.DateTime
 
             yoLa = 1
 
-            yoL.Clear()
-            yoLSep.Clear()
+            groupStarts.Clear()
+            groupEnds.Clear()
 
-            cyoAnum = UBound(yoA)
+            upper = UBound(optionRows)
 
             ' Nothing is DateTime.MinValue, so the first row always opens a group unless its date
             ' is MinValue.
-            ct = Nothing
-            ' Starts at yoA's size and grows by one for every title row.
-            ReDim cyoA(cyoAnum)
+            currentDate = Nothing
+            ' Starts at the size of optionRows and grows by one for every title row.
+            ReDim groupedRows(upper)
             i = -1
 
-            For Each clc As OptionRow In yoA
+            For Each row As OptionRow In optionRows
 
-                If Not ct = clc.Date Then
+                If Not currentDate = row.Date Then
                     i = i + 1
-                    yoL.Add(i + 1)
+                    groupStarts.Add(i + 1)
                     ' The first group has no earlier group to close.
                     If i + 1 <> 1 Then
                         ' i is the title's index, which as a grid row is the last data row of the
                         ' previous group.
-                        yoLSep.Add(i)
+                        groupEnds.Add(i)
                     End If
-                    cyoA(i).Symbol = CStr(clc.Date)
-                    cyoA(i).Expiry = CStr(clc.Date)
+                    groupedRows(i).Symbol = CStr(row.Date)
+                    groupedRows(i).Expiry = CStr(row.Date)
                     ' -1 is the marker BuildExportGrid tests for title rows.
-                    cyoA(i).Strike = -1
-                    cyoAnum = cyoAnum + 1
+                    groupedRows(i).Strike = -1
+                    upper = upper + 1
                     ' Preserve keeps the rows already written.
-                    ReDim Preserve cyoA(cyoAnum)
-                    ct = clc.Date
+                    ReDim Preserve groupedRows(upper)
+                    currentDate = row.Date
                 End If
 
 
                 i = i + 1
 
-                cyoA(i).Symbol = clc.Symbol
+                groupedRows(i).Symbol = row.Symbol
                 ' Slots are filled by position: call fields go into Ask through Strike, and put
                 ' fields into Expiry through Rho. BuildExportGrid writes them out in this order.
-                cyoA(i).Ask = clc.Low
-                cyoA(i).Bid = clc.High
-                cyoA(i).Volume = clc.Dividend
-                cyoA(i).Last = clc.Close3
-                cyoA(i).Change = clc.AdjustedClose
-                cyoA(i).OpenInterest = clc.SplitRatio
-                cyoA(i).Strike = clc.Open
+                groupedRows(i).Ask = row.Low
+                groupedRows(i).Bid = row.High
+                groupedRows(i).Volume = row.Dividend
+                groupedRows(i).Last = row.Close3
+                groupedRows(i).Change = row.AdjustedClose
+                groupedRows(i).OpenInterest = row.SplitRatio
+                groupedRows(i).Strike = row.Open
 
-                cyoA(i).Expiry = clc.Note
-                cyoA(i).Delta = clc.Turnover
-                cyoA(i).ImpliedVolatility = clc.Volume
-                cyoA(i).Vega = clc.High52Week
-                cyoA(i).Gamma = clc.Change
-                cyoA(i).Theta = clc.ChangePercent
-                cyoA(i).Rho = clc.Low52Week
+                groupedRows(i).Expiry = row.Note
+                groupedRows(i).Delta = row.Turnover
+                groupedRows(i).ImpliedVolatility = row.Volume
+                groupedRows(i).Vega = row.High52Week
+                groupedRows(i).Gamma = row.Change
+                groupedRows(i).Theta = row.ChangePercent
+                groupedRows(i).Rho = row.Low52Week
             Next
 
             ' Closes the last group. i + 1 is the grid row of the final data row.
-            If yoL.Count > 0 Then
+            If groupStarts.Count > 0 Then
                 i = i + 1
-                yoLSep.Add(i)
+                groupEnds.Add(i)
             End If
 
-            GroupOptionRows = cyoA
+            GroupOptionRows = groupedRows
         Catch ex As System.Exception
             Return Nothing
         End Try
@@ -356,24 +356,24 @@ Partial Public Class DownloaderForm
         Try
             Dim cNum As Integer, mNum As Integer, pNum As Integer
             Dim yoLC() As OptionRow
-            Dim yoC As AxdlLibrary.Api.Data.YahooOption, oPuts As AxdlLibrary.Api.Data.YahooOption
+            Dim callOption As AxdlLibrary.Api.Data.YahooOption, oPuts As AxdlLibrary.Api.Data.YahooOption
 
             ' Highest index of yoLC, raised each time InsertRowAt adds a row.
             mNum = yod.CallOptions.Count() - 1
             ReDim yoLC(mNum)
             cNum = -1
 
-            For Each yoC In yod.CallOptions
+            For Each callOption In yod.CallOptions
                 cNum = cNum + 1
-                yoLC(cNum).Date = DirectCast(yoC, AxdlLibrary.Api.Data.CBOEOption).ExpirationDate
-                yoLC(cNum).Open = DirectCast(yoC, AxdlLibrary.Api.Data.CBOEOption).Strike
-                yoLC(cNum).High = DirectCast(yoC, AxdlLibrary.Api.Data.CBOEOption).Ask
-                yoLC(cNum).Low = DirectCast(yoC, AxdlLibrary.Api.Data.CBOEOption).Bid
-                yoLC(cNum).Dividend = DirectCast(yoC, AxdlLibrary.Api.Data.CBOEOption).LastSalePrice
-                yoLC(cNum).Symbol = DirectCast(yoC, AxdlLibrary.Api.Data.CBOEOption).Name
-                yoLC(cNum).Close3 = yoC.Change
-                yoLC(cNum).SplitRatio = DirectCast(yoC, AxdlLibrary.Api.Data.CBOEOption).OpenInterest
-                yoLC(cNum).AdjustedClose = DirectCast(yoC, AxdlLibrary.Api.Data.CBOEOption).Volume
+                yoLC(cNum).Date = DirectCast(callOption, AxdlLibrary.Api.Data.CBOEOption).ExpirationDate
+                yoLC(cNum).Open = DirectCast(callOption, AxdlLibrary.Api.Data.CBOEOption).Strike
+                yoLC(cNum).High = DirectCast(callOption, AxdlLibrary.Api.Data.CBOEOption).Ask
+                yoLC(cNum).Low = DirectCast(callOption, AxdlLibrary.Api.Data.CBOEOption).Bid
+                yoLC(cNum).Dividend = DirectCast(callOption, AxdlLibrary.Api.Data.CBOEOption).LastSalePrice
+                yoLC(cNum).Symbol = DirectCast(callOption, AxdlLibrary.Api.Data.CBOEOption).Name
+                yoLC(cNum).Close3 = callOption.Change
+                yoLC(cNum).SplitRatio = DirectCast(callOption, AxdlLibrary.Api.Data.CBOEOption).OpenInterest
+                yoLC(cNum).AdjustedClose = DirectCast(callOption, AxdlLibrary.Api.Data.CBOEOption).Volume
             Next
 
             ' cNum is the call row being compared, and pNum is the row the put is written to.

@@ -147,13 +147,13 @@ Partial Public Class DownloaderForm
         ' on to the next ticker.
         Try
             Dim arr = CType(BuildGoogleHistoryArray(response.HistoricalData), Object(,))
-            Dim buf = ResolveSheetName(response.HistoricalData.TickerName)
+            Dim sheetName = ResolveSheetName(response.HistoricalData.TickerName)
             ' The macro sheet is created for the resolved sheet name, and only in append mode.
-            If _appendToSheet Then CreateMacrosSheet(buf, response.HistoricalData.TickerName)
-            Dim nameSheet =
+            If _appendToSheet Then CreateMacrosSheet(sheetName, response.HistoricalData.TickerName)
+            Dim heading =
                 Message.Get("Key_00302") & response.HistoricalData.TickerName & Message.Get("TextSheetAdd") &
                 FormatDateTime(Now(), DateFormat.GeneralDate) & Message.Get("TextSheetAddend2") & NameDataCource
-            WriteDataToSheet(buf, arr, addressOutput, nameSheet, Nothing, Nothing, Nothing, False)
+            WriteDataToSheet(sheetName, arr, addressOutput, heading, Nothing, Nothing, Nothing, False)
             ' Lets pending window messages run after the sheet write and before the next request
             ' starts.
             Application.DoEvents()
@@ -289,12 +289,12 @@ Partial Public Class DownloaderForm
             ' BuildPifinHistoryArray returns Nothing on any internal failure, and that Nothing is
             ' passed on to WriteDataToSheet unchanged.
             Dim arr = CType(BuildPifinHistoryArray(historicalData), Object(,))
-            Dim buf = ResolveSheetName(historicalData.TickerName)
-            If _appendToSheet Then CreateMacrosSheet(buf, historicalData.TickerName)
-            Dim nameSheet =
+            Dim sheetName = ResolveSheetName(historicalData.TickerName)
+            If _appendToSheet Then CreateMacrosSheet(sheetName, historicalData.TickerName)
+            Dim heading =
                 Message.Get("Key_00302") & historicalData.TickerName & Message.Get("TextSheetAdd") & TitleTicker &
                 FormatDateTime(Now(), DateFormat.GeneralDate) & Message.Get("TextSheetAddend2") & NameDataCource
-            WriteDataToSheet(buf, arr, addressOutput, nameSheet, Nothing, Nothing, Nothing, False)
+            WriteDataToSheet(sheetName, arr, addressOutput, heading, Nothing, Nothing, Nothing, False)
             Application.DoEvents()
             indexTicker += 1
             ProcessNextTicker()
@@ -450,13 +450,13 @@ Partial Public Class DownloaderForm
                     ' Reached only with at least one dividend, so the array has data rows as well
                     ' as the caption row.
                     Dim arr = CType(BuildDividendArray(yahooDiv), Object(,))
-                    Dim buf = ResolveSheetName(yahooDiv.TickerName)
+                    Dim sheetName = ResolveSheetName(yahooDiv.TickerName)
                     ' Dividends use their own macro sheet builder, called only in append mode.
-                    If _appendToSheet Then CreateMacrosDividendsSheet(buf, yahooDiv.TickerName)
+                    If _appendToSheet Then CreateMacrosDividendsSheet(sheetName, yahooDiv.TickerName)
                     textMessage =
                         Message.Get("Key_00302") & yahooDiv.TickerName & Message.Get("TextSheetAdd") & TitleTicker &
                         FormatDateTime(Now(), DateFormat.GeneralDate) & Message.Get("TextSheetAddend2") & NameDataCource
-                    WriteDataToSheet(buf, arr, addressOutput, textMessage, Nothing, Nothing, Nothing, False)
+                    WriteDataToSheet(sheetName, arr, addressOutput, textMessage, Nothing, Nothing, Nothing, False)
                 End If
             End If
             Application.DoEvents()
@@ -549,69 +549,69 @@ Partial Public Class DownloaderForm
                 Else
                     _baseSymbol = _baseSymbol & My.Settings.SeparatorForOption & _expirySuffix
                 End If
-                Dim buf = ResolveSheetName(_baseSymbol)
-                Dim nameSheet =
+                Dim sheetName = ResolveSheetName(_baseSymbol)
+                Dim heading =
                     Message.Get("Key_00302") & cboeStock.Name & Message.Get("TextSheetAddend2") & NameDataCource
-                Dim arr2 As New List(Of Integer)
-                Dim arr6 As New List(Of Integer)
-                Dim arr4 As New List(Of Integer)
-                arr4.Clear()
-                arr4.Add(1)
+                Dim keyColumns As New List(Of Integer)
+                Dim colorCodes As New List(Of Integer)
+                Dim changeColumns As New List(Of Integer)
+                changeColumns.Clear()
+                changeColumns.Add(1)
                 ' The stock summary from BuildStockTable goes to addressOutput before the option
                 ' chain is built and written below it.
-                WriteDataToSheet(buf, arr, addressOutput, nameSheet, Nothing, Nothing, arr4, False)
+                WriteDataToSheet(sheetName, arr, addressOutput, heading, Nothing, Nothing, changeColumns, False)
                 Dim arrOptions = CType(BuildOptionChainTable(cboeStock, _expirySuffix), Object(,))
                 ' The option table starts at Cells(3, 1) of the output range, two rows below its
                 ' top-left cell. Its address text is read late-bound through the property named by
                 ' Key_00147.
-                Dim addressSell As String =
+                Dim optionTableAddress As String =
                         CStr(CallByName(MyExcelProperties.MyExcel.Range(addressOutput).Cells(3, 1),
                             Message.Get(CType("Key_00147", String)), CallType.Get, False, False))
-                If _appendToSheet Then CreateMacrosOptionsSheet(buf, _baseSymbol)
+                If _appendToSheet Then CreateMacrosOptionsSheet(sheetName, _baseSymbol)
                 ' Classic view applies only when no expiry is chosen; with an expiry the Else
-                ' branch below always sets the layout. Only the Classic call passes nameSheet as
+                ' branch below always sets the layout. Only the Classic call passes heading as
                 ' the title; the other two pass Nothing.
                 If _expirySuffix Is Nothing Then
                     If (_viewMode = TypeViewOptions.Classic) Then
-                        Dim arr5 As New List(Of Integer)
-                        Dim arr7 As New List(Of Integer)
-                        ' arr5 and arr7 start empty and are handed to BuildGroupedRows, then
-                        ' passed on to WriteDataToSheet. arr2 is still empty in this branch.
-                        Dim ar2 = CType(BuildGroupedRows(arrOptions, arr5, arr7), ColumnDefinition())
-                        arrOptions = CType(BuildQuoteTable(ar2), Object(,))
-                        arr4.Clear()
-                        arr4.Add(4)
-                        arr4.Add(12)
-                        WriteDataToSheet(buf, arrOptions, addressSell, nameSheet, arr2, arr4, arr5, arr7)
+                        Dim groupStarts As New List(Of Integer)
+                        Dim groupEnds As New List(Of Integer)
+                        ' groupStarts and groupEnds start empty and are handed to BuildGroupedRows, then
+                        ' passed on to WriteDataToSheet. keyColumns is still empty in this branch.
+                        Dim groupedRows = CType(BuildGroupedRows(arrOptions, groupStarts, groupEnds), ColumnDefinition())
+                        arrOptions = CType(BuildQuoteTable(groupedRows), Object(,))
+                        changeColumns.Clear()
+                        changeColumns.Add(4)
+                        changeColumns.Add(12)
+                        WriteDataToSheet(sheetName, arrOptions, optionTableAddress, heading, keyColumns, changeColumns, groupStarts, groupEnds)
                     Else
-                        arr2.Clear()
-                        arr2.Add(0)
-                        arr2.Add(9)
-                        arr6.Clear()
-                        arr6.Add(32)
-                        arr6.Add(34)
-                        arr6.Add(3)
-                        arr6.Add(34)
-                        arr4.Clear()
-                        arr4.Add(4)
-                        arr4.Add(13)
-                        WriteDataToSheet(buf, arrOptions, addressSell, Nothing, arr2, arr6, arr4, True)
+                        keyColumns.Clear()
+                        keyColumns.Add(0)
+                        keyColumns.Add(9)
+                        colorCodes.Clear()
+                        colorCodes.Add(32)
+                        colorCodes.Add(34)
+                        colorCodes.Add(3)
+                        colorCodes.Add(34)
+                        changeColumns.Clear()
+                        changeColumns.Add(4)
+                        changeColumns.Add(13)
+                        WriteDataToSheet(sheetName, arrOptions, optionTableAddress, Nothing, keyColumns, colorCodes, changeColumns, True)
                     End If
                 Else
                     ' These lists repeat the non-classic branch above value for value, so change
                     ' both together.
-                    arr2.Clear()
-                    arr2.Add(0)
-                    arr2.Add(9)
-                    arr6.Clear()
-                    arr6.Add(32)
-                    arr6.Add(34)
-                    arr6.Add(3)
-                    arr6.Add(34)
-                    arr4.Clear()
-                    arr4.Add(4)
-                    arr4.Add(13)
-                    WriteDataToSheet(buf, arrOptions, addressSell, Nothing, arr2, arr6, arr4, True)
+                    keyColumns.Clear()
+                    keyColumns.Add(0)
+                    keyColumns.Add(9)
+                    colorCodes.Clear()
+                    colorCodes.Add(32)
+                    colorCodes.Add(34)
+                    colorCodes.Add(3)
+                    colorCodes.Add(34)
+                    changeColumns.Clear()
+                    changeColumns.Add(4)
+                    changeColumns.Add(13)
+                    WriteDataToSheet(sheetName, arrOptions, optionTableAddress, Nothing, keyColumns, colorCodes, changeColumns, True)
                 End If
                 Application.DoEvents()
                 indexTicker += 1

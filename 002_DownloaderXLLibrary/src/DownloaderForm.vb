@@ -72,7 +72,7 @@ Partial Public Class DownloaderForm
 
 #End Region
 
-#Region "Cunstructor"
+#Region "Constructor"
 
 
     Public Sub New()
@@ -469,7 +469,7 @@ Partial Public Class DownloaderForm
 #End Region
 
 
-#Region "PublicPropertu"
+#Region "RunStateProperties"
 
 
     Public Property indexTicker As Int32
@@ -507,9 +507,9 @@ Partial Public Class DownloaderForm
 
         Try
 
-            Dim NumCountIfPeriod As Integer
+            Dim yahooSeparatorPos As Integer
 
-            Dim NumCountIfInterims As Integer
+            Dim cboeSeparatorPos As Integer
 
             ' Cleared per ticker so an error reported for the previous ticker is not written again
             ' by the fallback in HandleResponse.
@@ -537,19 +537,19 @@ Partial Public Class DownloaderForm
                         ' InStr finds only the first separator. Say it sits at position 4 of an
                         ' 8-character entry: characters 1-3 become _baseSymbol and 5-8 become
                         ' _expirySuffix. An entry with no separator is used whole.
-                        NumCountIfInterims = InStr(_baseSymbol, My.Settings.SeparatorForOption, CompareMethod.Text)
-                        If NumCountIfInterims > 0 Then
-                            _expirySuffix = Mid(_baseSymbol, NumCountIfInterims + 1)
-                            _baseSymbol = Mid(_baseSymbol, 1, NumCountIfInterims - 1)
+                        cboeSeparatorPos = InStr(_baseSymbol, My.Settings.SeparatorForOption, CompareMethod.Text)
+                        If cboeSeparatorPos > 0 Then
+                            _expirySuffix = Mid(_baseSymbol, cboeSeparatorPos + 1)
+                            _baseSymbol = Mid(_baseSymbol, 1, cboeSeparatorPos - 1)
                         End If
                         ' Only the part before the separator is sent. _baseSymbol keeps that
                         ' shortened value for later messages and sheet names.
                         _mainLoader.StartLoadCBOEOptionsData(_baseSymbol)
                     Case (DownloaderXLManager.TypeWebRequest.WebYahooServerOptions)
-                        NumCountIfPeriod = InStr(_baseSymbol, My.Settings.SeparatorForOption, CompareMethod.Text)
-                        If NumCountIfPeriod > 0 Then
-                            _expirySuffix = Mid(_baseSymbol, NumCountIfPeriod + 1)
-                            _baseSymbol = Mid(_baseSymbol, 1, NumCountIfPeriod - 1)
+                        yahooSeparatorPos = InStr(_baseSymbol, My.Settings.SeparatorForOption, CompareMethod.Text)
+                        If yahooSeparatorPos > 0 Then
+                            _expirySuffix = Mid(_baseSymbol, yahooSeparatorPos + 1)
+                            _baseSymbol = Mid(_baseSymbol, 1, yahooSeparatorPos - 1)
                         End If
                         _mainLoader.StartLoadYahooOptionsData(_baseSymbol)
 
@@ -575,7 +575,7 @@ Partial Public Class DownloaderForm
 
 #End Region
 
-#Region "MainThreadOnDooneM"
+#Region "MainThreadOnDone"
 
     Private Sub CloseForm()
 
@@ -667,11 +667,11 @@ Partial Public Class DownloaderForm
 
         _totalRequests = TickerArrayList.Count
 
-        Dim DjProgressBareControl As System.Windows.Forms.ProgressBar = ProgressBarProcess
-        DjProgressBareControl.Minimum = 0
+        Dim progressControl As System.Windows.Forms.ProgressBar = ProgressBarProcess
+        progressControl.Minimum = 0
         ' Maximum equals the ticker count, matching one UpdateProgress increment per ticker.
-        DjProgressBareControl.Maximum = CType(_totalRequests, Integer)
-        DjProgressBareControl = Nothing
+        progressControl.Maximum = CType(_totalRequests, Integer)
+        progressControl = Nothing
 
         ' The chain always starts from the first ticker, whatever indexTicker was set to before
         ' showing.
@@ -707,9 +707,9 @@ Partial Public Class DownloaderForm
     ''' This only stores the text. It reaches the sheet solely through the fallback in
     ''' HandleResponse.
     ''' </summary>
-    Private Sub SetWebExceptionMessage(ByVal exceprion As WebException, ByVal request As AxdlRequest)
+    Private Sub SetWebExceptionMessage(ByVal ex As WebException, ByVal request As AxdlRequest)
 
-        _errorMessage = exceprion.Message.ToString() & TextBuilder.GetText(153, StringTable.GetString(-635233025)) & _baseSymbol & TextBuilder.GetText(154, StringTable.GetString(-635232497)) & NameDataCource
+        _errorMessage = ex.Message.ToString() & TextBuilder.GetText(153, StringTable.GetString(-635233025)) & _baseSymbol & TextBuilder.GetText(154, StringTable.GetString(-635232497)) & NameDataCource
 
     End Sub
 
