@@ -115,21 +115,21 @@ Namespace DownloaderXLLibrary
         ''' caller.
         ''' </summary>
         Public Sub CreateMacrosDividendsToUserSheet(ByRef SheetName As String, ByRef TickerName As String)
-            Dim MacrosModuleName As String
+            Dim macroName As String
             Try
-                Dim Macros__Dividends As String
-                Macros__Dividends = Nothing
+                Dim macroCode As String
+                macroCode = Nothing
                 ' The sub name is the prefix, the ticker and the date as yyyyMMdd (ChangeCoding
                 ' drops the space between them). Calling again on the same day with
                 ' the same ticker gives the same name, and InsertMacroCode then replaces the
                 ' earlier macro instead of adding a second one.
-                MacrosModuleName = Me.ChangeCoding(MacrosModuleNameA1 & " " & TickerName & "" & Format(Now(), "yyyyMMdd"))
+                macroName = Me.ChangeCoding(MacrosModuleNameA1 & " " & TickerName & "" & Format(Now(), "yyyyMMdd"))
 
                 ' Text taken from properties or arguments goes through VbaText so that it stays
                 ' inside a single VBA string literal. Enum values such as DirectionOfData are
                 ' written as their numbers, and Now.Date and TimeOfDay are written in the current
                 ' culture's format.
-                Macros__Dividends = "Sub " & MacrosModuleName & "()" & vbCrLf & _
+                macroCode = "Sub " & macroName & "()" & vbCrLf & _
                        "  Dim sStr as String" & vbCrLf & _
                        "  Dim sSheetName as String" & vbCrLf & _
                        "  Dim sMaURL, nTable, nTableParam, sUserSheet" & vbCrLf & _
@@ -141,14 +141,14 @@ Namespace DownloaderXLLibrary
                        " & " & Chr(34) & VbaText(_FieldsOutputToSheet) & " ;" & Chr(34) & " & " & Chr(34) & "Direction of data: " & DirectionOfData & " of the class;   " & Chr(34) & vbCrLf
 
                 'This Woorksheet
-                Macros__Dividends &= "  sSheetName  =""" & VbaText(TickerName) & """" & vbCrLf & _
+                macroCode &= "  sSheetName  =""" & VbaText(TickerName) & """" & vbCrLf & _
                 "  sMaURL = """ & VbaText(_addressOutput) & """" & vbCrLf & _
                 "  nTable = " & Me.WebRequest & vbCrLf & "  nTableParam = " & Me.StyleTableExcel & vbCrLf & _
                 "  sUserSheet = """ & VbaText(SheetName) & """" & vbCrLf & _
                 "  Call MyModule_URL(sStr ,sSheetName ,sMaURL, nTable, nTableParam)" & vbCrLf & _
                 "End Sub" & vbCrLf
 
-                InsertMacroCode(Macros__Dividends, SheetName, MacrosModuleName)
+                InsertMacroCode(macroCode, SheetName, macroName)
 
             Catch ex As Exception
             End Try
@@ -159,13 +159,13 @@ Namespace DownloaderXLLibrary
         ''' includes no date fields.
         ''' </summary>
         Public Sub CreateMacrosOptionsToUserSheet(ByRef SheetName As String, ByRef TickerName As String)
-            Dim MacrosModuleName As String
+            Dim macroName As String
             Try
-                Dim Macros__Dividends As String
-                Macros__Dividends = Nothing
-                MacrosModuleName = Me.ChangeCoding(MacrosModuleNameA1 & " " & TickerName & "" & Format(Now(), "yyyyMMdd"))
+                Dim macroCode As String
+                macroCode = Nothing
+                macroName = Me.ChangeCoding(MacrosModuleNameA1 & " " & TickerName & "" & Format(Now(), "yyyyMMdd"))
 
-                Macros__Dividends = "Sub " & MacrosModuleName & "()" & vbCrLf & _
+                macroCode = "Sub " & macroName & "()" & vbCrLf & _
                        "  Dim sStr as String" & vbCrLf & _
                        "  Dim sSheetName as String" & vbCrLf & _
                        "  Dim sMaURL, nTable, nTableParam, sUserSheet, nOption" & vbCrLf & _
@@ -174,29 +174,29 @@ Namespace DownloaderXLLibrary
                        " &" & Chr(34) & "  " & NameDataCource & ";  " & Chr(34) & vbCrLf
 
                 'This Woorksheet
-                Macros__Dividends &= "  sSheetName  =""" & VbaText(TickerName) & """" & vbCrLf & _
+                macroCode &= "  sSheetName  =""" & VbaText(TickerName) & """" & vbCrLf & _
                 "  sMaURL = """ & CType(Me.WebRequest, Integer) & """" & vbCrLf & _
                 "  nTable = ""'" & VbaText(_addressOutput) & """" & vbCrLf & "  nTableParam = " & CType(Me.StyleTableExcel, Integer) & vbCrLf & _
                 "  sUserSheet = """ & VbaText(SheetName) & """" & vbCrLf & _
                 "  nOption = " & CType(Me.typeViewOptions, Integer) & vbCrLf & _
                 "End Sub" & vbCrLf
 
-                InsertMacroCode(Macros__Dividends, SheetName, MacrosModuleName)
+                InsertMacroCode(macroCode, SheetName, macroName)
 
             Catch ex As Exception
             End Try
         End Sub
 
         Public Sub CreateMacrosToUserSheet(ByRef SheetName As String, ByRef TickerName As String)
-            Dim MacrosModuleName As String
+            Dim macroName As String
             Dim parm1, parm2 As String
             Try
-                Dim Macros__Dividends As String
-                Macros__Dividends = Nothing
-                MacrosModuleName = Me.ChangeCoding(MacrosModuleNameA1 & " " & TickerName & "" & Format(Now(), "yyyyMMdd"))
+                Dim macroCode As String
+                macroCode = Nothing
+                macroName = Me.ChangeCoding(MacrosModuleNameA1 & " " & TickerName & "" & Format(Now(), "yyyyMMdd"))
                 parm1 = Nothing
                 parm2 = Nothing
-                Macros__Dividends = "Sub " & MacrosModuleName & "()" & vbCrLf & _
+                macroCode = "Sub " & macroName & "()" & vbCrLf & _
                        "  Dim sStr as String" & vbCrLf & _
                        "  Dim sSheetName, sMaURL, nTable, nTableParam, nOption" & vbCrLf & _
                        "  Application.DisplayAlerts = False" & vbCrLf & _
@@ -220,9 +220,9 @@ Namespace DownloaderXLLibrary
                 End If
                 ' parm1 continues the sStr literal from the line above, so it must be appended
                 ' before the vbCrLf that follows.
-                Macros__Dividends &= parm1
+                macroCode &= parm1
                 'This Woorksheet
-                Macros__Dividends &= vbCrLf & "  sStr =  sStr & " & Chr(34) & " " & VbaText(_FieldsOutputToSheet) & _
+                macroCode &= vbCrLf & "  sStr =  sStr & " & Chr(34) & " " & VbaText(_FieldsOutputToSheet) & _
                 "; Direction of data: " & DirectionOfData & " of the class;" & Chr(34) & vbCrLf & _
                 "  sSheetName  =""" & VbaText(TickerName) & """" & vbCrLf & _
                 "  sMaURL = """ & CType(Me.WebRequest, Integer) & """" & vbCrLf & _
@@ -230,7 +230,7 @@ Namespace DownloaderXLLibrary
                 "  nOption = """ & VbaText(SheetName) & """" & vbCrLf & _
                 "End Sub" & vbCrLf
 
-                InsertMacroCode(Macros__Dividends, SheetName, MacrosModuleName)
+                InsertMacroCode(macroCode, SheetName, macroName)
 
             Catch ex As Exception
             End Try
