@@ -88,6 +88,9 @@ Public Class MainWindowTests
         Dim file = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString() & ".txt")
         Using New Host(False)
             OpenPro("MSFT", "IBM")
+            ' Mono's file dialogs open in the folder they last showed, which may be gone.
+            X("SaveListDialog").InitialDirectory = IO.Path.GetTempPath()
+            X("OpenListDialog").InitialDirectory = IO.Path.GetTempPath()
             Assert.Equal(2, Click("PauseButton", Sub(f) Choose(f, file)).Count)
             Assert.Equal("MSFT" & vbCrLf & "IBM" & vbCrLf, IO.File.ReadAllText(file))
             Dim seen = Click("QueueActionButton", Sub(f) Choose(f, file))
